@@ -1,0 +1,6 @@
+using iMESChart.Custom;
+using System.Drawing.Design;
+
+namespace iMESChart.Option
+{
+}
