@@ -56,7 +56,9 @@ namespace Core.DataObject
         private bool IsDisposed = false;
         private bool IsTransaction = false;
         Crypto CryptoTemp = new Crypto();
-        EncryptorKey KEY = new EncryptorKey(CPK.RPK(), CPK.RIV());
+        // Built at first use: the CPK key bundle is needed only by encrypted columns.
+        EncryptorKey KEY { get { return key ?? (key = new EncryptorKey(CPK.RPK(), CPK.RIV())); } }
+        EncryptorKey key;
 
         private void SetDataObject(IConnectionBuilder connectionBuilder)
         {
@@ -366,11 +368,10 @@ namespace Core.DataObject
             command.CommandType = CommandType.Text;
             command.CommandText = null;
             command.CommandText = paramSql;
-            // The previous SelectCommand is disposed before the shared command is attached to the
-            // adapter.
+            // The previous SelectCommand (the shared command itself) is detached, not disposed:
+            // disposing it would drop its connection for every later call.
             if (dataAdapter.SelectCommand != null)
             {
-                (dataAdapter.SelectCommand as IDbCommand).Dispose();
                 dataAdapter.SelectCommand = null;
             }
 
@@ -434,7 +435,6 @@ namespace Core.DataObject
                 command.CommandText = paramSql;
                 if (dataAdapter.SelectCommand != null)
                 {
-                    (dataAdapter.SelectCommand as IDbCommand).Dispose();
                     dataAdapter.SelectCommand = null;
                 }
 
@@ -500,7 +500,6 @@ namespace Core.DataObject
                 command.CommandText = paramSqlCommand;
                 if (dataAdapter.SelectCommand != null)
                 {
-                    (dataAdapter.SelectCommand as IDbCommand).Dispose();
                     dataAdapter.SelectCommand = null;
                 }
 
@@ -650,7 +649,7 @@ namespace Core.DataObject
             {
                 // An InvalidOperationException from Close is ignored so that disposal always goes
                 // on to release the connection.
-                if (connection.State == ConnectionState.Open)
+                if (connection != null && connection.State == ConnectionState.Open)
                 {
                     try { connection.Close(); }
                     catch (InvalidOperationException) { }
@@ -658,7 +657,7 @@ namespace Core.DataObject
 
                 IsTransaction = false;
                 //特別幫Dispose動作設定IsTransaction為false.
-                connection.Dispose();
+                if (connection != null) connection.Dispose();
                 //重要，將資源做釋放動作
             }
             IsDisposed = true;

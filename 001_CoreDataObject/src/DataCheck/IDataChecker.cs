@@ -8,19 +8,4 @@ namespace Core.DataObject.DataCheck
         ErrorProvider,
         MessageBox
     }
-
-    public interface IDataChecker
-    {
-        /// <summary>
-        /// 数据检查
-        /// 调用该方法，用户不会提示信息
-        /// </summary>
-        bool CheckData();
-
-        /// <summary>
-        /// 数据检查
-        /// 提供友好的错误提示信息
-        /// </summary>
-        bool CheckDataAndShowError();
-    }
 }
