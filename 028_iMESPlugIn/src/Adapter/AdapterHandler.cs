@@ -179,7 +179,7 @@ namespace iMESPlugIn.Adapter
         public IoCControl GetDefinitionInfo(string paramIdentification)
         {
             FileInfo File = new FileInfo(ConfigPath);
-            string AssemblyPath = File.FullName.Substring(0, File.FullName.LastIndexOf('\\') + 1);
+            string AssemblyPath = File.FullName.Substring(0, File.FullName.LastIndexOf(Path.DirectorySeparatorChar) + 1);
 
             // Needs an AdapterDefinition table with the columns Identification, Assembly, Module,
             // Class and Method; the first row whose identification matches without regard to case

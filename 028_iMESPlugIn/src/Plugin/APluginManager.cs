@@ -178,6 +178,7 @@ namespace iMESPlugIn.Plugin
             PluginHandler PluginHandler = new PluginHandler();
             PluginHandler.Identification = paramIdentification;
             PluginHandler.IoCInfo = GetIoCInfoByIdentification(paramIdentification);
+            PluginHandler.PluginManager = this;
 
             return PluginHandler;
         }

@@ -65,7 +65,9 @@ namespace iMESPlugIn.Plugin
                 myMethod = myType.GetMethod(paramEntryPoint == EntryPoint.Start ? "BeforeExecut" : "AfterExecut");
 
                 //有回傳值
-                ExecuteResult.ReturnValue = myMethod.Invoke(Activator.CreateInstance(myType), ParameterList.ToArray());
+                Object[] InvokeParameter = ParameterList.ToArray();
+                ExecuteResult.ReturnValue = myMethod.Invoke(Activator.CreateInstance(myType), InvokeParameter);
+                continueRuning = paramEntryPoint == EntryPoint.Start && (Boolean)InvokeParameter[0];
 
                 //判斷回傳值是否為取消
                 ExecuteResult.ExecuteStatus = continueRuning == true ? iMESPlugIn.ExecuteResult.Cancel : iMESPlugIn.ExecuteResult.Normal;
@@ -81,7 +83,7 @@ namespace iMESPlugIn.Plugin
 
         /// <summary>
         /// Runs every entry in list order with no result; entries whose DLL file is missing are
-        /// skipped, and the first exception stops the rest.
+        /// skipped, and the first exception or a plugin that cancels stops the rest.
         /// </summary>
         public void ExecuteMultiPlugin(EntryPoint paramEntryPoint, params Object[] paramCallParameter)
         {
@@ -91,9 +93,10 @@ namespace iMESPlugIn.Plugin
                 return;
             }
 
+            Boolean isCancelled = false;
             IoCInfo.ForEach(x =>
             {
-                if (File.Exists(x.AssemblyPath) == true)
+                if (isCancelled == false && File.Exists(x.AssemblyPath) == true)
                 {
                     MethodInfo myMethod = null;
                     Type myType = null;
@@ -112,7 +115,9 @@ namespace iMESPlugIn.Plugin
                         myMethod = myType.GetMethod(paramEntryPoint == EntryPoint.Start ? "BeforeExecut" : "AfterExecut");
 
                         //有回傳值
-                        myMethod.Invoke(Activator.CreateInstance(myType), ParameterList.ToArray());
+                        Object[] InvokeParameter = ParameterList.ToArray();
+                        myMethod.Invoke(Activator.CreateInstance(myType), InvokeParameter);
+                        isCancelled = paramEntryPoint == EntryPoint.Start && (Boolean)InvokeParameter[0];
                     }
                     catch (Exception)
                     {

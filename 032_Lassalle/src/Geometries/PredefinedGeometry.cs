@@ -656,14 +656,14 @@ namespace Lassalle.Geometries
 			switch (style)
 			{
 				case
-					Lassalle.Flow.NodeShapeStyle.Decision:
+					NodeShapeStyle.Decision:
 				case
 					NodeShapeStyle.Hexagon:
-			case	Lassalle.Flow.NodeShapeStyle.Losange:
+			case	NodeShapeStyle.Losange:
 			case
 				NodeShapeStyle.Octogon:
 				case
-					Lassalle.Flow.NodeShapeStyle.Pentagon:
+					NodeShapeStyle.Pentagon:
 				case
 					NodeShapeStyle.Preparation:
 						case
@@ -676,9 +676,9 @@ namespace Lassalle.Geometries
 					{
 						
 						case
-							Lassalle.Flow.NodeShapeStyle.Decision:
+							NodeShapeStyle.Decision:
 							case
-							Lassalle.Flow.NodeShapeStyle.Losange:
+							NodeShapeStyle.Losange:
 				case 
 							NodeShapeStyle.Sort:
 						{
@@ -687,7 +687,7 @@ namespace Lassalle.Geometries
 							break;
 						}
 						
-						case Lassalle.Flow.NodeShapeStyle.Pentagon:
+						case NodeShapeStyle.Pentagon:
 						{
 							num = 5;
 							points = new PointF[num];
@@ -697,7 +697,7 @@ namespace Lassalle.Geometries
 						case
 							NodeShapeStyle.Hexagon:
 						case
-							Lassalle.Flow.NodeShapeStyle.Preparation:
+							NodeShapeStyle.Preparation:
 						{
 							num = 6;
 							points = new PointF[num];
@@ -705,7 +705,7 @@ namespace Lassalle.Geometries
 							break;
 						}
 						case
-							Lassalle.Flow.NodeShapeStyle.Octogon:
+							NodeShapeStyle.Octogon:
 						{
 							num = 8;
 							points = new PointF[num];
@@ -733,7 +733,7 @@ namespace Lassalle.Geometries
 					}
 					break;
 				}
-				case	Lassalle.Flow.NodeShapeStyle.ManualOperation:
+				case	NodeShapeStyle.ManualOperation:
 			{
 				points = new PointF[4];
 				points[0].X = rc.Left;
@@ -747,7 +747,7 @@ namespace Lassalle.Geometries
 				break;
 			}
 			
-			case Lassalle.Flow.NodeShapeStyle.ManualInput:
+			case NodeShapeStyle.ManualInput:
 			{
 				points = new PointF[4];
 				points[0].X = rc.Left;
@@ -761,7 +761,7 @@ namespace Lassalle.Geometries
 				break;
 			}
 			
-			case Lassalle.Flow.NodeShapeStyle.Collate:
+			case NodeShapeStyle.Collate:
 			{
 				points = new PointF[5];
 				points[0].X = rc.Left;
