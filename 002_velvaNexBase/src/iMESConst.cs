@@ -12,6 +12,9 @@ namespace velvaNex.Base
         //常數定義區
         public const int defInteger = -999;
         public const string defString = "Null";
+        /// <summary>The same values under the names 013 uses.</summary>
+        public const int defInt = defInteger;
+        public const string defStr = defString;
         /// <summary>
         /// Separate from defInteger so an integer read as database null (-9999) can be told apart
         /// from one never set (-999).

@@ -2,7 +2,7 @@ using NLog;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using belviTorLicxManager;
+using iMESLicxManager;
 using System.Runtime.Remoting.Messaging;
 
 namespace obvaBex
@@ -47,7 +47,7 @@ namespace obvaBex
                     NLog.Targets.DatabaseTarget DBTarget = (NLog.Targets.DatabaseTarget)target;
 
                     clsDecoding Decoding = new clsDecoding();
-                    string DBPwd = (DBTarget.DBPassword as NLog.Layouts.SimpleLayout).Text;
+                    string DBPwd = (DBTarget.DBPassword as NLog.Layouts.SimpleLayout)?.Text;
                     // If decoding throws, the stored text from line 49 is kept and used as the
                     // password as it stands.
                     try { DBPwd = Decoding.PasswordDecoding((DBTarget.DBPassword as NLog.Layouts.SimpleLayout).Text); } catch { }

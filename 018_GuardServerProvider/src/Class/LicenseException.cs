@@ -44,6 +44,13 @@ namespace GuardServerProvider.Class
         GuardServerLocalIPAbnormalException = 13,
         GuardServerConnectAbnormalException = 14,
         GuardServerSyncException = 15,
-        LicenseException = 16
+        LicenseException = 16,
+        // The names 012 uses, on the values above that carry the same meaning.
+        LicenseOK = OK,
+        GuardServerOK = NotUseGuardServer,
+        GuardServerNotConnectException = NotUseGuardServer,
+        GuardServerCheckDayException = GuardServerSyncWarning,
+        ConfigFileNotFoundFoundException = GuardServerSettingsAbnormalException,
+        LicesesFileNotFoundException = LicenseFileException
     }
 }
