@@ -168,9 +168,15 @@ namespace iMESChart
         public static object isString(string val, Dictionary<string, object> setting)
         {
             if (string.IsNullOrEmpty(val)) return false;
-            // The value is wrapped in single quotes unescaped, so a quote inside it ends the
-            // string early.
-            return "'" + val + "'";
+            return "'" + Escape(val) + "'";
+        }
+
+        /// <summary>
+        /// Text for a single-quoted script string: backslashes, quotes and line breaks escaped.
+        /// </summary>
+        internal static string Escape(string val)
+        {
+            return val.Replace("\\", "\\\\").Replace("'", "\\'").Replace("\r", "\\r").Replace("\n", "\\n");
         }
 
         public static object isString_Func(string val, Dictionary<string, object> setting)
@@ -179,7 +185,7 @@ namespace iMESChart
             // Text starting with "function(" is written raw, so callbacks can be given as
             // JavaScript code.
             if (val.StartsWith("function(")) return val;
-            return "'" + val + "'";
+            return "'" + Escape(val) + "'";
         }
 
         public static object isEnum(Enum val, Dictionary<string, object> setting)
@@ -274,12 +280,12 @@ namespace iMESChart
             {
                 haveValue = true;
                 if (item is string)
-                    jsstring += "'" + item.ToString() + "',";
+                    jsstring += "'" + Escape(item.ToString()) + "',";
                 else if (item.IsNumericType()) jsstring += item.ToString() + ",";
                 else if (item is ISerialization)
                     lst.Add((item as ISerialization).Structured(setting));
                 else if (item == null) jsstring += "'',";
-                else jsstring += "'" + item.ToString() + "',";
+                else jsstring += "'" + Escape(item.ToString()) + "',";
             }
             if (!haveValue) return false;
             jsstring = jsstring.TrimEnd(',');
@@ -302,11 +308,11 @@ namespace iMESChart
             foreach (var item in val)
             {
                 haveValue = true;
-                if (item is string) jsstring += "'" + item.ToString() + "',";
+                if (item is string) jsstring += "'" + Escape(item.ToString()) + "',";
                 else if (item.IsNumericType()) jsstring += item.ToString() + ",";
                 else if (item is ISerialization) jsstring += (item as ISerialization).Serialization(setting) + ",";
                 else if (item == null) jsstring += "'',";
-                else jsstring += "'" + item.ToString() + "',";
+                else jsstring += "'" + Escape(item.ToString()) + "',";
             }
             if (!haveValue) return false;
             jsstring = jsstring.TrimEnd(',');
@@ -345,7 +351,7 @@ namespace iMESChart
         /// Values above 1 are absolute numbers. Values from 0 to 1 become a percent string, for
         /// example 0.25 gives '25%'. Negative values are skipped.
         /// </summary>
-        public static object boundary(double val, Dictionary<string, object> setting)
+        public static object boundary(double val, Dictionary<string, object> setting = null)
         {//大于1返回彩虹，0到1返回大小，小于0返回false。返回object
             string jsstring = "";
             if (val >= 0)
@@ -368,8 +374,7 @@ namespace iMESChart
             {
                 jsstring = "";
                 // Alpha is scaled from 0–255 to 0–1 as a decimal, for example A=128 gives
-                // 0.5019607843137254901960784314. The number text follows the current culture, as
-                // with the other numeric ToString calls here.
+                // 0.5019607843137254901960784314.
                 jsstring += "'rgba(" + val.Value.R + "," + val.Value.G + "," + val.Value.B + "," + (decimal)val.Value.A / 255 + ")'";
                 return jsstring;
             }

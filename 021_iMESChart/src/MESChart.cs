@@ -50,7 +50,7 @@ namespace iMESChart
         [Description("提示框组件")]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         [Serialization(true, SerializationType.isStructuredObject, "tooltip")]
-        public ToolTip ToolTip { get; set; } = new ToolTip();
+        public Option.ToolTip ToolTip { get; set; } = new Option.ToolTip();
 
         [Category("iMESChart")]
         [Description("图例")]
@@ -100,6 +100,7 @@ namespace iMESChart
 
         public MESChart()
         {
+            InitializeComponent();
             // Only public instance properties declared on this class are taken, so inherited
             // control properties are never written into the chart configuration.
             Properties = typeof(MESChart).GetProperties(BindingFlags.Instance | BindingFlags.Public | BindingFlags.DeclaredOnly);
@@ -146,7 +147,7 @@ namespace iMESChart
 
         public void ChartRefresh()
         {
-            string options = Serialization();
+            string options = InvariantNumbers(Serialization);
             this.SetOptions(options);
         }
 

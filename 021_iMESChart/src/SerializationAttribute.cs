@@ -21,5 +21,7 @@ namespace iMESChart
             SerializationType = serializationType;
             Key = key;
         }
+        // The fourth flag is given only on class-level attributes, which are never read.
+        public SerializationAttribute(bool autoSerialization, SerializationType serializationType, string key, bool classLevel) : this(autoSerialization, serializationType, key) { }
     }
 }

@@ -322,9 +322,7 @@ namespace iMESChart.Option
             Dictionary<string, object> setM = Common.Property2Dictionary(this.Properties, this, setting);
 
             // Order is fixed as min, Q1, median, Q3, max; for example 1, 2, 3, 4, 5 gives
-            // [1,2,3,4,5]. Values left at their default are still written, as -2147483648. The
-            // text comes from double.ToString, which follows the current culture, so decimals
-            // written with a comma separator would break the array.
+            // [1,2,3,4,5]. Values left at their default are still written, as -2147483648.
             setM["value"] = "[" + Min.ToString() + "," + Q1 + "," + Q2 + "," + Q3 + "," + Max + "]";
             return setM;
         }

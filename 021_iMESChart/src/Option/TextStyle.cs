@@ -78,22 +78,14 @@ namespace iMESChart.Option
         [Serialization(true, SerializationType.isNumber, "textShadowOffsetX")]
         public double TextShadowOffsetX { get; set; } = int.MinValue;
 
-        /// <summary>
-        /// The key starts with an uppercase letter, unlike the lowercase keys of the neighbouring
-        /// properties, and is sent exactly as written.
-        /// </summary>
         [Description("文字本身的阴影 Y 偏移")]
         [DefaultValue((double)int.MinValue)]
-        [Serialization(true, SerializationType.isNumber, "TextShadowOffsetY")]
+        [Serialization(true, SerializationType.isNumber, "textShadowOffsetY")]
         public double TextShadowOffsetY { get; set; } = int.MinValue;
 
-        /// <summary>
-        /// The keys "Overflow" and "Ellipsis" start with uppercase letters and are sent exactly as
-        /// written.
-        /// </summary>
         [Description("文字超出宽度是否截断或者换行。配置width时有效")]
         [DefaultValue(iMESChart.Option.Overflow.notuse)]
-        [Serialization(true, SerializationType.isEnum, "Overflow")]
+        [Serialization(true, SerializationType.isEnum, "overflow")]
         public Overflow Overflow { get; set; } = Option.Overflow.notuse;
 
         /// <summary>
@@ -101,7 +93,7 @@ namespace iMESChart.Option
         /// </summary>
         [Description("在overflow配置为'truncate'的时候，可以通过该属性配置末尾显示的文本")]
         [DefaultValue("...")]
-        [Serialization(true, SerializationType.isString, "Ellipsis")]
+        [Serialization(true, SerializationType.isString, "ellipsis")]
         public string Ellipsis { get; set; } = "...";
 
         /// <summary>
