@@ -2964,7 +2964,7 @@ Partial Public Class lorviDorControl
     ''' </summary>
     ''' <param name="tmpBox">The item to be added.</param>
     Public Function Add(ByVal tmpBox As Box)
-        tmpBox.Index = colActualBars.Count
+        tmpBox.Index = colActualBoxes.Count
         colActualBoxes.Add(tmpBox)
     End Function
 

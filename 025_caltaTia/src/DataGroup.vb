@@ -415,7 +415,7 @@ Public Class DataGroup
                     If decWithinSigma > 0 Then
                         decCp = (CDec(US) - CDec(LS)) / (6 * decWithinSigma)
                     End If
-                    decCr = 1 / decPp
+                    decCr = 1 / decCp
                 Else
                     decCp = decCpk
                 End If

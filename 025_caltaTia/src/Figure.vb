@@ -17,6 +17,9 @@ Public Class Figure
         ShapeSquareX = 10
         ShapeTriangle = 11
         ShapeX = 12
+        ' Names 005 uses for the same shapes.
+        ffsCircle = ShapeCircle
+        ffsBarNone = ShapeSquare
     End Enum
 
     Private intBorderColor As Integer = RGB(0, 0, 0)

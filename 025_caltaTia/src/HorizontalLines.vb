@@ -226,6 +226,8 @@ Public Class HorizontalLines
         DrawLine
         DrawPoint
         DrawStairStep
+        ' 005's name: flat limit levels per period, no vertical joins.
+        HorizontalLine = DrawStairStep
     End Enum
 
     Public Property DrawStyle() As LineDrawStyle

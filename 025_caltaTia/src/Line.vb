@@ -88,6 +88,9 @@ Public Class Line
         DataGroupLineSolid
         DataGroupLineDash
         DataGroupLineDot
+        ' Names 005 uses for the same styles.
+        Solid = DataGroupLineSolid
+        Dashed = DataGroupLineDash
     End Enum
 #End Region
 

@@ -43,6 +43,9 @@ Public Class caltaTiaControl
         NoneMode = 0
         SingleSelectMode = 1
         MultiSelectMode = 2
+        ' Names 005 uses: both select one point at a time.
+        [Single] = SingleSelectMode
+        Line = SingleSelectMode
     End Enum
 
     ''' <summary>
@@ -52,6 +55,8 @@ Public Class caltaTiaControl
     Public Enum XAxisMarkTypeDataType As Integer
         ShowMark = 1
         ShowMarkVerticle = 2
+        ' 005's name for horizontal labels.
+        [String] = ShowMark
     End Enum
 
     ''' <summary>
@@ -482,7 +487,7 @@ Public Class caltaTiaControl
         If dtdTemp Is Nothing Then
             Return False
         Else
-            arlDataGroup.RemoveAt(dtdTemp.Index)
+            arlDataGroup.Remove(dtdTemp)
             Return True
         End If
     End Function
@@ -492,7 +497,7 @@ Public Class caltaTiaControl
         If dtdTemp Is Nothing Then
             Return False
         Else
-            arlDataGroup.RemoveAt(dtdTemp.Index)
+            arlDataGroup.Remove(dtdTemp)
             Return True
         End If
     End Function
@@ -669,7 +674,7 @@ Public Class caltaTiaControl
         If HItem Is Nothing Then
             Return False
         Else
-            arlHorizontalLines.RemoveAt(HItem.Index - 1)
+            arlHorizontalLines.Remove(HItem)
             Return True
         End If
     End Function
@@ -968,14 +973,14 @@ Public Class caltaTiaControl
 
             '-----------
             'Draw X Axis Title
-            ListDeviceBrush.FormatFlags = StringFormatFlags.NoFlagsSet
+            ListDeviceBrush.FormatFlags = CType(0, StringFormatFlags)
             YAxisLabelRectangle = New RectangleF(intYAxisX, intYAxisY + 5, intChartAreaWidth, 20)
             objGraphics.DrawString(strXAxisTitle, fontYTitle, SolidBrushBLACK, YAxisLabelRectangle, ListDeviceBrush)
 
             '2 Draw Y Axis Label, the matain axis value obtain from Y Axis Display Range property
             ListDeviceBrush.Alignment = StringAlignment.Far
             ListDeviceBrush.LineAlignment = StringAlignment.Far
-            ListDeviceBrush.FormatFlags = StringFormatFlags.NoFlagsSet
+            ListDeviceBrush.FormatFlags = CType(0, StringFormatFlags)
             YAxisLabelRectangle = New RectangleF(intyaxisx - 55, intyaxisy - 15, 50, 20)
             'Show Max,Min Value only, unless YAxisValueSetting property = true
             objGraphics.DrawString(Format(dreYAxis.DisplayFrom, "0.####"), fontYLabel, SolidBrushBLACK, YAxisLabelRectangle, ListDeviceBrush)
@@ -1008,7 +1013,7 @@ Public Class caltaTiaControl
             End If
 
             ListDeviceBrush.LineAlignment = StringAlignment.Near
-            ListDeviceBrush.FormatFlags = StringFormatFlags.NoFlagsSet
+            ListDeviceBrush.FormatFlags = CType(0, StringFormatFlags)
             funSort()
             Dim arlXLabel As ArrayList = New ArrayList
             ' VB's And does not short-circuit, so GetXAxisMark runs even when
@@ -1468,7 +1473,7 @@ Public Class caltaTiaControl
                                 ' The line sample runs from 10 pixels inside the column to the
                                 ' end of the symbol column, at the row's vertical center. The
                                 ' name starts right after it.
-                                objGraphics.DrawLine(funGetPen(arlHorizontalLines(intCounterNext).LineStyle, arlHorizontalLines(intCounterNext).BorderColor, arlHorizontalLines(intCounterNext).Width), intXAxisX + 10, intXAxisY + intXAxisLabelHeight * (intCounter Mod iMaxFigureCount + 0.5), intXAxisX + intFigureSizeW, intXAxisY + intXAxisLabelHeight * (intCounter Mod iMaxFigureCount + 0.5))
+                                objGraphics.DrawLine(funGetPen(arlHorizontalLines(intCounterNext).LineStyle, arlHorizontalLines(intCounterNext).BorderColor, arlHorizontalLines(intCounterNext).Width), CSng(intXAxisX + 10), CSng(intXAxisY + intXAxisLabelHeight * (intCounter Mod iMaxFigureCount + 0.5)), CSng(intXAxisX + intFigureSizeW), CSng(intXAxisY + intXAxisLabelHeight * (intCounter Mod iMaxFigureCount + 0.5)))
                                 objGraphics.DrawString(arlHorizontalLines(intCounterNext).Name, fontLegend, LegendBrush, intXAxisX + intFigureSizeW, intXAxisY + intXAxisLabelHeight * (intCounter Mod iMaxFigureCount + 0.5) - 0.5 * fontLegend.Height)
                                 intCounter = intCounter + 1
                             End If
@@ -1586,7 +1591,7 @@ Public Class caltaTiaControl
 
             '-----------
             'Draw X Axis Title
-            ListDeviceBrush.FormatFlags = StringFormatFlags.NoFlagsSet
+            ListDeviceBrush.FormatFlags = CType(0, StringFormatFlags)
             YAxisLabelRectangle = New RectangleF(intYAxisX, intYAxisY + 5, intChartAreaWidth, 20)
             objGraphics.DrawString(strXAxisTitle, fontYTitle, SolidBrushBLACK, YAxisLabelRectangle, ListDeviceBrush)
 
@@ -1594,7 +1599,7 @@ Public Class caltaTiaControl
             '2 Draw Y Axis Label, the matain axis value obtain from Y Axis Display Range property
             ListDeviceBrush.Alignment = StringAlignment.Far
             ListDeviceBrush.LineAlignment = StringAlignment.Far
-            ListDeviceBrush.FormatFlags = StringFormatFlags.NoFlagsSet
+            ListDeviceBrush.FormatFlags = CType(0, StringFormatFlags)
             YAxisLabelRectangle = New RectangleF(intyaxisx - 55, intyaxisy - 15, 50, 20)
             ' The bottom label is written unformatted, while the top one uses two decimals.
             objGraphics.DrawString(dreYAxis.DisplayFrom, fontYLabel, SolidBrushBLACK, YAxisLabelRectangle, ListDeviceBrush)
@@ -1611,7 +1616,7 @@ Public Class caltaTiaControl
             '3 Draw X - Y Axis Label
             ListDeviceBrush.Alignment = StringAlignment.Near
             ListDeviceBrush.LineAlignment = StringAlignment.Near
-            ListDeviceBrush.FormatFlags = StringFormatFlags.NoFlagsSet
+            ListDeviceBrush.FormatFlags = CType(0, StringFormatFlags)
             funSort()
 
             For intCounter = 0 To intNoOfIntervalInXAxis
@@ -1926,8 +1931,9 @@ Public Class caltaTiaControl
         Dim intxaxisx, intxaxisy As Integer
         Dim tmpFigure2 As New Figure(Color.White.ToArgb, Color.White.ToArgb, 2, SelectedFigure.Shape)
 
-        ' Needs at least one group. Figures are looked up through the first group, so a point
-        ' without its own FigureName gets that group's figure.
+        ' Figures are looked up through the first group, so a point without its own FigureName
+        ' gets that group's figure. With no group there is nothing drawn to wipe.
+        If arlDataGroup.Count = 0 Then arlClickedDataPoints.Clear() : Exit Sub
         tmpDataGroup = arlDataGroup(0)
         For Each tmpDataPoint In arlClickedDataPoints
             tmpDataPointLocation = tmpDataPoint
@@ -2355,7 +2361,7 @@ Public Class caltaTiaControl
 
             ListDeviceBrush.Alignment = StringAlignment.Near
             ListDeviceBrush.LineAlignment = StringAlignment.Near
-            ListDeviceBrush.FormatFlags = StringFormatFlags.NoFlagsSet
+            ListDeviceBrush.FormatFlags = CType(0, StringFormatFlags)
             For i = 0 To arlHorizontalLines.Count - 1
                 'Draw Horizontal Line if exist
                 tmpHLs = arlHorizontalLines(i)
