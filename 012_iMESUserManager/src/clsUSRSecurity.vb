@@ -735,7 +735,7 @@ Public Class clsUSRSecurity
 
             If DepartmentControl Then
                 Dim iCount As Integer = 0
-                strSQL = "Select Count(*) Count from tblLoginINFO Where UserNo In (Select UserNo From tblUSRDepartmentBasis DT　
+                strSQL = "Select Count(*) Count from tblLoginINFO Where UserNo In (Select UserNo From tblUSRDepartmentBasis DT 
                           Join tblUSRUSerBasis User_Basis On User_Basis.DEPARTMENTNO=DT.DEPARTMENTNO Where DT.DepartMentNo=" & ParamMarker(0) & ") "
 
                 tmpDataReader = ExecuteParameterizedReader(strSQL, DBConnection, CurrentDepartMentNo)
@@ -1049,7 +1049,7 @@ Public Class clsUSRSecurity
             End If
 
             If AdditionalXml <> "" Then
-                strSQL &= SeparateAddXML_Condition(AdditionalXml)
+                wh &= SeparateAddXML_Condition(AdditionalXml)
             End If
 
             If wh <> "" Then
@@ -2360,7 +2360,7 @@ Public Class clsUSRSecurity
         Finally
             CloseConnection(DBTestCon)
         End Try
-        Return iMESRespon.CombineRsponseMessage(iMESRespon)
+        Return iMESRespon.CombineRsponseMessage(iMESRespon, "")
     End Function
 
 #Region "Other Functions"
