@@ -1,4 +1,4 @@
-using velvaNex.DataObject;
+using Core.DataObject;
 using Newtonsoft.Json;
 using System;
 using System.Collections.Generic;

@@ -1,5 +1,5 @@
 using velvaNex.Base.ProjectBase.ProjectException;
-using velvaNex.DataObject;
+using Core.DataObject;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -10,14 +10,6 @@ using System.Text;
 
 namespace velvaNex.Base.ProjectBase.Base
 {
-    public enum DefaultOrderColumn
-    {
-        SID,
-        Key,
-        Custom
-    }
-
-
     /// <summary>
     /// <para>說明/Description:</para>
     /// <para>物件資料存取類別底層：DAOBase</para>

@@ -1,12 +1,8 @@
 using velvaNex.Base.ProjectBase.Base;
-using velvaNex.Base.ProjectBase.Extensions;
 using velvaNex.Base.ProjectBase.ProjectException;
-using velvaNex.Base.ProjectBase.ProjectException.ExceptionUtil.DBMessage;
-using velvaNex.Base.ProjectBase.ProjectException.ExceptionUtil.Message;
-using velvaNex.Base.ProjectBase.ProjectException.Util;
 using velvaNex.Base.ProjectBase.Utility;
-using velvaNex.DataObject;
-using velvaNex.DataObject.CPO;
+using Core.DataObject;
+using Core.DataObject.CPO;
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -1,6 +1,6 @@
 using velvaNex.Base.ProjectBase.ProjectConfig.PGSQL;
 using velvaNex.Base.ProjectBase.Utility;
-using velvaNex.DataObject;
+using Core.DataObject;
 using System;
 using System.Collections.Generic;
 using System.Data;

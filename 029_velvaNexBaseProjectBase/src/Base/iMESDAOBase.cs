@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using velvaNex.DataObject;
+using Core.DataObject;
 using System.Reflection;
 using velvaNex.Base.ProjectBase.Utility;
 using velvaNex.Base.ProjectBase.ProjectException;

@@ -1,7 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using velvaNex.DataObject;
+using Core.DataObject;
 using System.Data;
 using velvaNex.Base.ProjectBase.Utility;
 using velvaNex.Base.ProjectBase.ProjectException;
@@ -14,21 +14,21 @@ using System.Linq;
 
 namespace velvaNex.Base.ProjectBase.Base
 {
-    public class iMESDBBase : velvaNex.DataObject.SimpleDataObject
+    public class iMESDBBase : Core.DataObject.SimpleDataObject
     {
         public StringBuilder CommandText = new StringBuilder();
 
-        public iMESDBBase(string pConnectionSettings, string pSqlType) : base(pSqlType, pConnectionSettings) { Base_GetDataObject = new velvaNex.DataObject.SimpleDataObject(pSqlType, pConnectionSettings); }
+        public iMESDBBase(string pConnectionSettings, string pSqlType) : base(pSqlType, pConnectionSettings) { Base_GetDataObject = new Core.DataObject.SimpleDataObject(pSqlType, pConnectionSettings); }
         public iMESDBBase(string pDataBaseType) : this(GetConnectSetting(pDataBaseType).ConnectionString, GetConnectSetting(pDataBaseType).ProviderName) { }
         //资料库类型
         private static ConnectionStringSettings GetConnectSetting(string pDataBaseType)
         {
-            iMESLicxManager.clsDBCom dbCom = new iMESLicxManager.clsDBCom();
+            velvaNex.Settings.AppSettings dbCom = new velvaNex.Settings.AppSettings();
             ConnectionStringSettings setting = null;
-            setting = new ConnectionStringSettings { Name = "MainConn", ConnectionString = dbCom.GetConnectionString(ref pDataBaseType), ProviderName = dbCom.GetDataBaseType().ToLower() == "mssql" ? "MSSQL" : "OLEDB" };
+            setting = new ConnectionStringSettings { Name = "MainConn", ConnectionString = dbCom.GetConnectionString(pDataBaseType), ProviderName = dbCom.GetDataBaseType().ToLower() == "mssql" ? "MSSQL" : "OLEDB" };
             return setting;
         }
-        public velvaNex.DataObject.SimpleDataObject Base_GetDataObject { get; private set; }
+        public Core.DataObject.SimpleDataObject Base_GetDataObject { get; private set; }
         public string LoginUser { get; set; }
         /// <summary>
         /// 從資料庫取得DataTable的資料 ReadUnCommitted

@@ -9,7 +9,6 @@ using System.Reflection;
 using System.Configuration;
 using velvaNex.Base.ProjectBase.Base;
 using System.Data.SqlClient;
-using velvaNex.Base.ProjectBase.Controller;
 using System.Web;
 
 namespace velvaNex.Base.ProjectBase.Utility

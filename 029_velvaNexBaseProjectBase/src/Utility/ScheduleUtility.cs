@@ -2,10 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using velvaNex.Base.ProjectBase.ProjectException;
-using velvaNex.Base.ProjectBase.DataBaseReferenceUnit;
 using System.Data.OleDb;
 using System.Data.Common;
-using velvaNex.Base.ProjectBase.StaticClass;
 
 namespace velvaNex.Base.ProjectBase.Utility
 {

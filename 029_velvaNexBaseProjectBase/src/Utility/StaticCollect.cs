@@ -1,5 +1,4 @@
 using velvaNex.Base.ProjectBase.ProjectException;
-using velvaNex.Base.ProjectBase.StaticClass;
 using System.Windows.Forms;
 
 namespace velvaNex.Base.ProjectBase.Utility

@@ -1,5 +1,5 @@
 using velvaNex.Base.ProjectBase.Base;
-using velvaNex.DataObject;
+using Core.DataObject;
 using System;
 using System.Collections.Generic;
 using System.Data;

@@ -1,6 +1,5 @@
 using velvaNex.Base.ProjectBase.Base;
 using velvaNex.Base.ProjectBase.ProjectException;
-using velvaNex.Base.ProjectBase.Types;
 using System;
 using System.Configuration;
 using System.Threading;

@@ -6,7 +6,7 @@ using System.Data;
 using velvaNex.Base.ProjectBase.ProjectException;
 using velvaNex.Base.ProjectBase.ProjectException.PGSQL;
 using velvaNex.Base.ProjectBase.Base;
-using velvaNex.DataObject;
+using Core.DataObject;
 
 namespace velvaNex.Base.ProjectBase.MaintainLog.PGSQL
 {

@@ -5,7 +5,7 @@ using System.Collections.Generic;
 using System.Linq;
 using velvaNex.Base.ProjectBase.Base;
 using velvaNex.Base.ProjectBase.Utility;
-using velvaNex.DataObject;
+using Core.DataObject;
 
 namespace velvaNex.Base.ProjectBase.ProjectConfig.PGSQL
 {

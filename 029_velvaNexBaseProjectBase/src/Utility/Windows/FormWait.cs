@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using velvaNex.Base.ProjectBase.StaticClass;
 
 namespace velvaNex.Base.ProjectBase.Utility.Windows
 {
