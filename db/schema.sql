@@ -17,11 +17,9 @@ CREATE TABLE tblUSRGroupPriv (GroupNo varchar(50), PrivNo varchar(50), PrivType 
 CREATE TABLE tblUSRGroupPrivControl (GroupNo varchar(50), PrivNo varchar(50), ControlName varchar(100));
 CREATE TABLE tblUSRExceptionItemBasis (ExceptionItemNo varchar(50), ExcepReason varchar(200), Creator varchar(50),
   CreateDate timestamp, Reviser varchar(50), ReviseDate timestamp);
--- the Oracle names the login reads for the database id and user (clsUSRLoginInfo GetDataBaseID, GetUserID)
+-- the Oracle view the login reads for the database id (clsUSRLoginInfo GetDataBaseID)
 CREATE VIEW v$database AS SELECT (SELECT system_identifier FROM pg_control_system())::text AS dbid,
   upper(current_database()) AS name;
-CREATE FUNCTION sys_context(namespace text, parameter text) RETURNS text LANGUAGE sql STABLE AS
-  $$ SELECT CASE WHEN upper(parameter) IN ('CURRENT_USER', 'SESSION_USER') THEN upper(current_user::text) END $$;
 -- 013 lot release log
 CREATE TABLE tblWIPReleaseLog (LotNo varchar(50), LotSerial varchar(50), UserActiveId integer, SysActiveId integer,
   SysActiveSequence integer, EventTime timestamp, UserNo varchar(50), ProductNo varchar(50), ProductVersion varchar(50),

@@ -1331,6 +1331,7 @@ namespace iMESStripMapHandler
                 funCheckKeyWord("LotNo", LotNo, strCSV);
                 funCheckKeyWord("EquipmentNo", EquipmentNo, strCSV);
                 DataTable dtAttachInfo = funCreateDtAttachInfo(strCSV);
+                foreach (DataRow drRow in dtAttachInfo.Rows) drRow["DieAttachMode"] = DieAttachMode;
                 // The summary is checked against the parsed raw rows, so parsing must come before
                 // this step.
                 funCheckSummaryData(strCSV, dtAttachInfo);
@@ -1598,8 +1599,8 @@ namespace iMESStripMapHandler
                         }
                     }
                 }
-                // DieAttachMode defaults to 1 for every raw row. The four added columns start
-                // empty and are filled in later by funAddInformation.
+                // DieAttachMode defaults to 1 for every raw row; a verify sets it to its own mode.
+                // The four added columns start empty and are filled in later by funAddInformation.
                 DataColumn colDieAttachMode = new DataColumn("DieAttachMode") { DefaultValue = 1 };
                 dtAttachInfo.Columns.Add(colDieAttachMode);
                 dtAttachInfo.Columns.Add("SubstrateResult");
