@@ -30,11 +30,11 @@ Public Module iMESComXML
     End Function
 
     Public Function GetExceptionSysMsg(ByVal Xmldoc As XmlDocument) As String
-        Return CInput(Xmldoc.DocumentElement.GetElementsByTagName("sysmsg").Item(0).InnerXml)
+        Return CUnInput(Xmldoc.DocumentElement.GetElementsByTagName("sysmsg").Item(0).InnerXml)
     End Function
 
     Public Function GetExceptionMesMsg(ByVal Xmldoc As XmlDocument) As String
-        Return CInput(Xmldoc.DocumentElement.GetElementsByTagName("mesmsg").Item(0).InnerXml)
+        Return CUnInput(Xmldoc.DocumentElement.GetElementsByTagName("mesmsg").Item(0).InnerXml)
     End Function
 
     ''' <summary>
