@@ -60,3 +60,49 @@ CREATE TABLE tbl_BSubStrateMAPState (MaterialLotNo varchar(50), ComponentNo varc
   AttachUserNo varchar(50), AttachEventTime timestamp, Reviser varchar(50), ReviseDate timestamp);
 CREATE TABLE tblWIPEQPMTLState_Comp (MaterialLotNo varchar(50), ComponentNo varchar(50));
 -- == end 012/013/030 server logic ==
+
+-- == 001/029 data objects ==
+-- 029 PGSQL: system settings (DBConfig: PageDisplaySize, SYS_GridBackColor; rows of project COMMON or appSetting ModelName)
+CREATE TABLE tb_system_config (sid serial, project_name varchar(50), config_name varchar(100), config_desc varchar(200),
+  config_value money, config_string varchar(200), unit varchar(20), version integer, insert_datetime timestamp DEFAULT now(),
+  insert_man varchar(50), update_datetime timestamp, update_man varchar(50));
+-- 029 EventLogUtility.SaveEventLog
+CREATE TABLE tb_system_event_log (sid serial PRIMARY KEY, form_name varchar(100), form_text varchar(200), log_desc text,
+  log_level integer, insert_datetime timestamp DEFAULT now(), insert_man varchar(50));
+-- 029 DBBase.OnTransacted (SAVE_MAINTAIN_LOG=true) and DAOtb_system_maintain_log
+CREATE TABLE tb_system_maintain_log (sid serial PRIMARY KEY, project_name varchar(50), maintain_mode varchar(10),
+  maintain_table varchar(100), maintain_context text, insert_datetime timestamp DEFAULT now(), insert_man varchar(50),
+  ip varchar(50), work_process varchar(400));
+-- 029 PGSQL ExceptionHandler (SAVE_EXCEPTION_LOG=Y)
+CREATE TABLE tb_system_exception (sid serial PRIMARY KEY, occur_datetime timestamp, function_name varchar(200),
+  error_message text, error_exception text, ip varchar(50));
+-- 029 MenuUtility and ErrorCodeUtility (their SQL names TbSystemMenu / TbSystemErrorCode, unquoted)
+CREATE TABLE tbsystemmenu (title varchar(100), description varchar(200), url varchar(200), functionid varchar(50));
+CREATE TABLE tbsystemerrorcode (errorcode varchar(50), errormessage varchar(400), errortype varchar(20));
+
+-- == 017 data layer (Oracle dialect, tblSYSDMLMonitor, tblSYSTrans*) ==
+-- Oracle dialect of the given SQL, for connections of the Oracle.ManagedDataAccess stand-in (search_path
+-- public,oracle,pg_catalog): TO_DATE keeps the time as Oracle's does (pg_catalog.to_date drops it), NVL, DUAL,
+-- USER_OBJECTS (InitBRBatchSerial looks for its sequence), SYS_CONTEXT('USERENV','CURRENT_USER').
+CREATE SCHEMA oracle;
+CREATE FUNCTION oracle.to_date(text, text) RETURNS timestamp LANGUAGE sql STABLE
+  AS $$ SELECT pg_catalog.to_timestamp($1, $2)::timestamp $$;
+CREATE FUNCTION oracle.nvl(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE
+  AS $$ SELECT coalesce($1, $2) $$;
+CREATE VIEW oracle.dual AS SELECT 'X'::varchar(1) AS dummy;
+CREATE VIEW oracle.user_objects AS SELECT upper(c.relname)::varchar(128) AS object_name,
+  (CASE c.relkind WHEN 'r' THEN 'TABLE' WHEN 'v' THEN 'VIEW' WHEN 'S' THEN 'SEQUENCE' WHEN 'i' THEN 'INDEX' END)::varchar(23)
+  AS object_type FROM pg_class c JOIN pg_namespace n ON n.oid = c.relnamespace WHERE n.nspname = current_schema();
+CREATE FUNCTION oracle.sys_context(text, text) RETURNS varchar LANGUAGE sql STABLE
+  AS $$ SELECT CASE WHEN upper($1) = 'USERENV' AND upper($2) = 'CURRENT_USER' THEN upper(current_user::text) END $$;
+-- InitBRBatchSerial's sequence, made here without Oracle's server-wide CACHE 20 (PostgreSQL caches per session,
+-- which would skip numbers between connections); the code finds it in USER_OBJECTS and does not create it.
+CREATE SEQUENCE brbatchserial INCREMENT BY 1 START WITH 1 MAXVALUE 99999999 MINVALUE 0 CYCLE;
+-- row limits of the DML guards (funDataProtect_Hanlder): LimitRows per TableName (upper case, as the guard reads it)
+CREATE TABLE tblSYSDMLMonitor (TableName varchar(50), LimitRows integer);
+-- transaction log (appSetting TransactionLog=true)
+CREATE TABLE tblSYSTrans (TransID varchar(50), SQLID integer, SQLText text, SQLType integer, MethodInfo varchar(200));
+CREATE TABLE tblSYSTrans_Error (TransID varchar(50), SQLID integer, SQLText text, MethodInfo varchar(200));
+CREATE TABLE tblSYSTrans_CLOB (TransID varchar(50), SQLID integer, PName varchar(50), PVarchar text);
+CREATE TABLE tblSYSTrans_AttachFile (TransID varchar(50), SQLID integer, PName varchar(50), PBinary bytea);
+-- == end 017 data layer ==
