@@ -313,8 +313,7 @@ Public Class clsSFTPHandler
             If String.IsNullOrEmpty(pSearchPattern) = False Then
 
                 ' Turn the wildcard pattern into a regular expression.
-                pSearchPattern = pSearchPattern.Replace(".", "\.").Replace("+", "\+").Replace("^", "\^").Replace("$", "\$").Replace("[", "\[").Replace("]", "\]")
-                pSearchPattern = pSearchPattern.Replace("(", "\(").Replace(")", "\)").Replace("{", "\{").Replace("}", "\}").Replace("?", "[a-z]").Replace("*", "[a-z]*")
+                pSearchPattern = funWildcardToRegex(pSearchPattern)
 
                 ' The pattern is tested against the file name only, never the folder path.
                 tmp = tmp.FindAll(Function(x) Regex.IsMatch(x.Name, pSearchPattern, RegexOptions.IgnoreCase)).ToList

@@ -13,6 +13,16 @@ Module modDecode
 
     End Function
 
+    ''' <summary>
+    ''' A wildcard pattern as a regular expression for a whole file name: "?" is any one character,
+    ''' "*" any run of characters.
+    ''' </summary>
+    Public Function funWildcardToRegex(ByVal pSearchPattern As String) As String
+        pSearchPattern = pSearchPattern.Replace(".", "\.").Replace("+", "\+").Replace("^", "\^").Replace("$", "\$").Replace("[", "\[").Replace("]", "\]")
+        pSearchPattern = pSearchPattern.Replace("(", "\(").Replace(")", "\)").Replace("{", "\{").Replace("}", "\}").Replace("?", ".").Replace("*", ".*")
+        Return "^" & pSearchPattern & "$"
+    End Function
+
 End Module
 
 Public Enum FileHandlerType
