@@ -279,7 +279,7 @@ namespace velvaNex.DataBase
                 }
                 var ULocalDate = DateTime.Now;
                 InitBRBatchSerial = "B" + Strings.Mid(ULocalDate.Year.ToString(), 3, 2)
-                              + Strings.Format(ULocalDate.Month, "00") + Strings.Format(intNewBatNo.ToString(), "00000000");
+                              + Strings.Format(ULocalDate.Month, "00") + Strings.Format(intNewBatNo, "00000000");
             }
             catch (Exception ex)
             {
@@ -3186,15 +3186,15 @@ WHERE 1=1 ";
                                 parameters.Add(new OracleParameter(":LotNo", OracleDbType.Char));
                                 ((IDataParameter)parameters[":LotNo"]).Value = dtBatchLot.Rows[intRow]["LotNo"];
                                 lngSpecifyRows = Convert.ToInt64(CollectionSQL_Rows[LoopCounter]);
-                                cmmKernal.CommandText = strSQL;
+                                cmmKernal.CommandText = Strings.Replace(strSQL, "?", ":LotNo", 1, -1, CompareMethod.Binary);
                                 lngAffectRows = cmmKernal.ExecuteNonQuery();
                                 if (lngSpecifyRows != -1 && lngSpecifyRows != lngAffectRows)
                                     throw new iMESException.MESException("0000-200032", "The number of affected rows is not expected. Data Not Coincidence!\r\n, Affect rows:" + lngSpecifyRows.ToString() + ", In fact rows:" + lngAffectRows.ToString() + ",\r\n" + strSQL);
                                 if (blnTransactionLog)
                                 {
                                     intSQLID += 1;
-                                    strSQL = strSQL.Replace("?", "'" + dtBatchLot.Rows[LoopCounter]["LotNo"]?.ToString() + "'");
-                                    cmmKernal.CommandText = "Insert Into tblSYSTrans(TransID, SQLID, SQLText) Values('" + strTranID + "'," + intSQLID.ToString() + ",'" + ChkSingleQuation(strSQL) + "')";
+                                    string strLogSQL = strSQL.Replace("?", "'" + dtBatchLot.Rows[intRow]["LotNo"]?.ToString() + "'");
+                                    cmmKernal.CommandText = "Insert Into tblSYSTrans(TransID, SQLID, SQLText) Values('" + strTranID + "'," + intSQLID.ToString() + ",'" + ChkSingleQuation(strLogSQL) + "')";
                                     cmmKernal.ExecuteNonQuery();
                                 }
                             }
@@ -3230,15 +3230,15 @@ WHERE 1=1 ";
                                 ((IDataParameter)parameters["@LotNo"]).Value = dtBatchLot.Rows[intRow]["LotNo"];
                                 strSQL = SQLCommandTuning(strDatabaseType, ref strSQL);
                                 lngSpecifyRows = Convert.ToInt64(CollectionSQL_Rows[LoopCounter]);
-                                cmmKernal.CommandText = strSQL;
+                                cmmKernal.CommandText = Strings.Replace(strSQL, "?", "@LotNo", 1, -1, CompareMethod.Binary);
                                 lngAffectRows = cmmKernal.ExecuteNonQuery();
                                 if (lngSpecifyRows != -1 && lngSpecifyRows != lngAffectRows)
                                     throw new iMESException.MESException("0000-200032", "The number of affected rows is not expected. Data Not Coincidence!\r\n, Affect rows:" + lngSpecifyRows.ToString() + ", In fact rows:" + lngAffectRows.ToString() + ",\r\n" + strSQL);
                                 if (blnTransactionLog)
                                 {
                                     intSQLID += 1;
-                                    strSQL = strSQL.Replace("?", "'" + dtBatchLot.Rows[LoopCounter]["LotNo"]?.ToString() + "'");
-                                    cmmKernal.CommandText = "Insert Into tblSYSTrans(TransID, SQLID, SQLText) Values('" + strTranID + "'," + intSQLID.ToString() + ",'" + ChkSingleQuation(strSQL) + "')";
+                                    string strLogSQL = strSQL.Replace("?", "'" + dtBatchLot.Rows[intRow]["LotNo"]?.ToString() + "'");
+                                    cmmKernal.CommandText = "Insert Into tblSYSTrans(TransID, SQLID, SQLText) Values('" + strTranID + "'," + intSQLID.ToString() + ",'" + ChkSingleQuation(strLogSQL) + "')";
                                     cmmKernal.ExecuteNonQuery();
                                 }
                             }
@@ -3282,7 +3282,7 @@ WHERE 1=1 ";
                         if (Strings.InStr(ex.Message, "已經被另一個處理序鎖死並造成死結", CompareMethod.Binary) > 0)
                             csnTransaction.Rollback();
                         else
-                            break;
+                            throw;
                     }
                 }
             }
@@ -4299,7 +4299,7 @@ WHERE 1=1 ";
 
             //limit length
             if (strMethodName.Length > 100)
-                strMethodName.Substring(strMethodName.Length - 100);
+                strMethodName = strMethodName.Substring(strMethodName.Length - 100);
 
             methodName = strMethodName;
             m_namespace = method.DeclaringType.Namespace;

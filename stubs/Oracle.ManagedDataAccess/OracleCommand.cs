@@ -37,7 +37,7 @@ namespace Oracle.ManagedDataAccess.Client
         /// <summary>PostgreSQL returns LONG and LOB values whole; kept for the callers that set them.</summary>
         public int InitialLONGFetchSize { get; set; }
         public int InitialLOBFetchSize { get; set; }
-        /// <summary>Number of elements each array-bound parameter holds; 0 runs the statement once.</summary>
+        /// <summary>Number of elements each array-bound parameter holds; 0, or no parameter holding an array, runs the statement once.</summary>
         public int ArrayBindCount { get; set; }
         /// <summary>Parameters are matched to :name markers by name.</summary>
         public bool BindByName { get; set; }
@@ -105,7 +105,7 @@ namespace Oracle.ManagedDataAccess.Client
         {
             return Statement(() =>
             {
-                if (ArrayBindCount <= 0)
+                if (ArrayBindCount <= 0 || !_parameters.HasArrayValue)
                     using (NpgsqlCommand command = Build(-1)) return command.ExecuteNonQuery();
                 int rows = 0;
                 for (int element = 0; element < ArrayBindCount; element++)

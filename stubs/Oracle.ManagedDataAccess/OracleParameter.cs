@@ -112,6 +112,7 @@ namespace Oracle.ManagedDataAccess.Client
         public override bool Contains(string value) => IndexOf(value) >= 0;
         public override void CopyTo(Array array, int index) => ((ICollection)_items).CopyTo(array, index);
         public override int Count => _items.Count;
+        internal bool HasArrayValue => _items.Exists(p => p.Value is Array && !(p.Value is byte[]));
         public override IEnumerator GetEnumerator() => _items.GetEnumerator();
         public override int IndexOf(object value) => _items.IndexOf(value as OracleParameter);
 
