@@ -79,6 +79,7 @@ CREATE TABLE tb_system_exception (sid serial PRIMARY KEY, occur_datetime timesta
 -- 029 MenuUtility and ErrorCodeUtility (their SQL names TbSystemMenu / TbSystemErrorCode, unquoted)
 CREATE TABLE tbsystemmenu (title varchar(100), description varchar(200), url varchar(200), functionid varchar(50));
 CREATE TABLE tbsystemerrorcode (errorcode varchar(50), errormessage varchar(400), errortype varchar(20));
+-- == end 001/029 data objects ==
 
 -- == 017 data layer (Oracle dialect, tblSYSDMLMonitor, tblSYSTrans*) ==
 -- Oracle dialect of the given SQL, for connections of the Oracle.ManagedDataAccess stand-in (search_path
@@ -106,3 +107,21 @@ CREATE TABLE tblSYSTrans_Error (TransID varchar(50), SQLID integer, SQLText text
 CREATE TABLE tblSYSTrans_CLOB (TransID varchar(50), SQLID integer, PName varchar(50), PVarchar text);
 CREATE TABLE tblSYSTrans_AttachFile (TransID varchar(50), SQLID integer, PName varchar(50), PBinary bytea);
 -- == end 017 data layer ==
+
+-- == MESws: SPC and system tables ==
+-- 005 online control chart (wsSPC): a QC item's chart, its factor values, limit periods, subgroups and readings
+CREATE TABLE QCChartBasis (QCItemNo varchar(50), FactorSerial varchar(50), SampleSize integer);
+CREATE TABLE QCChartFactor (FactorSerial varchar(50), FactorNo varchar(50), FactorValue varchar(100));
+CREATE TABLE QCChartDetailLog (FactorSerial varchar(50), StartTime timestamp, SPCID integer, US numeric, LS numeric,
+  UCL numeric, CL numeric, LCL numeric);
+CREATE TABLE SPCVarFactorOnLine (FactorSerial varchar(50), SPCSerial varchar(50), QCItemNo varchar(50), Creator varchar(50),
+  CreateDate timestamp, LotNo varchar(50), ERFNo varchar(50), GSPCSerial varchar(50));
+CREATE TABLE SPCVarDetailOnLine (FactorSerial varchar(50), SPCSerial varchar(50), QCItemNo varchar(50), SerialNo integer,
+  TestValue numeric, CreateDate timestamp, ComponentNo varchar(50));
+CREATE TABLE SPCChartImage (FileName varchar(200), ImageData bytea, CreateDate timestamp);
+-- 010 AddEventLog (wsSYS); UserId, ServiceName, RecordDate, KeyField, KeyValue are also what 017's batch log writes
+CREATE TABLE tblSYSEventLog (UserId varchar(50), ServiceName varchar(100), ComputerName varchar(100), RecordDate timestamp,
+  KeyField varchar(1000), KeyValue varchar(1000), Description varchar(1000));
+-- 015 IssueState change (wsSYS): the table behind a form's grid
+CREATE TABLE tblSYSIssueStateForm (FormName varchar(100), TableName varchar(100));
+-- == end MESws ==

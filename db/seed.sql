@@ -1,0 +1,17 @@
+-- A QC item with some history, so a fresh database serves a chart (wsSPC.LoadVarQCItemChartData):
+-- QC item QC-DEMO, chart F00000001 (Xbar-R, sample size 5, factor MachineNo = M01), one limit period from
+-- 2026-01-01 (trend, X-bar, R), and 10 subgroups of 5 readings taken hourly from 2026-01-01 08:00.
+INSERT INTO QCChartBasis (QCItemNo, FactorSerial, SampleSize) VALUES ('QC-DEMO', 'F00000001', 5);
+INSERT INTO QCChartFactor (FactorSerial, FactorNo, FactorValue) VALUES ('F00000001', 'MachineNo', 'M01');
+INSERT INTO QCChartDetailLog (FactorSerial, StartTime, SPCID, US, LS, UCL, CL, LCL) VALUES
+  ('F00000001', '2026-01-01 00:00:00', 0, 10.5, 9.5, 10.3, 10.0, 9.7),
+  ('F00000001', '2026-01-01 00:00:00', 1, 10.5, 9.5, 10.14, 10.0, 9.86),
+  ('F00000001', '2026-01-01 00:00:00', 2, NULL, NULL, 0.5, 0.24, 0);
+INSERT INTO SPCVarFactorOnLine (FactorSerial, SPCSerial, QCItemNo, Creator, CreateDate, LotNo, ERFNo, GSPCSerial)
+  SELECT 'F00000001', 'S' || lpad(s::text, 8, '0'), 'QC-DEMO', 'IMES',
+         timestamp '2026-01-01 08:00:00' + s * interval '1 hour', 'LOT' || lpad(s::text, 4, '0'), NULL, NULL
+  FROM generate_series(1, 10) s;
+INSERT INTO SPCVarDetailOnLine (FactorSerial, SPCSerial, QCItemNo, SerialNo, TestValue, CreateDate, ComponentNo)
+  SELECT 'F00000001', 'S' || lpad(s::text, 8, '0'), 'QC-DEMO', n, 10 + ((s * 7 + n * 3) % 9 - 4) * 0.04,
+         timestamp '2026-01-01 08:00:00' + s * interval '1 hour', NULL
+  FROM generate_series(1, 10) s, generate_series(1, 5) n;
