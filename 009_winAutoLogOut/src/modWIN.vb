@@ -7,7 +7,7 @@ Imports System.Web.Services
 Imports System.Windows.Forms
 
 
-Module modWIN
+Public Module modWIN
 
     ' Declare public variable
    
@@ -65,7 +65,7 @@ Module modWIN
         Return "<" + "computername" + ">" + ComputerName + "</" + "computername" + ">" + "<" + "curuserno" + ">" + CurUserNo + "</" + "curuserno" + ">" + "<" + "sendtime" + ">" + SendTime + "</" + "sendtime" + ">"
     End Function
 
-    Public Function CombineXMLParameter(ByRef value_name As String, ByRef name As String, ByRef type As String, ByRef value As String, ByRef desc As String) As String
+    Public Function CombineXMLParameter(ByRef value_name As String, ByRef name As String, ByRef type As String, ByRef value As String, Optional ByRef desc As String = "") As String
         Return "<" + value_name.ToLower + ">" + "<" + "name" + ">" + name + "</" + "name" + ">" + "<" + "type" + ">" + type + "</" + "type" + ">" + "<" + "value" + ">" + value + "</" + "value" + ">" + "<" + "desc" + ">" + desc + "</" + "desc" + ">" + "</" + value_name.ToLower + ">"
     End Function
 
@@ -277,6 +277,13 @@ Module modWIN
         Return "<condition>" + Replace(condition, "''", "'") + "</condition>"
     End Function
 
+
+    ''' <summary>The URL of a web service on the given host (https when EnableSSL), as 010 asks for it.</summary>
+    Public Function LocalizeWebService(ByVal wsUrl As String, ByVal WebServiceHost As String, ByVal EnableSSL As Boolean) As String
+        gMESWebServiceHost = WebServiceHost
+        gEnableSSL = EnableSSL
+        Return LocalizeWebService(wsUrl)
+    End Function
 
     Public Function LocalizeWebService(ByVal wsUrl As String) As String
         Dim currentPath = AppDomain.CurrentDomain.BaseDirectory
