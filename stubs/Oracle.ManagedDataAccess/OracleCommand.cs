@@ -17,7 +17,7 @@ namespace Oracle.ManagedDataAccess.Client
     public sealed class OracleCommand : DbCommand
     {
         private static readonly Regex NextVal = new Regex(@"\b([A-Za-z_][\w$#]*)\.NEXTVAL\b", RegexOptions.IgnoreCase);
-        private static readonly Regex DeleteWithoutFrom = new Regex(@"^(\s*DELETE)\s+(?!FROM\b)", RegexOptions.IgnoreCase);
+        private static readonly Regex DeleteWithoutFrom = new Regex(@"^(\s*DELETE)(?>\s+)(?!FROM\b)", RegexOptions.IgnoreCase);
         private static readonly Regex OuterJoin = new Regex(
             @"\bFROM\s+(\w+)\s+(\w+)\s*,\s*(\w+)\s+(\w+)\s+WHERE\s+(\w+\.\w+)\s*=\s*(\w+\.\w+)\s*\(\+\)", RegexOptions.IgnoreCase);
 
