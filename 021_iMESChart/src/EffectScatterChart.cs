@@ -112,7 +112,7 @@ namespace iMESChart
             /// </summary>
             [Description("系列中的数据内容数组。数组项通常为具体的数据项")]
             [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-            [Editor(typeof(EffectScatterDataCollectionEditor), typeof(System.ComponentModel.Design.CollectionEditor))]
+            [Editor(typeof(EffectScatterDataCollectionEditor), typeof(UITypeEditor))]
 
             public EffectScatterDataCollection Data { get; private set; } = new EffectScatterDataCollection();
 

@@ -146,7 +146,7 @@ namespace iMESChart
             /// </summary>
             [Description("系列中的数据内容数组。数组项通常为具体的数据项")]
             [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-            [Editor(typeof(LineDataCollectionEditor), typeof(System.ComponentModel.Design.CollectionEditor))]
+            [Editor(typeof(LineDataCollectionEditor), typeof(UITypeEditor))]
             [Serialization(true, SerializationType.isList_Serialization, "data")]
             public LineDataCollection Data { get; private set; } = new LineDataCollection();
 

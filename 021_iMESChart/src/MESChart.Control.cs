@@ -46,7 +46,8 @@ namespace iMESChart
             if (!File.Exists(library))
             {
                 Directory.CreateDirectory(folder);
-                File.Copy(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), ChartLibrary), library, true);
+                // CodeBase: the DLL's own folder, also when the runtime runs a shadow copy of it.
+                File.Copy(Path.Combine(Path.GetDirectoryName(new Uri(Assembly.GetExecutingAssembly().CodeBase).LocalPath), ChartLibrary), library, true);
             }
 
             string html;

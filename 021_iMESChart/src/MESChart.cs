@@ -60,19 +60,19 @@ namespace iMESChart
 
         [Category("iMESChart")]
         [Description("直角坐标系内绘图网格，单个 grid 内最多可以放置上下两个 X 轴，左右两个 Y 轴。可以在网格上绘制折线图，柱状图，散点图")]
-        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(GridCollectionEditor), typeof(CollectionEditor))]
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(GridCollectionEditor), typeof(UITypeEditor))]
         [Serialization(true, SerializationType.isList, "grid")]
         public GridCollection Grids { get; private set; } = new GridCollection();
 
         [Category("iMESChart")]
         [Description("直角坐标系 grid 中的 x 轴，一般情况下单个 grid 组件最多只能放上下两个 x 轴")]
-        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(AxisCollectionEditor), typeof(CollectionEditor))]
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(AxisCollectionEditor), typeof(UITypeEditor))]
         [Serialization(true, SerializationType.isList, "xAxis")]
         public AxisCollection Axis_X { get; private set; } = new AxisCollection();
 
         [Category("iMESChart")]
         [Description("直角坐标系 grid 中的 y 轴，一般情况下单个 grid 组件最多只能放左右两个 y 轴")]
-        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(AxisCollectionEditor), typeof(CollectionEditor))]
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(AxisCollectionEditor), typeof(UITypeEditor))]
         [Serialization(true, SerializationType.isList, "yAxis")]
         public AxisCollection Axis_Y { get; private set; } = new AxisCollection();
 
@@ -84,7 +84,7 @@ namespace iMESChart
 
         [Category("iMESChart")]
         [Description("dataZoom 组件 用于区域缩放，从而能自由关注细节的数据信息，或者概览数据整体，或者去除离群点的影响。现在支持这几种类型的 dataZoom 组件：内置型数据区域缩放组件（dataZoomInside）：内置于坐标系中，使用户可以在坐标系上通过鼠标拖拽、鼠标滚轮、手指滑动（触屏上）来缩放或漫游坐标系。滑动条型数据区域缩放组件（dataZoomSlider）：有单独的滑动条，用户在滑动条上进行缩放或漫游。框选型数据区域缩放组件（dataZoomSelect）：提供一个选框进行数据区域缩放。即 toolbox.feature.dataZoom，配置项在 toolbox 中。")]
-        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(DataZoomCollectionEditor), typeof(CollectionEditor))]
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Editor(typeof(DataZoomCollectionEditor), typeof(UITypeEditor))]
         [Serialization(true, SerializationType.isList, "dataZoom")]
         public DataZoomCollection DataZoom { get; private set; } = new DataZoomCollection();
 

@@ -284,7 +284,7 @@ namespace iMESChart.Option
         /// only from the series data.
         /// </summary>
         [Description("类目数据，在类目轴（type: 'category'）中有效。如果没有设置 type，但是设置了 axis.data，则认为 type 是 'category'。如果设置了 type 是 'category'，但没有设置 axis.data，则 axis.data 的内容会自动从 series.data 中获取，这会比较方便。不过注意，axis.data 指明的是 'category' 轴的取值范围。如果不指定而是从 series.data 中获取，那么只能获取到 series.data 中出现的值。比如说，假如 series.data 为空时，就什么也获取不到")]
-        [Editor(typeof(iMESChart.Design.AxisDataCollectionEditor), typeof(System.ComponentModel.Design.CollectionEditor))]
+        [Editor(typeof(iMESChart.Design.AxisDataCollectionEditor), typeof(UITypeEditor))]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         [Serialization(true, SerializationType.isList, "data")]
         public AxisDataCollection Data

@@ -162,7 +162,7 @@ namespace iMESChart.Option
         /// </summary>
         [Description("系列中的数据内容数组。数组项通常为具体的数据项")]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        [Editor(typeof(BarDataCollectionEditor), typeof(CollectionEditor))]
+        [Editor(typeof(BarDataCollectionEditor), typeof(UITypeEditor))]
         [Serialization(true, SerializationType.isList, "data")]
         public BarDataCollection Data { get; private set; } = new BarDataCollection();
 

@@ -137,7 +137,7 @@ namespace iMESChart.Option
         /// </summary>
         [Description("系列中的数据内容数组。数组项通常为具体的数据项")]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        [Editor(typeof(BoxplotDataCollectionEditor), typeof(CollectionEditor))]
+        [Editor(typeof(BoxplotDataCollectionEditor), typeof(UITypeEditor))]
         [Serialization(true, SerializationType.isList, "data")]
         public BoxplotDataCollection Data { get; private set; } = new BoxplotDataCollection();
 

@@ -42,7 +42,7 @@ namespace iMESChart.Option
         public LineStyle LineStyle { get; set; } = new LineStyle();
         [Description("标线的数据数组。每个数组项可以是一个两个值的数组，分别表示线的起点和终点，每一项是一个对象，有下面几种方式指定起点或终点的位置。通过 x, y 属性指定相对容器的屏幕坐标，单位像素，支持百分比。当多个属性同时存在时，优先级按上述的顺序。")]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        [Editor(typeof(MarkLineDataCollectionEditor), typeof(CollectionEditor))]
+        [Editor(typeof(MarkLineDataCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
         [Serialization(true, SerializationType.isList_Serialization, "data")]
         public MarkLineDataCollection Data { get; private set; } = new MarkLineDataCollection();
     }

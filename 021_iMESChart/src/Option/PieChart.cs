@@ -257,7 +257,7 @@ namespace iMESChart.Option
         /// </summary>
         [Description("系列中的数据内容数组。数组项可以为单个数值")]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        [Editor(typeof(PieDataCollectionEditor), typeof(CollectionEditor))]
+        [Editor(typeof(PieDataCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
         [Serialization(true, SerializationType.isList, "data")]
         public PieDataCollection Data { get; private set; } = new PieDataCollection();
         /// <summary>

@@ -160,7 +160,7 @@ namespace iMESChart.Option
         /// </summary>
         [Description("系列中的数据内容数组。数组项通常为具体的数据项")]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        [Editor(typeof(ScatterDataCollectionEditor), typeof(CollectionEditor))]
+        [Editor(typeof(ScatterDataCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
         public ScatterDataCollection Data { get; private set; } = new ScatterDataCollection();
 
         /// <summary>

@@ -312,7 +312,7 @@ namespace iMESChart.Option
         /// </summary>
         [Description("多標題")]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-        [Editor(typeof(TitleCollectionEditor), typeof(CollectionEditor))]
+        [Editor(typeof(TitleCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
         public TitleCollection MultiTitle { get; private set; }=new TitleCollection();
 
         /// <summary>
