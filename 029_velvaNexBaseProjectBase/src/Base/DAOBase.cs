@@ -145,9 +145,8 @@ namespace velvaNex.Base.ProjectBase.Base
             strCMD.AppendLine("WHERE 1 = 1 ");
             lstDbCommand = this.SetWhereCondition<T>(paramCDO, ref strCMD);
 
-            // When paramInfo is null this line throws, so callers must pass one even though the
-            // parameter is optional.
-            if (paramInfo == null || paramInfo.OrderBy == null || paramInfo.OrderBy.Trim() == "")
+            if (paramInfo == null) paramInfo = new QueryRelatedInfo();
+            if (paramInfo.OrderBy == null || paramInfo.OrderBy.Trim() == "")
                 paramInfo.OrderBy = this.DefaultOrder;
 
             return Base_GetMultiTypeData<T>(strCMD, lstDbCommand, paramInfo);

@@ -38,7 +38,8 @@ namespace velvaNex.Base.ProjectBase.Base
         /// <summary>
         /// 加密鑰匙資訊
         /// </summary>
-        protected EncryptorKey EKInfo = new EncryptorKey(CPK.RPK(), CPK.RIV());
+        protected EncryptorKey EKInfo { get { return ekInfo ?? (ekInfo = new EncryptorKey(CPK.RPK(), CPK.RIV())); } }
+        private EncryptorKey ekInfo; // built at first use: only encrypted columns need the CPK keys
 
         /// <summary>
         /// 建構式
@@ -262,7 +263,7 @@ AND {2} * {3}";
 
             __ParamList.Add(Base_GetDbParamInstance(":insert_man", PublicUtility.LoginUser ?? ""));
             __ParamList.Add(Base_GetDbParamInstance(":ip", PublicUtility.GetInstance().GetLocalHostIP()));
-            __ParamList.Add(Base_GetDbParamInstance(":work_process", _path.Substring(0, _path.LastIndexOf('\\'))));
+            __ParamList.Add(Base_GetDbParamInstance(":work_process", System.IO.Path.GetDirectoryName(_path)));
 
             ExecuteNonQuery(__CommandText.ToString(),__ParamList,false,false);
         }

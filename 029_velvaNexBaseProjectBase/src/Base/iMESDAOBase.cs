@@ -133,7 +133,8 @@ namespace velvaNex.Base.ProjectBase.Base
             sbCommand.AppendLine("WHERE 1 = 1 ");
             paramList = SetWhereCondition(paramCDO, ref sbCommand);
 
-            if (paramInfo == null || paramInfo.OrderBy == null || paramInfo.OrderBy.Trim() == "")
+            if (paramInfo == null) paramInfo = new QueryRelatedInfo();
+            if (paramInfo.OrderBy == null || paramInfo.OrderBy.Trim() == "")
                 paramInfo.OrderBy = DefaultOrder;
 
             return Base_GetMultiTypeData<T>(sbCommand, paramList, paramInfo);

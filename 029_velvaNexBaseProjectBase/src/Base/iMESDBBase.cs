@@ -194,7 +194,7 @@ AND {2} * {3}";
             pList.Add(Base_GetDbParamInstance(":insert_man", "" + velvaNex.Base.ProjectBase.Utility.PublicUtility.LoginUser));
 
             pList.Add(Base_GetDbParamInstance(":ip", PublicUtility.GetInstance().GetLocalHostIP()));
-            pList.Add(Base_GetDbParamInstance(":work_process", asmPath.Substring(0, asmPath.LastIndexOf('\\'))));
+            pList.Add(Base_GetDbParamInstance(":work_process", System.IO.Path.GetDirectoryName(asmPath)));
 
             base.ExecuteNonQuery(maintainCommand.ToString(), pList, false, false);
         }

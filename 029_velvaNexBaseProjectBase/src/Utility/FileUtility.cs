@@ -162,16 +162,16 @@ namespace velvaNex.Base.ProjectBase.Utility
             bool Result = false;
 
             StringBuilder tempPath = new StringBuilder();
-            // Only backslashes separate folders. The last segment is treated as a file name and is
-            // not created: "C:\a\b\f.txt" creates "C:\", "C:\a\" and "C:\a\b\".
-            string[] PathString = paramFolderPath.Split('\\');
+            // Backslashes and slashes separate folders. The last segment is treated as a file name
+            // and is not created: "C:\a\b\f.txt" creates "C:\", "C:\a\" and "C:\a\b\".
+            string[] PathString = paramFolderPath.Split('\\', '/');
 
             try
             {
                 //倒數第二起開始取得路徑
                 for (int Index = 0; Index < PathString.Length - 1; Index++)
                 {
-                    tempPath.Append(PathString[Index] + "\\");
+                    tempPath.Append(PathString[Index] + Path.DirectorySeparatorChar);
                     if (!Directory.Exists(tempPath.ToString()))
                         Directory.CreateDirectory(tempPath.ToString());
 
