@@ -33,8 +33,9 @@ public class LangIntTests : IDisposable
         Assert.Equal(reply.Length, Gpib.ibcnt);
 
         Gpib.ibwrt(ud, "VOLT 1.5");
-        Gpib.ibrd(ud, out reply, 4);
-        Assert.Equal("VOLT", reply);
+        var part = new byte[4];
+        Gpib.ibrd(ud, part);
+        Assert.Equal("VOLT", System.Text.Encoding.ASCII.GetString(part));
         Assert.Equal(0, Gpib.ibsta & C.END);
         Gpib.ibrd(ud, out reply, 100);
         Assert.Equal(" 1.5", reply);

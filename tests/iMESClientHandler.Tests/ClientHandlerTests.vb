@@ -1,0 +1,184 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Threading
+Imports Npgsql
+Imports Xunit
+
+''' <summary>The web service started as README says, on a free 127.0.0.1 port, for the tests of this assembly.</summary>
+Public NotInheritable Class Service
+    Implements IDisposable
+
+    Private ReadOnly Host As Process
+    Public ReadOnly HostName As String
+
+    Public Sub New()
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(dir, "MESws", "wsInvoke.asmx"))
+            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
+        Loop
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AspNetHost.exe") & """ MESws " & port) With {
+            .WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Host = Process.Start(psi)
+        Host.StandardOutput.ReadLine()
+        HostName = "127.0.0.1:" & port & "/MESws"
+        For i As Integer = 0 To 60
+            Try
+                Using wc As New WebClient()
+                    wc.DownloadString("http://" & HostName & "/wsInvoke.asmx?WSDL")
+                End Using
+                Exit For
+            Catch ex As WebException
+                Thread.Sleep(500)
+            End Try
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Host.HasExited Then Host.Kill()
+        Host.WaitForExit(10000)
+    End Sub
+
+    Public Shared Function Sql(ByVal text As String, ParamArray values() As Object) As Object
+        Using cn As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Database=mes;Username=mes;Password=mes")
+            cn.Open()
+            Using cmd As New NpgsqlCommand(text, cn)
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("p" & i, values(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+End Class
+
+<CollectionDefinition("MESws")>
+Public Class ServiceCollection
+    Implements ICollectionFixture(Of Service)
+End Class
+
+<Collection("MESws")>
+Public Class ClientHandlerTests
+    Implements IDisposable
+
+    Private ReadOnly Service As Service
+    Private ReadOnly Handler As iMESClientHandler.clsClientHnadler
+    Private ReadOnly Shown As New List(Of String)
+    Private WithEvents Watch As New System.Windows.Forms.Timer With {.Interval = 100}
+
+    Public Sub New(service As Service)
+        Me.Service = service
+        Dim session As String = Guid.NewGuid().ToString("N")
+        Handler = New iMESClientHandler.clsClientHnadler With {.UserNo = "U010", .ComputerName = "PC-" & session.Substring(0, 6),
+            .SessionID = session, .MESWebServiceHost = service.HostName}
+        ' The auto log-out's own settings: a second test host is no second instance, and a short check period.
+        File.WriteAllText(Path.Combine(System.Windows.Forms.Application.StartupPath, "winAutoLogOut.dll.config"),
+            "<configuration><appSettings><add key=""NoSID"" value=""true""/><add key=""TimeInterval"" value=""200""/></appSettings></configuration>")
+        Watch.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Watch.Dispose()
+        Handler.DeleteLoginXmlFile()
+    End Sub
+
+    ''' <summary>Notes the text of each message box and closes it, as a user would.</summary>
+    Private Sub Watch_Tick(sender As Object, e As EventArgs) Handles Watch.Tick
+        For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+            If f.Modal Then
+                Shown.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.DialogResult = System.Windows.Forms.DialogResult.OK
+            End If
+        Next
+    End Sub
+
+    Private Sub Pump(seconds As Double)
+        Dim until As Date = Date.Now.AddSeconds(seconds)
+        Do While Date.Now < until
+            System.Windows.Forms.Application.DoEvents()
+            Thread.Sleep(20)
+        Loop
+    End Sub
+
+    Private Sub AddSession(computerName As String)
+        Service.Sql("INSERT INTO tblLoginInfo (SessionID, UserNo, ComputerName, LoginTime, R_IdleTime) VALUES (@p0, @p1, @p2, now(), now() - interval '1 hour')",
+                    Handler.SessionID, Handler.UserNo, computerName)
+    End Sub
+
+    <Fact>
+    Public Sub The_login_file_is_written_updated_and_removed_and_the_login_logged()
+        Handler.WriteLoginInfo()
+        Dim file As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "logininfo." & Process.GetCurrentProcess().Id & ".xml")
+        Dim doc = XDocument.Load(file)
+        Assert.Equal(Handler.SessionID, doc.Root.Element("sessionid").Value)
+        Assert.Equal("U010", doc.Root.Element("userno").Value)
+        Assert.Equal("login", Service.Sql("SELECT Description FROM tblSYSEventLog WHERE KeyField = 'SessionID' AND KeyValue = @p0", Handler.SessionID))
+
+        Handler.UpdateLoginInfo()
+        Assert.Equal("true", XDocument.Load(file).Root.Element("logout").Value)
+        Handler.RemoveLoginInfo()
+        Assert.False(IO.File.Exists(file))
+    End Sub
+
+    <Fact>
+    Public Sub The_auto_log_out_stays_quiet_for_its_session_refreshes_the_idle_time_and_warns_when_it_is_lost()
+        AddSession(Handler.ComputerName)
+        Handler.WriteLoginInfo()
+        Handler.StartAutoLogout()
+        Dim form = System.Windows.Forms.Application.OpenForms.OfType(Of winAutoLogOut.AutoLogOut)().Single()
+        ' The idle-time refresh runs every five minutes; here sooner.
+        CType(form.GetType().GetProperty("Timer2", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), System.Windows.Forms.Timer).Interval = 300
+        Pump(2)
+        Assert.Empty(Shown)
+        Assert.True(CBool(Service.Sql("SELECT R_IdleTime > now() - interval '1 minute' FROM tblLoginInfo WHERE SessionID = @p0", Handler.SessionID)))
+
+        ' Another computer takes the session over.
+        Service.Sql("UPDATE tblLoginInfo SET UserNo = 'OTHER' WHERE SessionID = @p0", Handler.SessionID)
+        Pump(1.5)
+        Assert.Contains(Shown, Function(m) m.Contains("Error ComputerName, UserNo Or SessionID"))
+
+        ' The session is deleted on the server.
+        Service.Sql("DELETE FROM tblLoginInfo WHERE SessionID = @p0", Handler.SessionID)
+        Shown.Clear()
+        Pump(1.5)
+        Assert.NotEmpty(Shown)
+
+        Handler.KillAutologout()
+        Assert.Empty(System.Windows.Forms.Application.OpenForms.OfType(Of winAutoLogOut.AutoLogOut)())
+    End Sub
+
+    <Fact>
+    Public Sub A_module_starts_with_its_arguments_and_quitting_waits_for_it_then_clears_the_session()
+        ' A module program that records its arguments and runs for two seconds.
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "winTST.exe")
+        Dim args As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "winTST.args")
+        Dim result = New Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(
+            New CodeDom.Compiler.CompilerParameters With {.GenerateExecutable = True, .OutputAssembly = exe},
+            "class P { static void Main(string[] a) { System.IO.File.WriteAllText(@""" & args & """, string.Join(""|"", a)); System.Threading.Thread.Sleep(2000); } }")
+        Assert.Empty(result.Errors)
+        AddSession(Handler.ComputerName)
+        Handler.WriteLoginInfo()
+        Handler.StartAutoLogout()
+
+        Handler.ShellStart("winTST", "9", "pw", "Tester", "U010", "en", Service.HostName)
+        Pump(1)
+        Assert.False(Handler.SystemQuit())
+        Assert.Contains(Shown, Function(m) m.Contains("Other Module"))
+        Pump(2.5)
+        Assert.StartsWith("/LVL:9|/PWD:pw|/UNA:Tester|/UID:U010|/LAN:en|/TSM:", IO.File.ReadAllText(args))
+
+        Assert.True(Handler.SystemQuit())
+        Assert.Equal(0L, Service.Sql("SELECT count(*) FROM tblLoginInfo WHERE SessionID = @p0", Handler.SessionID))
+        Assert.Empty(System.Windows.Forms.Application.OpenForms.OfType(Of winAutoLogOut.AutoLogOut)())
+        Assert.Equal("exit", Service.Sql("SELECT Description FROM tblSYSEventLog WHERE KeyValue = @p0 AND Description = 'exit'", Handler.SessionID))
+        IO.File.Delete(exe)
+        IO.File.Delete(args)
+    End Sub
+
+End Class
