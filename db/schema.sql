@@ -79,6 +79,10 @@ CREATE TABLE tb_system_exception (sid serial PRIMARY KEY, occur_datetime timesta
 -- 029 MenuUtility and ErrorCodeUtility (their SQL names TbSystemMenu / TbSystemErrorCode, unquoted)
 CREATE TABLE tbsystemmenu (title varchar(100), description varchar(200), url varchar(200), functionid varchar(50));
 CREATE TABLE tbsystemerrorcode (errorcode varchar(50), errormessage varchar(400), errortype varchar(20));
+-- 029 ScheduleUtility.GetDateTimeCommand: its SQL relies on the implicit casts of timestamp and number to text
+-- that older PostgreSQL made (UPPER(timestamp), LPAD(DATE_PART(...), n, '0'))
+CREATE FUNCTION upper(timestamp) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT upper($1::text) $$;
+CREATE FUNCTION lpad(double precision, integer, text) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT lpad($1::text, $2, $3) $$;
 -- == end 001/029 data objects ==
 
 -- == 017 data layer (Oracle dialect, tblSYSDMLMonitor, tblSYSTrans*) ==

@@ -152,6 +152,8 @@ namespace velvaNexBaseProjectBase.Tests
             Assert.Equal("M班B股", schedule.DefineShiftDept(ShiftDeptType.ShiftAndDept, new DateTime(2003, 6, 19, 8, 0, 0)));
             Assert.Equal("N班C股", schedule.DefineShiftDept(ShiftDeptType.ShiftAndDept, new DateTime(2003, 6, 19, 23, 0, 0)));
             Assert.Equal("M", schedule.GetShift(new DateTime(2003, 6, 19), "B"));
+            // The same date formatted by the database.
+            Assert.Equal("102.03.07 08:05:09", Seed.Query("SELECT " + schedule.GetDateTimeCommand("d") + " FROM (SELECT @p0 AS d) t", day).Rows[0][0]);
         }
 
         [Fact]

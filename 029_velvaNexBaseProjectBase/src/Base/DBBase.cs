@@ -324,6 +324,8 @@ AND {2} * {3}";
                 int __SqlCommandLength = 0;
                 int.TryParse(__splitNum.ToString(), out __SqlCommandLength);
                 __SqlCommand = new string[__SqlCommandLength];
+                for (int i = 0; i < __SqlCommandLength; i++)
+                    __SqlCommand[i] = SqlCommand.Substring(i * 10000, Math.Min(10000, SqlCommand.Length - i * 10000));
             }
             return __SqlCommand;
         }
