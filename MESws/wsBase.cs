@@ -33,12 +33,15 @@ namespace MESws
             return doc;
         }
 
-        /// <summary>A request parameter's value; "Null" when absent, as the called classes take it.</summary>
+        /// <summary>
+        /// A request parameter's value; "Null" when absent, as the called classes take it. Read under &lt;parameter&gt;:
+        /// 023's GetXMLTagValue takes the first tag of the name anywhere, which for computername is the identity's.
+        /// </summary>
         protected static string Param(XmlDocument doc, string name, bool must = false)
         {
-            string v = null;
-            iMESComXML.GetXMLTagValue<string>(ref v, doc, name, must);
-            return v ?? iMESConst.defString;
+            XmlNode v = doc.DocumentElement.SelectSingleNode("parameter/" + name.ToLower() + "/value");
+            if (v == null && must) throw new iMESException.MESException("0000-200002", name.ToLower() + " Not Found!");
+            return v == null ? iMESConst.defString : v.InnerText;
         }
     }
 }
