@@ -600,14 +600,14 @@ Partial Public Class obraNixControl
 
             Try
                 ' Only a name ending in ".xls" uses the exporter's default format. Every other
-                ' name is written as a macro-enabled 2007 workbook. A name shorter than four
+                ' name is written as a 2007 workbook. A name shorter than four
                 ' characters throws in Substring, and the Catch below reports it.
                 If sFile.Substring(sFile.Length - 4, 4).ToLower = ".xls" Then
 
                     UltraGridExcelExporter1.Export(UltraGrid1, sFile)
 
                 Else
-                    UltraGridExcelExporter1.Export(UltraGrid1, sFile, Infragistics.Documents.Excel.WorkbookFormat.Excel2007MacroEnabled)
+                    UltraGridExcelExporter1.Export(UltraGrid1, sFile, Infragistics.Documents.Excel.WorkbookFormat.Excel2007)
                 End If
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Exclamation)

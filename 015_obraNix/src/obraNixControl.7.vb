@@ -244,7 +244,7 @@ Partial Public Class obraNixControl
 
         ElseIf Me.UltraGrid1.DataSource.GetType Is GetType(DataTable) Then
           Dim oDataView As DataTable = Me.UltraGrid1.DataSource
-          If Not oDataView.Columns.Contains("Issuestate") Then '判断有无Issuestate 字段
+          If oDataView.Columns.Contains("Issuestate") Then '判断有无Issuestate 字段
             If UserNo = defMESUserNo OrElse Me.funIdentityUserInGroup("ISSUESTATEEDITORS") Then
               If funGetSYSParameter("UltraGridIssueControl") <> 0 Then
                 mitIssueStateChange.Visible = True
@@ -256,8 +256,7 @@ Partial Public Class obraNixControl
               mitIssueStateChange.Visible = False
             End If
           Else
-            mitIssueStateChange.Visible = True
-            mitIssueStateChange.Enabled = _IssueStateMenuEnable
+            mitIssueStateChange.Visible = False
           End If
         Else
           mitIssueStateChange.Visible = False

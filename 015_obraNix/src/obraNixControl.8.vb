@@ -41,6 +41,8 @@ Partial Public Class obraNixControl
     Public Enum EnterDirectionEnum
         Down
         Right
+        iDown = Down
+        iRigth = Right
     End Enum
 
     ''' <summary>
@@ -203,7 +205,7 @@ Partial Public Class obraNixControl
     Public Delegate Sub obraNix_ExcelExporter1_EndExportEventHandler(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.ExcelExport.EndExportEventArgs)
     Public Delegate Sub obraNix_ExcelExporter1_InitializeColumnEventHandler(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.ExcelExport.InitializeColumnEventArgs)
     Public Delegate Sub obraNix_ExcelExporter_InitializeRowEventHandler(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.ExcelExport.ExcelExportInitializeRowEventArgs)
-    Public Delegate Sub obraNix_GotFocusEventHandler(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.CellEventArgs)
+    Public Delegate Sub obraNix_GotFocusEventHandler(ByVal sender As Object, ByVal e As System.EventArgs)
     Public Delegate Sub obraNix_InitializeGroupByRowEventHandler(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeGroupByRowEventArgs)
     Public Delegate Sub obraNix_InitializeLayOutEventHandler(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeLayoutEventArgs)
     Public Delegate Sub obraNix_InitializeLogicalPrintPageEventHandler(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.CancelableLogicalPrintPageEventArgs)
