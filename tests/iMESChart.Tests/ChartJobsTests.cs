@@ -158,6 +158,44 @@ namespace iMESChart.Tests
             }
         }
 
+        /// <summary>
+        /// A click on the second point: the page hands the item to window.external (the control
+        /// under a WebBrowser; here the probe stands in and keeps what it is given), which
+        /// OnChartClick turns into the ChartClick event.
+        /// </summary>
+        [Fact]
+        public void Click_OnAPoint_RaisesChartClick()
+        {
+            const string click =
+                "setTimeout(function () { window.external.OnChartClick = function (json) { document.title = json; };" +
+                " var p = chart.convertToPixel({ seriesIndex: 0 }, [1, 3]), r = chart.getDom().getBoundingClientRect();" +
+                " var target = chart.getDom().querySelector('canvas');" +
+                " ['pointermove', 'pointerdown', 'mousedown', 'pointerup', 'mouseup', 'click'].forEach(function (t) {" +
+                "   var o = { clientX: r.left + p[0], clientY: r.top + p[1], bubbles: true, pointerType: 'mouse' };" +
+                "   target.dispatchEvent(t.indexOf('pointer') == 0 ? new PointerEvent(t, o) : new MouseEvent(t, o)); }); }, 500);";
+            using (var chart = new MESChart())
+            {
+                // The page's own script, run before the options are applied: headless, the symbols
+                // would otherwise stay mid-animation, too small to be hit.
+                chart.Js = "option.animation = false;";
+                var line = new LineChart { Name = "Line" };
+                foreach (var v in new[] { "1", "3" }) line.Data.Add(new LineData { Value = v });
+                chart.Charts.Add(line);
+                string json = ChartPage.Probe(Show(chart), click);
+                chart.Close();
+                iMESChartClickEventArgs clicked = null;
+                chart.ChartClick += (s, e) => clicked = e;
+                chart.OnChartClick(json);
+
+                Assert.NotNull(clicked);
+                Assert.Equal(ChartType.line, clicked.ChartType);
+                Assert.Equal("Line", clicked.ChartName);
+                Assert.Equal(1, clicked.DataIndex);
+                Assert.Equal("3", clicked.DataValue);
+                Assert.Equal("1", clicked.DataName);
+            }
+        }
+
         [Fact]
         public void ChartRefresh_AfterAChange_ShowsTheNewPageAndRemovesTheOld()
         {

@@ -44,10 +44,10 @@ namespace iMESChart.Tests
         }
 
         /// <summary>Loads a copy of the page with the probe appended and returns the probe's JSON.</summary>
-        public static string Probe(string page)
+        public static string Probe(string page, string probeJs = ProbeJs)
         {
             string probe = page + ".probe.html";
-            File.WriteAllText(probe, File.ReadAllText(page).Replace("</body>", "<script>" + ProbeJs + "</script></body>"));
+            File.WriteAllText(probe, File.ReadAllText(page).Replace("</body>", "<script>" + probeJs + "</script></body>"));
             try
             {
                 string dom = Chromium("--dump-dom", "file://" + probe);

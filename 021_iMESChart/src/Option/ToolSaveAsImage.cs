@@ -16,23 +16,20 @@ namespace iMESChart.Option
         /// </summary>
 		[Description("保存的图片背景色，默认使用 backgroundColor，如果backgroundColor不存在的话会取白色。")]
         [System.ComponentModel.DefaultValue(null)]
-        [SerializationAttribute(true, SerializationType.isString, "backgroundColor")]
+        [SerializationAttribute(true, SerializationType.color_argb, "backgroundColor")]
         public Color? BackgroundColor
         {
             get { return _BackgroundColor; }
             set { _BackgroundColor = value; }
         }
 
-        /// <summary>
-        /// Marked isString like BackgroundColor, even though the value is a Color?.
-        /// </summary>
         private Color? _ConnectedBackgroundColor = null;
         /// <summary>
         /// 如果图表使用了 echarts.connect 对多个图表进行联动，则在导出图片时会导出这些联动的图表。该配置项决定了图表与图表之间间隙处的填充色。
         /// </summary>
 		[Description("如果图表使用了 echarts.connect 对多个图表进行联动，则在导出图片时会导出这些联动的图表。该配置项决定了图表与图表之间间隙处的填充色。")]
         [System.ComponentModel.DefaultValue(null)]
-        [SerializationAttribute(true, SerializationType.isString, "connectedBackgroundColor")]
+        [SerializationAttribute(true, SerializationType.color_argb, "connectedBackgroundColor")]
         public Color? ConnectedBackgroundColor
         {
             get { return _ConnectedBackgroundColor; }
