@@ -70,7 +70,7 @@ namespace velvaNex.Base.ProjectBase.Utility
                 SB.Append("\r\n");
 
                 //-->檔案附加
-                PublicUtility.GetInstance().AppendTextToFile(Application.StartupPath + @"./" + GetFilePath("DataLinkMessage", MessageModel.Normal), SB.ToString());
+                PublicUtility.GetInstance().AppendTextToFile(Application.StartupPath + @"/" + GetFilePath("DataLinkMessage", MessageModel.Normal), SB.ToString());
             }
             finally
             {
@@ -100,7 +100,7 @@ namespace velvaNex.Base.ProjectBase.Utility
                 SB.Append("\r\n");
 
                 //-->檔案附加
-                PublicUtility.GetInstance().AppendTextToFile(Application.StartupPath + @"./" + GetFilePath("AbnormalDataLinkMessage", MessageModel.Abnormal), SB.ToString());
+                PublicUtility.GetInstance().AppendTextToFile(Application.StartupPath + @"/" + GetFilePath("AbnormalDataLinkMessage", MessageModel.Abnormal), SB.ToString());
             }
             finally
             {
