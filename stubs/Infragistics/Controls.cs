@@ -283,6 +283,7 @@ namespace Infragistics.Win.UltraWinExplorerBar
         public string Key { get; }
         public string Text { get; set; }
         public UltraExplorerBarItemsCollection Items { get; } = new UltraExplorerBarItemsCollection();
+        public bool Expanded { get; set; }
     }
 
     public class UltraExplorerBarGroupsCollection
@@ -290,6 +291,7 @@ namespace Infragistics.Win.UltraWinExplorerBar
         private readonly List<UltraExplorerBarGroup> _groups = new List<UltraExplorerBarGroup>();
         public int Count => _groups.Count;
         public UltraExplorerBarGroup Item(int index) => _groups[index];
+        public void ExpandAll() { foreach (var g in _groups) g.Expanded = true; }
     }
 
     public class GroupSettings
@@ -305,6 +307,7 @@ namespace Infragistics.Win.UltraWinExplorerBar
         public ItemDragStyle AllowDragMove { get; set; }
         public DefaultableBoolean AllowEdit { get; set; }
         public DefaultableBoolean UseDefaultImage { get; set; }
+        public int MaxLines { get; set; }
     }
 
     /// <summary>A list of groups of items; 005 only translates their texts and sets the drag/edit switches.</summary>
@@ -313,5 +316,6 @@ namespace Infragistics.Win.UltraWinExplorerBar
         public UltraExplorerBarGroupsCollection Groups { get; } = new UltraExplorerBarGroupsCollection();
         public GroupSettings GroupSettings { get; } = new GroupSettings();
         public ItemSettings ItemSettings { get; } = new ItemSettings();
+        public bool ShowDefaultContextMenu { get; set; } = true;
     }
 }
