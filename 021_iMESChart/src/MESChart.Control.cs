@@ -41,7 +41,7 @@ namespace iMESChart
         /// </summary>
         private void CreateHtml(string options, string guid)
         {
-            string folder = Path.Combine(Path.GetTempPath(), "Zentelix", "iMESChart");
+            string folder = Path.Combine(Path.GetTempPath(), "iMESChart");
             string library = Path.Combine(folder, ChartLibrary);
             if (!File.Exists(library))
             {

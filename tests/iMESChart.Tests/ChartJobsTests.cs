@@ -18,11 +18,7 @@ namespace iMESChart.Tests
         public void Dispose()
         {
             if (!existed && Directory.Exists(ChartPage.Folder))
-            {
                 Directory.Delete(ChartPage.Folder, true);
-                string vendor = Path.GetDirectoryName(ChartPage.Folder);
-                if (!Directory.EnumerateFileSystemEntries(vendor).Any()) Directory.Delete(vendor);
-            }
         }
     }
 

@@ -19,7 +19,7 @@ namespace iMESChart.Tests
     /// </summary>
     internal static class ChartPage
     {
-        public static readonly string Folder = Path.Combine(Path.GetTempPath(), "Zentelix", "iMESChart");
+        public static readonly string Folder = Path.Combine(Path.GetTempPath(), "iMESChart");
 
         /// <summary>What echarts made of the options: axis categories, series values, texts drawn.</summary>
         private const string ProbeJs =
