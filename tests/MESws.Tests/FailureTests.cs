@@ -24,7 +24,7 @@ namespace MESws.Tests
         [Fact]
         public void Unknown_methods_and_classes_fail_with_the_web_service_code()
         {
-            wsInvoke c = ws.Client();
+            var c = ws.Client();
             Fails(c.invokeSrv("wsUSR.NoSuchMethod", new object[] { "x" }), "0000-999999", "wsUSR.NoSuchMethod");
             Fails(c.invokeSrv_Session("wsXYZ.LoadLoginInfo", new object[] { "x" }), "0000-999999", "wsXYZ.LoadLoginInfo");
             Fails(c.invokeSrv("wsUSR.IdentityUserInGroup", new object[] { "only the user" }), "0000-999999", "wsUSR.IdentityUserInGroup");

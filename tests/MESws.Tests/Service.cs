@@ -53,7 +53,8 @@ namespace MESws.Tests
             host.Dispose();
         }
 
-        public wsInvoke Client() => new wsInvoke { Url = Url, EnableDecompression = true };
+        /// <summary>015's generated client, pointed at the service as LocalizeWebService does.</summary>
+        public obraNix.wsInvoke.wsInvoke Client() => new obraNix.wsInvoke.wsInvoke { Url = Url, EnableDecompression = true };
 
         /// <summary>The request XML as the clients build it with 023.</summary>
         public static string Request(params string[] nameValues)

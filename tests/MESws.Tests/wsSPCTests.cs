@@ -95,7 +95,7 @@ namespace MESws.Tests
         [Fact]
         public void SaveImage_keeps_the_picture_under_its_file_name_replacing_an_earlier_one()
         {
-            wsInvoke c = ws.Client();
+            var c = ws.Client();
             Assert.Equal(true, c.invokeSrv("wsSPC.SaveImage", new object[] { chart + ".jpeg", new byte[] { 1, 2, 3 } }));
             Assert.Equal(true, c.invokeSrv("wsSPC.SaveImage", new object[] { chart + ".jpeg", new byte[] { 0xFF, 0xD8, 0xFF } }));
 

@@ -92,7 +92,7 @@ namespace MESws.Tests
         {
             Service.Sql("Insert Into tblUSRUserBasis (UserNo, UserName, UserLevel, IssueState) Values ($1, 'Test', 3, 2)", user);
             Service.Sql("Insert Into tblUSRUserGroup (UserNo, GroupNo, GroupType) Values ($1, 'ISSUESTATEEDITORS', 0)", user);
-            wsInvoke c = ws.Client();
+            var c = ws.Client();
 
             Assert.Equal(true, c.invokeSrv("wsUSR.IdentityUserInGroup", new object[] { user, "ISSUESTATEEDITORS" }));
             Assert.Equal(false, c.invokeSrv("wsUSR.IdentityUserInGroup", new object[] { user, "OTHERGROUP" }));
