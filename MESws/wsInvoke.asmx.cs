@@ -53,7 +53,8 @@ namespace MESws
             return ret;
         }
 
-        [WebMethod]
+        /// <summary>invokeSrv with the ASP.NET session of the caller kept.</summary>
+        [WebMethod(EnableSession = true)]
         public object invokeSrv_Session(string method, object[] parameters)
         {
             return Dispatch(method, parameters ?? new object[0]);
