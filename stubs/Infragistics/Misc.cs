@@ -36,10 +36,12 @@ namespace Infragistics.Win.Misc
         private Appearance appearance = new Appearance();
         private UIElementBorderStyle outer = UIElementBorderStyle.Default, inner = UIElementBorderStyle.Default;
         private Size innerPadding = Size.Empty;
+        private Image copiedFrom;
+        private Bitmap copy;
 
         public UltraLabel()
         {
-            SetStyle(ControlStyles.SupportsTransparentBackColor | ControlStyles.OptimizedDoubleBuffer, true);
+            SetStyle(ControlStyles.SupportsTransparentBackColor, true);
         }
 
         public Appearance Appearance
@@ -64,6 +66,23 @@ namespace Infragistics.Win.Misc
         {
             get { return innerPadding; }
             set { innerPadding = value; Invalidate(); }
+        }
+
+        // A transparent label shows its parent's colour and image (a PictureBox's Image) below it.
+        // Mono's own transparent painting leaves out the Image and leaves the clip offset, so it
+        // is done here.
+        protected override void OnPaintBackground(PaintEventArgs e)
+        {
+            Image img = (Parent as PictureBox)?.Image ?? Parent?.BackgroundImage;
+            if (BackColor.A == 255 || Parent == null) { base.OnPaintBackground(e); return; }
+            using (var b = new SolidBrush(Parent.BackColor)) e.Graphics.FillRectangle(b, ClientRectangle);
+            if (img != null)
+            {
+                // A JPEG-decoded image does not draw onto a Mono X11 surface; an ARGB copy does.
+                if (!ReferenceEquals(img, copiedFrom)) { copy?.Dispose(); copy = new Bitmap(img); copiedFrom = img; }
+                e.Graphics.DrawImage(copy, -Left, -Top, copy.Width, copy.Height);
+            }
+            if (BackColor.A > 0) using (var b = new SolidBrush(BackColor)) e.Graphics.FillRectangle(b, ClientRectangle);
         }
 
         protected override void OnPaint(PaintEventArgs e)
