@@ -549,7 +549,7 @@ Public Class clsLotReleaseLogHandle
             iMESSql.ExecuteSQLQuery_Adapter(strSQL, dtResult, dbConnection)
 
             ' The arrays are sized to the full list, but ParamIndex only advances for written
-            ' components. When components are skipped, the trailing slots keep Nothing or 0.
+            ' components, and only that many rows are bound.
             Dim ComponentNoArr(ComponentDataList.Count - 1) As String, LogGroupSerialArr(ComponentDataList.Count - 1) As String
             Dim CPassArr(ComponentDataList.Count - 1) As Integer, In_GoodQtyArr(ComponentDataList.Count - 1) As Integer, In_ScrapQtyArr(ComponentDataList.Count - 1) As Integer
             Dim Out_GoodQtyArr(ComponentDataList.Count - 1) As Integer, Out_ScrapQtyArr(ComponentDataList.Count - 1) As Integer, UnitNoArr(ComponentDataList.Count - 1) As String
@@ -659,7 +659,7 @@ Public Class clsLotReleaseLogHandle
                 strSQL = "Insert  Into  tblWIPReleaseLogComponent" & _
                          "  (LotSerial " & columnsValue & ")" & _
                          "  Values ('" & funSqlText(LotSerial) & "'" & paramsValue & ")"
-                iMESSql.funAddSQLContent(Me.oSQLContent, Me.intSQLIndex, strSQL, -1, True, dicDataType, dicScmValue, dicIdxValue)
+                iMESSql.funAddSQLContent(Me.oSQLContent, Me.intSQLIndex, strSQL, -1, True, dicDataType, dicScmValue, dicIdxValue, ParaElementQty:=ParamIndex)
             End If
 
             ' The literal statements are returned even when the batch was added, and the caller
