@@ -129,3 +129,8 @@ CREATE TABLE tblSYSEventLog (UserId varchar(50), ServiceName varchar(100), Compu
 -- 015 IssueState change (wsSYS): the table behind a form's grid
 CREATE TABLE tblSYSIssueStateForm (FormName varchar(100), TableName varchar(100));
 -- == end MESws ==
+-- == 001 example site ==
+-- 001_CoreDataObject/example: the parts its pages list, add, edit and delete (WebDataGridAudiBase, WebAudiBase)
+-- and its drop-down lists (WebFormUtility.BindDropDownList)
+CREATE TABLE example_part (part_no varchar(20) PRIMARY KEY, part_name varchar(40) NOT NULL, qty integer);
+-- == end 001 example site ==

@@ -2,7 +2,8 @@
 // here: it needs TLS types that Mono.Security no longer has). It serves one site folder on
 // 127.0.0.1: System.Web's ApplicationHost makes the ASP.NET application domain, an HttpListener
 // takes the requests, and a SimpleWorkerRequest subclass hands each one (verb, path, query, body,
-// Content-Type, SOAPAction) to HttpRuntime and gives back status, content type and body.
+// Content-Type, SOAPAction, cookies) to HttpRuntime and gives back status, headers (content type,
+// Set-Cookie, Location...) and body.
 //
 // Usage: mono AspNetHost.exe <site folder> <port> [virtual dir, default /<site folder name>]
 using System;
@@ -75,10 +76,13 @@ namespace AspNetHost
 
                 string contentType;
                 int status;
+                string[][] replyHeaders;
                 byte[] reply = host.Process(req.HttpMethod, path, query, headers.ToArray(), body,
-                                            out status, out contentType);
+                                            out status, out contentType, out replyHeaders);
                 ctx.Response.StatusCode = status;
                 if (contentType != null) ctx.Response.ContentType = contentType;
+                foreach (var h in replyHeaders)
+                    if (!WebHeaderCollection.IsRestricted(h[0], true)) ctx.Response.AppendHeader(h[0], h[1]);
                 ctx.Response.ContentLength64 = reply.Length;
                 ctx.Response.OutputStream.Write(reply, 0, reply.Length);
             }
@@ -100,7 +104,7 @@ namespace AspNetHost
         public override object InitializeLifetimeService() { return null; }
 
         public byte[] Process(string verb, string path, string query, string[][] headers, byte[] body,
-                              out int status, out string contentType)
+                              out int status, out string contentType, out string[][] replyHeaders)
         {
             string appPath = HttpRuntime.AppDomainAppVirtualPath.TrimEnd('/');
             string page = path.StartsWith(appPath + "/", StringComparison.OrdinalIgnoreCase)
@@ -110,6 +114,7 @@ namespace AspNetHost
             wr.Done.WaitOne();
             status = wr.Status;
             contentType = wr.ContentType;
+            replyHeaders = wr.Headers.ToArray();
             return wr.Output.ToArray();
         }
     }
@@ -124,6 +129,7 @@ namespace AspNetHost
         public readonly ManualResetEvent Done = new ManualResetEvent(false);
         public int Status = 200;
         public string ContentType;
+        public readonly List<string[]> Headers = new List<string[]>();
 
         public Request(string page, string query, string verb, string[][] headers, byte[] body)
             : base(page, query, TextWriter.Null)
@@ -163,10 +169,12 @@ namespace AspNetHost
         public override void SendKnownResponseHeader(int index, string value)
         {
             if (index == HeaderContentType) ContentType = value;
+            else Headers.Add(new[] { GetKnownResponseHeaderName(index), value });
         }
         public override void SendUnknownResponseHeader(string name, string value)
         {
             if (string.Equals(name, "Content-Type", StringComparison.OrdinalIgnoreCase)) ContentType = value;
+            else Headers.Add(new[] { name, value });
         }
         public override void SendResponseFromMemory(byte[] data, int length) { Output.Write(data, 0, length); }
         public override void SendResponseFromFile(string filename, long offset, long length)

@@ -601,7 +601,7 @@ namespace Core.DataObject.DataSourceSupport
             string inputDataSourceID = basedForm.DataInputView.DataSourceID;
             // The session id is inserted as the first select parameter of each ObjectDataSource.
             // It then arrives as the first argument of the Query(sessionID, ...) overloads.
-            Parameter sessionParameter = new Parameter("sessionID", TypeCode.Object, newBasedPage.Session.SessionID);
+            Parameter sessionParameter = new Parameter();
             // Parameters are added only on the first load. ObjectDataSource parameters persist in
             // view state, so adding them on postback could add a second copy.
             if (inputDataSourceID != null && !inputDataSourceID.Equals("") && !newBasedPage.IsPostBack)
@@ -626,6 +626,8 @@ namespace Core.DataObject.DataSourceSupport
                         ods.SelectParameters.Insert(0, sessionParameter);
                 }
             }
+            // Set once it is in the collections: Mono's view state keeps only what a parameter gets after that.
+            sessionParameter.Name = "sessionID"; sessionParameter.Type = TypeCode.Object; sessionParameter.DefaultValue = sessionID;
 
             // The table name, form view and page must be stored before InitDataObject, which reads
             // all three from the dictionaries.
