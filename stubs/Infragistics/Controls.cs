@@ -229,8 +229,10 @@ namespace Infragistics.Win.UltraWinDock
         public UltraDockManager Owner { get; set; }
     }
 
+    /// <summary>The fly-out of unpinned panes: no pane is ever unpinned here, so it stays hidden.</summary>
     public class AutoHideControl : Panel
     {
+        public AutoHideControl() { Visible = false; }
         public UltraDockManager Owner { get; set; }
     }
 
