@@ -70,13 +70,11 @@ Partial Public Class iMESOnlineControlChartControl
         If blnViewChart = True Then
             For i = 0 To dvQCItem.Count - 1
                 If dvQCItem.Item(i)("ChartControl") <> 0 Then
-                    ugrRow = iugQCItem.obraNix.Rows(i)
+                    ugrRow = iugQCItem.obraNix.Rows(j)
                     ' Clearing ActiveRow first makes the next assignment a real change even when
                     ' that row is already active.
                     iugQCItem.obraNix.ActiveRow = Nothing
                     iugQCItem.obraNix.ActiveRow = ugrRow
-                    ' Cancel is stored as Pass.
-                    If strRuleAction = "Cancel" Then strRuleAction = "Pass"
                     RuleAction(i) = strRuleAction
                     j += 1
                 End If
@@ -127,9 +125,8 @@ Partial Public Class iMESOnlineControlChartControl
             j = 0
             For i = 0 To dvQCItem.Count - 1
                 If dvQCItem.Item(i)("ChartControl") <> 0 Then
-                    ugrRow = iugQCItem.obraNix.Rows(i)
+                    ugrRow = iugQCItem.obraNix.Rows(j)
                     iugQCItem.obraNix.ActiveRow = ugrRow
-                    If strRuleAction = "Cancel" Then strRuleAction = "Pass"
                     RuleAction(i) = strRuleAction
                     j += 1
                 End If
@@ -192,6 +189,7 @@ Partial Public Class iMESOnlineControlChartControl
                 strResponse = ws.invokeSrv_DataSet("wsSPC.LoadVarQCItemChartData", strMessage, dsLoadVarData)
 
             End Using
+            xmlDoc.LoadXml(strResponse)
 
             For i = 0 To dsLoadVarData.Tables.Count - 1
                 ' Copy is needed because a DataTable can belong to only one DataSet, so adding the

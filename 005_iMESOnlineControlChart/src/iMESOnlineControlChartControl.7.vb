@@ -45,6 +45,8 @@ Partial Public Class iMESOnlineControlChartControl
         If funLoadVarQCItemChartData(Index) < 0 Then
             Exit Sub
         End If
+        ' A load that failed keeps "Cancel"; a loaded item passes unless a rule check says more.
+        strRuleAction = "Pass"
 
         RichTextBox1.Text = ""
         RichTextBox2.Text = ""
