@@ -2,6 +2,9 @@ Imports System.Reflection
 Imports caltaTia
 Imports Xunit
 
+' WinForms under Mono: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ' Runs under xvfb-run (CI). DrawChart reports failures with a message box, so these tests only
 ' give it complete settings.
 Public Class ChartTests

@@ -3,6 +3,9 @@ Imports Infragistics.Win.Misc
 Imports lorviDor
 Imports Xunit
 
+' WinForms under Mono: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ' Runs under xvfb-run (CI). Positions are checked against the picture the control draws, using
 ' the geometry the control reports (bar Left/Top/Height) or ratios between drawn features.
 Public Class ChartTests
