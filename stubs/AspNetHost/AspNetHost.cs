@@ -30,13 +30,22 @@ namespace AspNetHost
             string vdir = args.Length > 2 ? args[2] : "/" + Path.GetFileName(site);
             if (!vdir.StartsWith("/")) vdir = "/" + vdir;
 
-            // The application domain loads this type from the site's bin folder.
+            // The application domain loads this type from the site's bin folder. Another host starting at the same
+            // time may be putting it there too: the copy is written aside and renamed into place.
             string bin = Path.Combine(site, "bin");
             Directory.CreateDirectory(bin);
             string self = typeof(Program).Assembly.Location;
             string copy = Path.Combine(bin, Path.GetFileName(self));
-            if (!File.Exists(copy) || File.GetLastWriteTimeUtc(copy) < File.GetLastWriteTimeUtc(self))
-                File.Copy(self, copy, true);
+            byte[] image = File.ReadAllBytes(self);
+            if (!File.Exists(copy) || !Same(File.ReadAllBytes(copy), image))
+            {
+                string temp = copy + "." + Guid.NewGuid().ToString("N");
+                File.WriteAllBytes(temp, image);
+                if (File.Exists(copy)) File.Replace(temp, copy, null);
+                else
+                    try { File.Move(temp, copy); }
+                    catch (IOException) { File.Delete(temp); }
+            }
 
             var host = (SiteHost)ApplicationHost.CreateApplicationHost(typeof(SiteHost), vdir, site);
 
@@ -55,6 +64,13 @@ namespace AspNetHost
                 ThreadPool.QueueUserWorkItem(_ => Serve(host, ctx, vdir));
             }
             return 0;
+        }
+
+        static bool Same(byte[] a, byte[] b)
+        {
+            if (a.Length != b.Length) return false;
+            for (int i = 0; i < a.Length; i++) if (a[i] != b[i]) return false;
+            return true;
         }
 
         static void Serve(SiteHost host, HttpListenerContext ctx, string vdir)
