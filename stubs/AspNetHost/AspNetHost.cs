@@ -47,7 +47,7 @@ namespace AspNetHost
                     catch (IOException) { File.Delete(temp); }
             }
 
-            var host = (SiteHost)ApplicationHost.CreateApplicationHost(typeof(SiteHost), vdir, site);
+            var host = new Site(site, vdir);
 
             var listener = new HttpListener();
             string prefix = "http://127.0.0.1:" + port + "/";
@@ -73,7 +73,29 @@ namespace AspNetHost
             return true;
         }
 
-        static void Serve(SiteHost host, HttpListenerContext ctx, string vdir)
+        /// <summary>
+        /// The site's application domain. ASP.NET unloads it when the site's bin folder or Web.config changes (a
+        /// build, say); the next request then starts a new one, as the web server does.
+        /// </summary>
+        sealed class Site
+        {
+            readonly string site, vdir;
+            SiteHost host;
+            public Site(string site, string vdir) { this.site = site; this.vdir = vdir; Get(); }
+
+            public SiteHost Get()
+            {
+                lock (this)
+                    return host ?? (host = (SiteHost)ApplicationHost.CreateApplicationHost(typeof(SiteHost), vdir, site));
+            }
+
+            public void Unloaded(SiteHost old)
+            {
+                lock (this) if (host == old) host = null;
+            }
+        }
+
+        static void Serve(Site site, HttpListenerContext ctx, string vdir)
         {
             try
             {
@@ -93,8 +115,19 @@ namespace AspNetHost
                 string contentType;
                 int status;
                 string[][] replyHeaders;
-                byte[] reply = host.Process(req.HttpMethod, path, query, headers.ToArray(), body,
-                                            out status, out contentType, out replyHeaders);
+                byte[] reply;
+                SiteHost host = site.Get();
+                try
+                {
+                    reply = host.Process(req.HttpMethod, path, query, headers.ToArray(), body,
+                                         out status, out contentType, out replyHeaders);
+                }
+                catch (AppDomainUnloadedException)
+                {
+                    site.Unloaded(host);
+                    reply = site.Get().Process(req.HttpMethod, path, query, headers.ToArray(), body,
+                                               out status, out contentType, out replyHeaders);
+                }
                 ctx.Response.StatusCode = status;
                 if (contentType != null) ctx.Response.ContentType = contentType;
                 foreach (var h in replyHeaders)
