@@ -35,9 +35,9 @@ namespace MESws.Tests
             };
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
             host = Process.Start(psi);
-            host.ErrorDataReceived += (s, e) => { };
-            host.BeginErrorReadLine();
             host.StandardOutput.ReadLine();   // "Serving ..."
+            new Thread(() => host.StandardOutput.ReadToEnd()) { IsBackground = true }.Start();
+            new Thread(() => host.StandardError.ReadToEnd()) { IsBackground = true }.Start();
             Url = "http://127.0.0.1:" + port + "/MESws/wsInvoke.asmx";
             for (int i = 0; ; i++)
             {
