@@ -1,7 +1,7 @@
 // STAND-IN for the print preview of the commercial Infragistics UltraGrid: PrintPreview raises
-// InitializePrintPreview (dialog size, zoom, page header/footer, fit-to-width, landscape), then shows
-// a WinForms PrintPreviewDialog whose pages draw the grid's visible columns and rows (group-by rows
-// with their rows), raising InitializeLogicalPrintPage for each page.
+// InitializePrintPreview (dialog size, zoom, page header/footer, fit-to-width, landscape), draws the
+// pages (the grid's visible columns and rows, group-by rows with their rows; InitializeLogicalPrintPage
+// for each page) and shows them in a preview window whose Print button prints the document.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -31,25 +31,97 @@ namespace Infragistics.Win.UltraWinGrid
             doc.BeginPrint += (s, a) => { next = 0; page = 0; };
             doc.PrintPage += (s, a) =>
             {
-                page++;
-                var pageInfo = new LogicalPageLayoutInfo
-                {
-                    FitWidthToPages = info.FitWidthToPages, PageHeader = info.PageHeader, PageFooter = info.PageFooter,
-                    PageHeaderHeight = info.PageHeaderHeight, PageFooterHeight = info.PageFooterHeight,
-                    PageHeaderAppearance = info.PageHeaderAppearance, PageFooterAppearance = info.PageFooterAppearance
-                };
-                InitializeLogicalPrintPage?.Invoke(this, new CancelableLogicalPrintPageEventArgs(pageInfo, page));
-                next = PrintPage(a, pageInfo, cols, lines, next);
+                next = PrintPage(a.Graphics, a.MarginBounds, PageInfo(info, ++page), cols, lines, next);
                 a.HasMorePages = next < lines.Count;
             };
 
-            using (var dlg = new PrintPreviewDialog())
+            // Mono's own preview prints through the installed printer's settings and refuses without
+            // one, so the pages are drawn here at 100 dpi on the document's paper (Letter by default).
+            Size paper = new Size(850, 1100);
+            Margins margins = new Margins(100, 100, 100, 100);
+            try
             {
-                dlg.Document = doc;
-                dlg.StartPosition = FormStartPosition.Manual;
-                dlg.Bounds = new Rectangle(settings.DialogLeft, settings.DialogTop, settings.DialogWidth, settings.DialogHeight);
-                dlg.PrintPreviewControl.Zoom = settings.Zoom;
+                paper = new Size(doc.DefaultPageSettings.PaperSize.Width, doc.DefaultPageSettings.PaperSize.Height);
+                margins = doc.DefaultPageSettings.Margins;
+            }
+            catch (InvalidPrinterException) { }
+            bool landscape = false;
+            try { landscape = doc.DefaultPageSettings.Landscape; } catch (InvalidPrinterException) { }
+            if (landscape) paper = new Size(paper.Height, paper.Width);
+            var pages = new List<Bitmap>();
+            int first = 0, number = 0;
+            do
+            {
+                var bmp = new Bitmap(paper.Width, paper.Height);
+                bmp.SetResolution(100, 100);
+                using (Graphics g = Graphics.FromImage(bmp))
+                {
+                    g.Clear(Color.White);
+                    var m = new Rectangle(margins.Left, margins.Top, paper.Width - margins.Left - margins.Right, paper.Height - margins.Top - margins.Bottom);
+                    first = PrintPage(g, m, PageInfo(info, ++number), cols, lines, first);
+                }
+                pages.Add(bmp);
+            } while (first < lines.Count);
+
+            using (var dlg = new PreviewForm(doc, pages, settings))
                 dlg.ShowDialog(FindForm());
+            foreach (Bitmap b in pages) b.Dispose();
+        }
+
+        /// <summary>A copy of the layout info for one page, after InitializeLogicalPrintPage.</summary>
+        private LogicalPageLayoutInfo PageInfo(LogicalPageLayoutInfo info, int page)
+        {
+            var pageInfo = new LogicalPageLayoutInfo
+            {
+                FitWidthToPages = info.FitWidthToPages, PageHeader = info.PageHeader, PageFooter = info.PageFooter,
+                PageHeaderHeight = info.PageHeaderHeight, PageFooterHeight = info.PageFooterHeight,
+                PageHeaderAppearance = info.PageHeaderAppearance, PageFooterAppearance = info.PageFooterAppearance
+            };
+            InitializeLogicalPrintPage?.Invoke(this, new CancelableLogicalPrintPageEventArgs(pageInfo, page));
+            return pageInfo;
+        }
+
+        /// <summary>The preview window: one page at a time at the preview zoom, page buttons, Print and Close.</summary>
+        private class PreviewForm : Form
+        {
+            private readonly List<Bitmap> _pages;
+            private readonly PictureBox _picture = new PictureBox { SizeMode = PictureBoxSizeMode.Zoom };
+            private readonly ToolStripLabel _pageLabel = new ToolStripLabel();
+            private readonly double _zoom;
+            private int _page;
+
+            public PreviewForm(PrintDocument doc, List<Bitmap> pages, PrintPreviewSettings settings)
+            {
+                _pages = pages;
+                _zoom = settings.Zoom > 0 ? settings.Zoom : 1.0;
+                Text = "Print Preview";
+                StartPosition = FormStartPosition.Manual;
+                Bounds = new Rectangle(settings.DialogLeft, settings.DialogTop, settings.DialogWidth, settings.DialogHeight);
+                var panel = new Panel { Dock = DockStyle.Fill, AutoScroll = true, BackColor = Color.Gray };
+                panel.Controls.Add(_picture);
+                var bar = new ToolStrip();
+                bar.Items.Add("Print", null, (s, e) =>
+                {
+                    try { doc.Print(); }
+                    catch (InvalidPrinterException ex) { MessageBox.Show(this, ex.Message, Text); }
+                });
+                bar.Items.Add("<", null, (s, e) => ShowPage(_page - 1));
+                bar.Items.Add(_pageLabel);
+                bar.Items.Add(">", null, (s, e) => ShowPage(_page + 1));
+                bar.Items.Add("Close", null, (s, e) => Close());
+                Controls.Add(panel);
+                Controls.Add(bar);
+                ShowPage(0);
+            }
+
+            private void ShowPage(int page)
+            {
+                if (page < 0 || page >= _pages.Count) return;
+                _page = page;
+                Bitmap b = _pages[page];
+                _picture.Image = b;
+                _picture.Bounds = new Rectangle(10, 10, (int)(b.Width * _zoom), (int)(b.Height * _zoom));
+                _pageLabel.Text = "Page " + (page + 1) + " / " + _pages.Count;
             }
         }
 
@@ -63,10 +135,8 @@ namespace Infragistics.Win.UltraWinGrid
         }
 
         /// <summary>Draws one page from row index <paramref name="first"/>; returns the next row to print.</summary>
-        private int PrintPage(PrintPageEventArgs a, LogicalPageLayoutInfo info, List<UltraGridColumn> cols, List<UltraGridRow> lines, int first)
+        private int PrintPage(Graphics g, Rectangle m, LogicalPageLayoutInfo info, List<UltraGridColumn> cols, List<UltraGridRow> lines, int first)
         {
-            Graphics g = a.Graphics;
-            Rectangle m = a.MarginBounds;
             DrawBand(g, info.PageHeader, new Rectangle(m.Left, m.Top, m.Width, info.PageHeaderHeight), info.PageHeaderAppearance);
             DrawBand(g, info.PageFooter, new Rectangle(m.Left, m.Bottom - info.PageFooterHeight, m.Width, info.PageFooterHeight), info.PageFooterAppearance);
 
