@@ -19,7 +19,8 @@ namespace MESws
             try
             {
                 doc = Load(InXml);
-                var item = new clsDbParameter("QCItemNo", Param(doc, "qcitemno", true));
+                // 005 sends the item number through CInput, which doubles single quotes for SQL text.
+                var item = new clsDbParameter("QCItemNo", Param(doc, "qcitemno", true).Replace("''", "'"));
                 var chart = new clsDbParameter("FactorSerial", Param(doc, "factorserial", true));
                 const string byItem = " Where QCItemNo = :QCItemNo And FactorSerial = :FactorSerial";
                 var ds = new DataSet();

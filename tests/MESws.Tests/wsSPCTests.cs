@@ -11,7 +11,7 @@ namespace MESws.Tests
     public class wsSPCTests : IDisposable
     {
         readonly Service ws;
-        readonly string item = Service.Key("TWSQC"), chart = Service.Key("TWSF");
+        readonly string item = Service.Key("TWS'QC"), chart = Service.Key("TWSF");
         static readonly DateTime start = new DateTime(2026, 2, 1, 0, 0, 0);
 
         public wsSPCTests(Service ws)
@@ -41,7 +41,7 @@ namespace MESws.Tests
 
             var ds = new DataSet();
             string request = iMESComXML.CombineXMLRequest(iMESComXML.CombineXMLIdentity("TWS-PC", "TWSUSER", DateTime.Now.ToString()),
-                iMESComXML.CombineXMLParameter("qcitemno", "QCItemNo", "String", item, "") +
+                iMESComXML.CombineXMLParameter("qcitemno", "QCItemNo", "String", iMESComXML.CInput(item), "") +
                 iMESComXML.CombineXMLParameter("factorserial", "FactorSerial", "String", chart, "") +
                 iMESComXML.CombineXMLParameterMultiValue("factor", "Factor", "String", "", "") +
                 iMESComXML.CombineXMLParameter("onlyonline", "OnlyOnLine", "String", "Y", ""));
