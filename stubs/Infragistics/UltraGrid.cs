@@ -136,6 +136,12 @@ namespace Infragistics.Win.UltraWinGrid
         public void BeginInit() { _suspend++; }
         public void EndInit() { _suspend--; RefreshView(); }
 
+        protected override void OnHandleCreated(EventArgs e)
+        {
+            base.OnHandleCreated(e);
+            if (_rowsDirty) RefreshView();
+        }
+
         protected override void OnTextChanged(EventArgs e)
         {
             base.OnTextChanged(e);
@@ -547,14 +553,13 @@ namespace Infragistics.Win.UltraWinGrid
                 BeforeCellCancelUpdate?.Invoke(this, ce);
                 AfterCellCancelUpdate?.Invoke(this, new CellEventArgs(cell));
             };
-            _view.CellMouseDown += View_CellMouseDown;
-            _view.CellMouseClick += View_CellMouseClick;
-            _view.CellDoubleClick += View_CellDoubleClick;
+            _view.MouseClick += View_MouseClick;
+            _view.MouseDoubleClick += View_MouseDoubleClick;
             _view.CellMouseEnter += (s, e) => { UIElement el = ElementAt(e.RowIndex, e.ColumnIndex); if (el != null) MouseEnterElement?.Invoke(this, new UIElementEventArgs(el)); };
             _view.CellMouseLeave += (s, e) => { UIElement el = ElementAt(e.RowIndex, e.ColumnIndex); if (el != null) MouseLeaveElement?.Invoke(this, new UIElementEventArgs(el)); };
             _view.MouseMove += View_MouseMove;
             _view.MouseUp += (s, e) => { _dragColumn = null; OnMouseUp(Translate(e)); };
-            _view.MouseDown += (s, e) => OnMouseDown(Translate(e));
+            _view.MouseDown += View_MouseDown;
             _view.Click += (s, e) => OnClick(e);
             _view.DoubleClick += (s, e) => OnDoubleClick(e);
             _view.KeyPress += (s, e) => OnKeyPress(e);
@@ -603,14 +608,15 @@ namespace Infragistics.Win.UltraWinGrid
 
         private bool FilterOn => DisplayLayout.Override.AllowRowFiltering == DefaultableBoolean.True;
 
-        private void View_CellMouseDown(object sender, DataGridViewCellMouseEventArgs e)
+        private void View_MouseDown(object sender, MouseEventArgs e)
         {
-            if (e.Button != MouseButtons.Left || e.RowIndex != -1 || e.ColumnIndex < 0) return;
-            UltraGridColumn col = _viewColumns[e.ColumnIndex];
-            Rectangle cellRect = _view.GetCellDisplayRectangle(e.ColumnIndex, -1, false);
-            var p = new Point(cellRect.Left + e.X, cellRect.Top + e.Y);
-            if (FilterOn && HeaderIconRect(e.ColumnIndex, 0).Contains(p)) { ShowFilterList(col, p); return; }
-            if (DisplayLayout.UseFixedHeaders && HeaderIconRect(e.ColumnIndex, FilterOn ? 1 : 0).Contains(p))
+            OnMouseDown(Translate(e));
+            DataGridView.HitTestInfo hit = _view.HitTest(e.X, e.Y);
+            if (e.Button != MouseButtons.Left || hit.Type != DataGridViewHitTestType.ColumnHeader || hit.ColumnIndex < 0) return;
+            UltraGridColumn col = _viewColumns[hit.ColumnIndex];
+            Point p = e.Location;
+            if (FilterOn && HeaderIconRect(hit.ColumnIndex, 0).Contains(p)) { ShowFilterList(col, p); return; }
+            if (DisplayLayout.UseFixedHeaders && HeaderIconRect(hit.ColumnIndex, FilterOn ? 1 : 0).Contains(p))
             {
                 col.Header.Fixed = !col.Header.Fixed;
                 return;
@@ -644,25 +650,25 @@ namespace Infragistics.Win.UltraWinGrid
             menu.Show(_view, p);
         }
 
-        private void View_CellMouseClick(object sender, DataGridViewCellMouseEventArgs e)
+        private void View_MouseClick(object sender, MouseEventArgs e)
         {
-            if (!(DisplayRow(e.RowIndex) is UltraGridGroupByRow g) || e.ColumnIndex < 0) return;
-            Rectangle cellRect = _view.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, false);
-            int x = cellRect.Left + e.X;
+            DataGridView.HitTestInfo hit = _view.HitTest(e.X, e.Y);
+            if (hit.Type != DataGridViewHitTestType.Cell || !(DisplayRow(hit.RowIndex) is UltraGridGroupByRow g)) return;
             int left = _view.RowHeadersWidth + g.Depth * 16;
-            if (x >= left && x < left + 16) g.Expanded = !g.Expanded;
+            if (e.X >= left && e.X < left + 16) g.Expanded = !g.Expanded;
         }
 
-        private void View_CellDoubleClick(object sender, DataGridViewCellEventArgs e)
+        private void View_MouseDoubleClick(object sender, MouseEventArgs e)
         {
-            if (e.RowIndex == -1 && e.ColumnIndex >= 0)
+            DataGridView.HitTestInfo hit = _view.HitTest(e.X, e.Y);
+            if (hit.Type == DataGridViewHitTestType.ColumnHeader && hit.ColumnIndex >= 0)
             {
-                DoubleClickHeader?.Invoke(this, new DoubleClickHeaderEventArgs(_viewColumns[e.ColumnIndex].Header));
+                DoubleClickHeader?.Invoke(this, new DoubleClickHeaderEventArgs(_viewColumns[hit.ColumnIndex].Header));
                 return;
             }
-            UltraGridRow row = DisplayRow(e.RowIndex);
+            UltraGridRow row = hit.Type == DataGridViewHitTestType.Cell ? DisplayRow(hit.RowIndex) : null;
             if (row == null) return;
-            UltraGridCell cell = DisplayCell(e.RowIndex, e.ColumnIndex);
+            UltraGridCell cell = DisplayCell(hit.RowIndex, hit.ColumnIndex);
             if (cell != null) DoubleClickCell?.Invoke(this, new DoubleClickCellEventArgs(cell));
             DoubleClickRow?.Invoke(this, new DoubleClickRowEventArgs(row));
             if (row.IsGroupByRow) row.Expanded = !row.Expanded;
