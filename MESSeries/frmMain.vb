@@ -7,8 +7,8 @@ Imports iMESMainMenu
 Public Class frmMain
     Inherits Form
 
-    Friend ReadOnly Client As New iMESClientHandler.clsClientHnadler
-    Friend WithEvents mnuOnlineControlChart As New iMESMenuItem With {.Text = "Online Control Chart"}
+    Public ReadOnly Client As New iMESClientHandler.clsClientHnadler
+    Public WithEvents mnuOnlineControlChart As New iMESMenuItem With {.Text = "Online Control Chart"}
     Friend WithEvents mnuExit As New iMESMenuItem With {.Text = "Exit"}
 
     Public Sub New()

@@ -8,8 +8,8 @@ Imports System.Xml
 Public Class frmOnlineControlChart
     Inherits Form
 
-    Friend ReadOnly Chart As New iMESOnlineControlChart.iMESOnlineControlChartControl With {.Dock = DockStyle.Fill}
-    Friend ReadOnly Results As New ListView With {.Dock = DockStyle.Bottom, .Height = 90, .View = View.Details, .FullRowSelect = True}
+    Public ReadOnly Chart As New iMESOnlineControlChart.iMESOnlineControlChartControl With {.Dock = DockStyle.Fill}
+    Public ReadOnly Results As New ListView With {.Dock = DockStyle.Bottom, .Height = 90, .View = View.Details, .FullRowSelect = True}
 
     Public Sub New()
         Text = "Online Control Chart"
