@@ -24,7 +24,8 @@ namespace MESws
                 var chart = new clsDbParameter("FactorSerial", Param(doc, "factorserial", true));
                 const string byItem = " Where QCItemNo = :QCItemNo And FactorSerial = :FactorSerial";
                 var ds = new DataSet();
-                Select(ds, "QCChartBasis", byItem, "", new[] { "QCItemNo", "FactorSerial", "SampleSize" }, item, chart);
+                if (Select(ds, "QCChartBasis", byItem, "", new[] { "QCItemNo", "FactorSerial", "SampleSize" }, item, chart).Rows.Count == 0)
+                    throw new iMESException.MESException("0000-200003", "[%CAN NOT BE FOUND%]QCChartBasis. QCItemNo: " + item.Value + ", FactorSerial: " + chart.Value);
                 Select(ds, "QCChartDetailLog", " Where FactorSerial = :FactorSerial", " Order By StartTime, SPCID",
                        new[] { "FactorSerial", "StartTime", "SPCID", "US", "LS", "UCL", "CL", "LCL" }, chart);
                 DataTable subgroups = Select(ds, "SPCVarFactorOnLine", byItem, " Order By CreateDate, SPCSerial",

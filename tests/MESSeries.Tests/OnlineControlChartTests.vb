@@ -95,7 +95,7 @@ Public Class OnlineControlChartTests
         Measure("N", 0, 3, 1, 10D, 10.05D, 9.95D)
         OpenScreen()
 
-        Assert.NotEmpty(Shown)
+        Assert.Contains(Shown, Function(m) m.Contains("Chart Data Failed") AndAlso m.Contains("QCChartBasis"))
         Assert.Equal({0, 0, 0}, {Chart("ChartX").GetDataGroupCount(), Chart("ChartR").GetDataGroupCount(), Chart("ChartT").GetDataGroupCount()})
         Assert.Equal("Cancel", Screen.Chart.RuleAction(0))
     End Sub
