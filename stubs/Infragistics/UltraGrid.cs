@@ -333,12 +333,6 @@ namespace Infragistics.Win.UltraWinGrid
                         _view.Rows[i].Tag = r;
                     }
                 }
-                _view.ClearSelection();
-                foreach (UltraGridRow r in Selected.Rows.List)
-                {
-                    int i = _display.IndexOf(r);
-                    if (i >= 0) _view.Rows[i].Selected = true;
-                }
                 SyncViewCurrent();
             }
             finally { _sync--; }
@@ -380,7 +374,17 @@ namespace Infragistics.Win.UltraWinGrid
                 if (ci < 0) ci = _view.CurrentCell != null ? _view.CurrentCell.ColumnIndex : 0;
                 _view.CurrentCell = _view[ci, ri];
             }
-            finally { _sync--; }
+            finally
+            {
+                // Moving the view's current cell clears its selection; the selected rows stay selected.
+                _view.ClearSelection();
+                foreach (UltraGridRow r in Selected.Rows.List)
+                {
+                    int i = _display.IndexOf(r);
+                    if (i >= 0) _view.Rows[i].Selected = true;
+                }
+                _sync--;
+            }
         }
 
         internal void Activate(UltraGridRow row, UltraGridCell cell, bool moveView)
@@ -608,7 +612,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         private bool FilterOn => DisplayLayout.Override.AllowRowFiltering == DefaultableBoolean.True;
 
-        private void View_MouseDown(object sender, MouseEventArgs e)
+        internal void View_MouseDown(object sender, MouseEventArgs e)
         {
             OnMouseDown(Translate(e));
             DataGridView.HitTestInfo hit = _view.HitTest(e.X, e.Y);
@@ -847,6 +851,13 @@ namespace Infragistics.Win.UltraWinGrid
                 RowHeadersWidth = 24;
                 BackgroundColor = SystemColors.Window;
                 EnableHeadersVisualStyles = false;
+            }
+
+            /// <summary>A right click leaves the current cell and the selection alone (the grid's host decides).</summary>
+            protected override void OnMouseDown(MouseEventArgs e)
+            {
+                if (e.Button == MouseButtons.Right) _grid.View_MouseDown(this, e);
+                else base.OnMouseDown(e);
             }
 
             protected override void OnKeyDown(KeyEventArgs e)
