@@ -27,7 +27,6 @@ namespace Infragistics.Documents.Excel
         }
 
         internal ISheet Sheet { get; }
-        public string Name => Sheet.SheetName;
         public WorksheetMergedCellsRegionCollection MergedCellsRegions { get; }
     }
 
@@ -35,8 +34,6 @@ namespace Infragistics.Documents.Excel
     {
         private readonly ISheet _sheet;
         internal WorksheetMergedCellsRegionCollection(ISheet sheet) { _sheet = sheet; }
-
-        public int Count => _sheet.NumMergedRegions;
 
         public void Add(int firstRow, int firstColumn, int lastRow, int lastColumn)
         {
@@ -110,22 +107,18 @@ namespace Infragistics.Win.UltraWinGrid.ExcelExport
             foreach (UltraGridRow row in rows)
             {
                 if (row.FilteredOut) continue;
-                var re = new ExcelExportInitializeRowEventArgs(row, rowIndex);
-                InitializeRow?.Invoke(this, re);
-                if (!re.SkipRow)
-                {
-                    IRow xrow = sheet.CreateRow(rowIndex);
-                    if (row is UltraGridGroupByRow g)
-                        xrow.CreateCell(0).SetCellValue(g.Description);
-                    else
-                        for (int i = 0; i < cols.Count; i++)
-                        {
-                            SetValue(xrow.CreateCell(i), row.Cells[cols[i]].Value, styles[i]);
-                            CellExported?.Invoke(this, new CellExportedEventArgs(row, cols[i], rowIndex, i, worksheet));
-                        }
-                    rowIndex++;
-                }
-                if (row is UltraGridGroupByRow group && !re.SkipDescendants)
+                InitializeRow?.Invoke(this, new ExcelExportInitializeRowEventArgs(row, rowIndex));
+                IRow xrow = sheet.CreateRow(rowIndex);
+                if (row is UltraGridGroupByRow g)
+                    xrow.CreateCell(0).SetCellValue(g.Description);
+                else
+                    for (int i = 0; i < cols.Count; i++)
+                    {
+                        SetValue(xrow.CreateCell(i), row.Cells[cols[i]].Value, styles[i]);
+                        CellExported?.Invoke(this, new CellExportedEventArgs(row, cols[i], rowIndex, i, worksheet));
+                    }
+                rowIndex++;
+                if (row is UltraGridGroupByRow group)
                     WriteRows(group.Rows, sheet, worksheet, cols, styles, ref rowIndex);
             }
         }
@@ -169,8 +162,6 @@ namespace Infragistics.Win.UltraWinGrid.ExcelExport
         public ExcelExportInitializeRowEventArgs(UltraGridRow row, int currentRowIndex) { Row = row; CurrentRowIndex = currentRowIndex; }
         public UltraGridRow Row { get; }
         public int CurrentRowIndex { get; }
-        public bool SkipRow { get; set; }
-        public bool SkipDescendants { get; set; }
     }
 
     public class CellExportedEventArgs : EventArgs

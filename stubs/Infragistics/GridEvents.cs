@@ -58,9 +58,8 @@ namespace Infragistics.Win.UltraWinGrid
 
     public class BeforeCellUpdateEventArgs : CancelEventArgs
     {
-        public BeforeCellUpdateEventArgs(UltraGridCell cell, object newValue) { Cell = cell; NewValue = newValue; }
+        public BeforeCellUpdateEventArgs(UltraGridCell cell) { Cell = cell; }
         public UltraGridCell Cell { get; }
-        public object NewValue { get; }
     }
 
     public class AfterSelectChangeEventArgs : EventArgs
@@ -153,14 +152,12 @@ namespace Infragistics.Win.UltraWinGrid
     /// <summary>Raised for each printed page; the page's header and footer can be changed here.</summary>
     public class CancelableLogicalPrintPageEventArgs : CancelEventArgs
     {
-        public CancelableLogicalPrintPageEventArgs(LogicalPageLayoutInfo logicalPageLayoutInfo, int logicalPageNumber)
+        public CancelableLogicalPrintPageEventArgs(LogicalPageLayoutInfo logicalPageLayoutInfo)
         {
             LogicalPageLayoutInfo = logicalPageLayoutInfo;
-            LogicalPageNumber = logicalPageNumber;
         }
 
         public LogicalPageLayoutInfo LogicalPageLayoutInfo { get; }
-        public int LogicalPageNumber { get; }
     }
 
     public enum RowPropertyCategories { All = -1 }

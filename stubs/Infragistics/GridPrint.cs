@@ -27,11 +27,11 @@ namespace Infragistics.Win.UltraWinGrid
             var lines = new List<UltraGridRow>();
             AddPrintRows(Rows, lines);
             List<UltraGridColumn> cols = ExportColumns();
-            int next = 0, page = 0;
-            doc.BeginPrint += (s, a) => { next = 0; page = 0; };
+            int next = 0;
+            doc.BeginPrint += (s, a) => { next = 0; };
             doc.PrintPage += (s, a) =>
             {
-                next = PrintPage(a.Graphics, a.MarginBounds, PageInfo(info, ++page), cols, lines, next);
+                next = PrintPage(a.Graphics, a.MarginBounds, PageInfo(info), cols, lines, next);
                 a.HasMorePages = next < lines.Count;
             };
 
@@ -49,7 +49,7 @@ namespace Infragistics.Win.UltraWinGrid
             try { landscape = doc.DefaultPageSettings.Landscape; } catch (InvalidPrinterException) { }
             if (landscape) paper = new Size(paper.Height, paper.Width);
             var pages = new List<Bitmap>();
-            int first = 0, number = 0;
+            int first = 0;
             do
             {
                 var bmp = new Bitmap(paper.Width, paper.Height);
@@ -58,7 +58,7 @@ namespace Infragistics.Win.UltraWinGrid
                 {
                     g.Clear(Color.White);
                     var m = new Rectangle(margins.Left, margins.Top, paper.Width - margins.Left - margins.Right, paper.Height - margins.Top - margins.Bottom);
-                    first = PrintPage(g, m, PageInfo(info, ++number), cols, lines, first);
+                    first = PrintPage(g, m, PageInfo(info), cols, lines, first);
                 }
                 pages.Add(bmp);
             } while (first < lines.Count);
@@ -69,7 +69,7 @@ namespace Infragistics.Win.UltraWinGrid
         }
 
         /// <summary>A copy of the layout info for one page, after InitializeLogicalPrintPage.</summary>
-        private LogicalPageLayoutInfo PageInfo(LogicalPageLayoutInfo info, int page)
+        private LogicalPageLayoutInfo PageInfo(LogicalPageLayoutInfo info)
         {
             var pageInfo = new LogicalPageLayoutInfo
             {
@@ -77,7 +77,7 @@ namespace Infragistics.Win.UltraWinGrid
                 PageHeaderHeight = info.PageHeaderHeight, PageFooterHeight = info.PageFooterHeight,
                 PageHeaderAppearance = info.PageHeaderAppearance, PageFooterAppearance = info.PageFooterAppearance
             };
-            InitializeLogicalPrintPage?.Invoke(this, new CancelableLogicalPrintPageEventArgs(pageInfo, page));
+            InitializeLogicalPrintPage?.Invoke(this, new CancelableLogicalPrintPageEventArgs(pageInfo));
             return pageInfo;
         }
 

@@ -54,7 +54,7 @@ namespace Infragistics.Win.UltraWinGrid
         internal UltraGrid Grid { get; }
         public UltraGridBand Band { get; }
         /// <summary>The DataRowView the row shows (Nothing for a group-by row).</summary>
-        public object ListObject { get; internal set; }
+        internal object ListObject { get; set; }
         internal DataRowView RowView => (DataRowView)ListObject;
         public virtual bool IsGroupByRow => false;
         public RowsCollection ParentCollection { get; internal set; }
@@ -150,9 +150,7 @@ namespace Infragistics.Win.UltraWinGrid
         private readonly Dictionary<UltraGridColumn, UltraGridCell> _cells = new Dictionary<UltraGridColumn, UltraGridCell>();
         internal CellsCollection(UltraGridRow row) { _row = row; }
 
-        public int Count => _row.IsGroupByRow ? 0 : _row.Band.Columns.Count;
         public UltraGridCell this[string key] => this[_row.Band.Columns[key]];
-        public UltraGridCell this[int index] => this[_row.Band.Columns[index]];
 
         public UltraGridCell this[UltraGridColumn column]
         {

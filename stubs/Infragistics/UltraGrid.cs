@@ -588,7 +588,7 @@ namespace Infragistics.Win.UltraWinGrid
                 value = text.Length == 0 ? (object)DBNull.Value : Convert.ChangeType(text, cell.Column.DataType);
             }
             catch (Exception) { value = null; }
-            var before = new BeforeCellUpdateEventArgs(cell, value);
+            var before = new BeforeCellUpdateEventArgs(cell);
             if (value == null) before.Cancel = true; else BeforeCellUpdate?.Invoke(this, before);
             _sync++;
             try
