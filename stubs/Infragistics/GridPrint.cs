@@ -146,6 +146,7 @@ namespace Infragistics.Win.UltraWinGrid
             int y = m.Top + info.PageHeaderHeight;
             int bottom = m.Bottom - info.PageFooterHeight;
             using (var font = new Font(Font.FontFamily, Font.Size * Math.Max(scale, 0.5f)))
+            using (var cellFormat = new StringFormat(StringFormatFlags.NoWrap) { Trimming = StringTrimming.EllipsisCharacter, LineAlignment = StringAlignment.Center })
             {
                 int x = m.Left;
                 foreach (UltraGridColumn c in cols)
@@ -153,7 +154,7 @@ namespace Infragistics.Win.UltraWinGrid
                     var r = new Rectangle(x, y, (int)(c.Width * scale), rowHeight);
                     g.FillRectangle(Brushes.Gainsboro, r);
                     g.DrawRectangle(Pens.Gray, r);
-                    g.DrawString(c.Header.Caption, font, Brushes.Black, r);
+                    g.DrawString(c.Header.Caption, font, Brushes.Black, r, cellFormat);
                     x = r.Right;
                 }
                 y += rowHeight;
@@ -166,7 +167,7 @@ namespace Infragistics.Win.UltraWinGrid
                         var r = new Rectangle(m.Left, y, x - m.Left, rowHeight);
                         g.FillRectangle(Brushes.Lavender, r);
                         g.DrawRectangle(Pens.Gray, r);
-                        g.DrawString(gr.Description, font, Brushes.Black, new Rectangle(r.Left + gr.Depth * 12, r.Top, r.Width, r.Height));
+                        g.DrawString(gr.Description, font, Brushes.Black, new Rectangle(r.Left + gr.Depth * 12, r.Top, r.Width, r.Height), cellFormat);
                         continue;
                     }
                     int cx = m.Left;
@@ -174,7 +175,7 @@ namespace Infragistics.Win.UltraWinGrid
                     {
                         var r = new Rectangle(cx, y, (int)(c.Width * scale), rowHeight);
                         g.DrawRectangle(Pens.LightGray, r);
-                        g.DrawString(row.Cells[c].Text, font, Brushes.Black, r);
+                        g.DrawString(row.Cells[c].Text, font, Brushes.Black, r, cellFormat);
                         cx = r.Right;
                     }
                 }
