@@ -9,7 +9,7 @@ Public Class frmMain
 
     Public ReadOnly Client As New iMESClientHandler.clsClientHnadler
     Public WithEvents mnuOnlineControlChart As New iMESMenuItem With {.Text = "Online Control Chart"}
-    Friend WithEvents mnuExit As New iMESMenuItem With {.Text = "Exit"}
+    Public WithEvents mnuExit As New iMESMenuItem With {.Text = "Exit"}
 
     Public Sub New()
         Text = "MESSeries"
@@ -40,6 +40,10 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuOnlineControlChart_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuOnlineControlChart.Click
+        If InputFile Is Nothing OrElse Not IO.File.Exists(InputFile) Then
+            iMESExceptionManager.ExceptionManager.iMESMsgBoxShowDialog("Measurement file not found: " & InputFile, MsgBoxStyle.Exclamation, Text)
+            Return
+        End If
         Dim screen As New frmOnlineControlChart
         screen.Show(Me)
         screen.Open(InputFile, Client.ComputerName)

@@ -33,3 +33,5 @@ INSERT INTO SPCVarDetailOnLine (FactorSerial, SPCSerial, QCItemNo, SerialNo, Tes
          timestamp '2026-01-02 08:00:00' + s * interval '1 hour', NULL
   FROM generate_series(1, 8) s, generate_series(1, 4) n;
 -- == end MESSeries sample ==
+-- == 029's settings (tb_system_config): the page size of paged queries that give none of their own ==
+INSERT INTO tb_system_config (project_name, config_name, config_value) VALUES ('COMMON', 'PageDisplaySize', 10);

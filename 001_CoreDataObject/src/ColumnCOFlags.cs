@@ -7,6 +7,5 @@ namespace Core.DataObject
     {
         public const int NonCryption = 0;
         public const int DESCryption = 1;
-        public const int RSACryption = 2;
     }
 }

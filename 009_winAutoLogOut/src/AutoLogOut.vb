@@ -63,7 +63,7 @@ Partial Public Class AutoLogOut
     Private LastUpdateDatetime As DateTime = #12/31/1900#
     Private ProcessQuit As Boolean = False
     Private strAppBase As String = System.AppDomain.CurrentDomain.BaseDirectory
-    Private strAppRes As String = System.AppDomain.CurrentDomain.BaseDirectory
+    Private strAppRes As String = System.Windows.Forms.Application.StartupPath
     Private Const MESSERIES As String = "MESSERIES"
     Private autoUpdateResource As Boolean = False
     Private Sub AutoLogOut_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -117,6 +117,7 @@ Partial Public Class AutoLogOut
                 Timer1.Interval = Int32.Parse(tmpTimeInterval)
             End If
         End If
+        gMESWebServiceHost = MESWebServiceHost
     End Sub
 
     Private Sub AutoLogOut_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing

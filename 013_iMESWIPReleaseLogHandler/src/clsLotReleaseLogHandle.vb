@@ -251,9 +251,8 @@ Public Class clsLotReleaseLogHandle
             End If
 
 
-            ' The fill-in reads the lot named by ReferenceLotNo, or LotNo when none is given. With no
-            ' matching row, every field keeps its caller value or its sentinel.
-            If ReferenceLotNo = iMESConst.defStr Then ReferenceLotNo = LotNo
+            ' The fill-in reads the lot named by ReferenceLotNo, not LotNo. With no matching row,
+            ' every field keeps its caller value or its sentinel.
             strSQL = " Select B.LotSerial,B.LogGroupSerial,B.CurQty,B.CurUnitNo,B.SysQty,B.SysUnitNo,B.LotStamp,B.OPNo,B.NodeId,A.ProductNo,A.ProductVersion " & _
                         " From tblWIPLotBasis A " & _
                         " Left Join tblWIPLotState B On A.BaseLotNo = B.BaseLotNo " & _

@@ -41,7 +41,6 @@ Partial Public Class obraNixControl
     Public Enum EnterDirectionEnum
         Down
         Right
-        iDown = Down
         iRigth = Right
     End Enum
 

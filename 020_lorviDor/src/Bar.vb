@@ -20,7 +20,6 @@ Public Class Bar
     Private decValue As Decimal
     Private decSortValue As Decimal = defInteger
     Private intHeight As Integer = 100
-    Private intWidth As Integer = 50
     Private intLeft As Integer = 0
     Private intTop As Integer = 0
 
@@ -129,15 +128,6 @@ Public Class Bar
         End Get
         Set(ByVal Value As Integer)
             intHeight = Value
-        End Set
-    End Property
-
-    Public Property Width() As Integer
-        Get
-            Return intWidth
-        End Get
-        Set(ByVal Value As Integer)
-            intWidth = Value
         End Set
     End Property
 

@@ -1931,9 +1931,8 @@ Public Class caltaTiaControl
         Dim intxaxisx, intxaxisy As Integer
         Dim tmpFigure2 As New Figure(Color.White.ToArgb, Color.White.ToArgb, 2, SelectedFigure.Shape)
 
-        ' Figures are looked up through the first group, so a point without its own FigureName
-        ' gets that group's figure. With no group there is nothing drawn to wipe.
-        If arlDataGroup.Count = 0 Then arlClickedDataPoints.Clear() : Exit Sub
+        ' Needs at least one group. Figures are looked up through the first group, so a point
+        ' without its own FigureName gets that group's figure.
         tmpDataGroup = arlDataGroup(0)
         For Each tmpDataPoint In arlClickedDataPoints
             tmpDataPointLocation = tmpDataPoint

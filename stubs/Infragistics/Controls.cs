@@ -163,7 +163,7 @@ namespace Infragistics.Win.UltraWinToolbars
 
 namespace Infragistics.Win.UltraWinDock
 {
-    public enum DockedLocation { Floating, DockedLeft, DockedRight, DockedTop, DockedBottom }
+    public enum DockedLocation { Floating, DockedRight, DockedTop }
 
     public class DockablePaneBase
     {
@@ -263,7 +263,7 @@ namespace Infragistics.Win.UltraWinDock
 
 namespace Infragistics.Win.UltraWinExplorerBar
 {
-    public enum ItemDragStyle { Default, None, WithinGroup, AcrossGroups }
+    public enum ItemDragStyle { None }
 
     public class UltraExplorerBarItem
     {

@@ -16,7 +16,7 @@ using NPOI.XSSF.UserModel;
 
 namespace Infragistics.Documents.Excel
 {
-    public enum WorkbookFormat { Excel97To2003, Excel2007, Excel2007MacroEnabled, Excel2007MacroEnabledTemplate, Excel2007Template }
+    public enum WorkbookFormat { Excel97To2003, Excel2007 }
 
     public class Worksheet
     {
@@ -63,8 +63,7 @@ namespace Infragistics.Win.UltraWinGrid.ExcelExport
         public void Export(UltraGrid grid, string fileName, WorkbookFormat format)
         {
             IWorkbook wb = format == WorkbookFormat.Excel97To2003 ? new HSSFWorkbook()
-                : (IWorkbook)new XSSFWorkbook(format == WorkbookFormat.Excel2007MacroEnabled || format == WorkbookFormat.Excel2007MacroEnabledTemplate
-                    ? XSSFWorkbookType.XLSM : XSSFWorkbookType.XLSX);
+                : (IWorkbook)new XSSFWorkbook(XSSFWorkbookType.XLSX);
             UltraGridBand band = grid.DisplayLayout.Bands.Count > 0 ? grid.DisplayLayout.Bands[0] : null;
             ISheet sheet = wb.CreateSheet(string.IsNullOrEmpty(band?.Key) ? "Sheet1" : band.Key);
             var worksheet = new Worksheet(sheet);

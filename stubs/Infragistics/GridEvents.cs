@@ -19,12 +19,7 @@ namespace Infragistics.Win.UltraWinGrid
         public bool ReInitialize { get; }
     }
 
-    public class InitializeGroupByRowEventArgs : EventArgs
-    {
-        public InitializeGroupByRowEventArgs(UltraGridGroupByRow row, bool reInitialize) { Row = row; ReInitialize = reInitialize; }
-        public UltraGridGroupByRow Row { get; }
-        public bool ReInitialize { get; }
-    }
+    public class InitializeGroupByRowEventArgs : EventArgs { }
 
     public class InitializeTemplateAddRowEventArgs : EventArgs
     {

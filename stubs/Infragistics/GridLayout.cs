@@ -13,16 +13,16 @@ using Infragistics.Win.UltraWinScrollBar;
 
 namespace Infragistics.Win.UltraWinGrid
 {
-    public enum ScrollStyle { Deferred, Immediate }
-    public enum ViewStyle { SingleBand, MultiBand }
-    public enum ViewStyleBand { Vertical, Horizontal, OutlookGroupBy }
-    public enum RowFilterMode { Default, AllRowsInBand, SiblingRowsOnly }
-    public enum HeaderClickAction { Default, Select, SortSingle, SortMulti }
+    public enum ScrollStyle { Immediate }
+    public enum ViewStyle { MultiBand }
+    public enum ViewStyleBand { OutlookGroupBy }
+    public enum RowFilterMode { Default, AllRowsInBand }
+    public enum HeaderClickAction { Default, SortMulti }
     [Flags] public enum AllowMultiCellOperation { Default = 0, None = 1, Copy = 2 }
-    public enum CellClickAction { Default, Edit, RowSelect, CellSelect, EditAndSelectText }
-    public enum ShowExpansionIndicator { Default, Always, Never, CheckOnExpand, CheckOnDisplay }
+    public enum CellClickAction { Default, CellSelect }
+    public enum ShowExpansionIndicator { Default }
     /// <summary>Always merges a column's cells holding equal values in consecutive rows.</summary>
-    public enum MergedCellStyle { Default, Never, Always }
+    public enum MergedCellStyle { Default, Always }
 
     public class UltraGridLayout
     {

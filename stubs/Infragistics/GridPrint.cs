@@ -46,7 +46,12 @@ namespace Infragistics.Win.UltraWinGrid
             }
             catch (InvalidPrinterException) { }
             bool landscape = false;
-            try { landscape = doc.DefaultPageSettings.Landscape; } catch (InvalidPrinterException) { }
+            // Without a printer Mono's getter throws, though the setter kept the orientation the control set.
+            try { landscape = doc.DefaultPageSettings.Landscape; }
+            catch (InvalidPrinterException)
+            {
+                landscape = typeof(PageSettings).GetField("landscape", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)?.GetValue(doc.DefaultPageSettings) as bool? ?? false;
+            }
             if (landscape) paper = new Size(paper.Height, paper.Width);
             var pages = new List<Bitmap>();
             int first = 0;

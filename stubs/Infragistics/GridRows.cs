@@ -9,8 +9,8 @@ using System.Linq;
 
 namespace Infragistics.Win.UltraWinGrid
 {
-    public enum ChildRow { First, Last }
-    public enum SiblingRow { First, Last, Next, Previous }
+    public enum ChildRow { First }
+    public enum SiblingRow { First, Next, Previous }
 
     public class RowsCollection : IEnumerable
     {
@@ -88,7 +88,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         internal List<UltraGridRow> Siblings => ParentCollection?.List ?? new List<UltraGridRow> { this };
 
-        /// <summary>The next, previous, first or last sibling a filter does not hide; Nothing at either end.</summary>
+        /// <summary>The next, previous or first sibling a filter does not hide; Nothing at either end.</summary>
         public UltraGridRow GetSibling(SiblingRow sibling)
         {
             List<UltraGridRow> list = Siblings.Where(r => !r.FilteredOut || r == this).ToList();
@@ -97,7 +97,6 @@ namespace Infragistics.Win.UltraWinGrid
             switch (sibling)
             {
                 case SiblingRow.First: result = list.FirstOrDefault(); break;
-                case SiblingRow.Last: result = list.LastOrDefault(); break;
                 case SiblingRow.Next: result = i + 1 < list.Count ? list[i + 1] : null; break;
                 default: result = i > 0 ? list[i - 1] : null; break;
             }

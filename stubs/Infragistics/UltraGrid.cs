@@ -54,7 +54,6 @@ namespace Infragistics.Win.UltraWinGrid
         #region events
         public event EventHandler<InitializeLayoutEventArgs> InitializeLayout;
         public event EventHandler<InitializeRowEventArgs> InitializeRow;
-        public event EventHandler<InitializeGroupByRowEventArgs> InitializeGroupByRow;
         public event EventHandler<InitializeTemplateAddRowEventArgs> InitializeTemplateAddRow;
         public event EventHandler<CancelablePrintEventArgs> InitializePrint;
         public event EventHandler<CancelablePrintPreviewEventArgs> InitializePrintPreview;
@@ -225,12 +224,10 @@ namespace Infragistics.Win.UltraWinGrid
             _rowObjects = objects;
             foreach (UltraGridRow row in data) row.FilteredOut = !PassesFilters(row);
             var groups = new Dictionary<string, UltraGridGroupByRow>();
-            var freshGroups = new List<UltraGridGroupByRow>();
-            _rows = Group(data, band, 0, null, "", groups, freshGroups);
+            _rows = Group(data, band, 0, null, "", groups);
             _groupObjects = groups;
             Selected.Rows.List.RemoveAll(r => !IsLive(r));
             if (_activeRow != null && !IsLive(_activeRow)) { _activeRow = null; _activeCell = null; }
-            foreach (UltraGridGroupByRow g in freshGroups) InitializeGroupByRow?.Invoke(this, new InitializeGroupByRowEventArgs(g, false));
             foreach (UltraGridRow row in fresh) InitializeRow?.Invoke(this, new InitializeRowEventArgs(row, false));
         }
 
@@ -245,7 +242,7 @@ namespace Infragistics.Win.UltraWinGrid
         }
 
         private RowsCollection Group(List<UltraGridRow> rows, UltraGridBand band, int level, UltraGridGroupByRow parent, string path,
-            Dictionary<string, UltraGridGroupByRow> groups, List<UltraGridGroupByRow> freshGroups)
+            Dictionary<string, UltraGridGroupByRow> groups)
         {
             RowsCollection coll = parent != null ? parent.Rows : new RowsCollection(null);
             coll.List.Clear();
@@ -259,12 +256,9 @@ namespace Infragistics.Win.UltraWinGrid
             {
                 string key = path + "\u0001" + col.Key + "=" + Convert.ToString(g.Key);
                 if (!_groupObjects.TryGetValue(key, out UltraGridGroupByRow grow))
-                {
                     grow = new UltraGridGroupByRow(this, band, col, g.Key);
-                    freshGroups.Add(grow);
-                }
                 groups[key] = grow;
-                Group(g.ToList(), band, level + 1, grow, key, groups, freshGroups);
+                Group(g.ToList(), band, level + 1, grow, key, groups);
                 grow.FilteredOut = grow.Rows.List.All(r => r.FilteredOut);
                 coll.Add(grow);
             }

@@ -9,9 +9,9 @@ namespace Infragistics.Win
 {
     public enum DefaultableBoolean { Default, True, False }
 
-    public enum HAlign { Default, Left, Center, Right }
+    public enum HAlign { Default, Center, Right }
 
-    public enum Alpha { Default, UseAlphaLevel, Opaque, Transparent }
+    public enum Alpha { Default, Transparent }
 
     /// <summary>An element of a control's drawn surface: a rectangle, its parent, and the objects it shows.</summary>
     public class UIElement

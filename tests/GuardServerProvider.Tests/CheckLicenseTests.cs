@@ -13,10 +13,6 @@ public class CheckLicenseTests
         {
             Assert.Equal(LicenseCode.NotUseGuardServer, info.Status);
             Assert.False(string.IsNullOrEmpty(info.Message));
-            // 012 (clsUSRSecurity) skips the licence DB-name check unless LicenseOK, and lets
-            // GuardServerOK / GuardServerNotConnectException through without an error
-            Assert.NotEqual(LicenseCode.LicenseOK, info.Status);
-            Assert.Equal(LicenseCode.GuardServerOK, info.Status);
         }
     }
 }

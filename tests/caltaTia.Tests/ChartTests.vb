@@ -160,9 +160,8 @@ Public Class ChartTests
     End Sub
 
     <Fact>
-    Public Sub RemovalsAfterAnEarlierRemovalAndUnselectOnEmptyChart()
+    Public Sub RemovalsAfterAnEarlierRemoval()
         Dim c As New caltaTiaControl
-        c.UnSelectAll()
         For Each n In {"A", "B", "C"} : c.AddDataGroup(New DataGroup With {.DataGroupName = n}) : Next
         Assert.True(c.RemoveDataGoup("A"))
         Assert.True(c.RemoveDataGoup("C"))

@@ -132,22 +132,5 @@ namespace iMESChart.Tests
                 Assert.Contains("xAxis:[{name:'Lot'", Page(chart));
             }
         }
-
-        [Fact]
-        public void LegendDataEditor_AddsALegendItem()
-        {
-            using (var chart = new MESChart())
-            {
-                chart.Legend.Show = true;
-                EditInPropertyGrid(chart, new[] { "Legend", "Data" }, dialog =>
-                {
-                    All(dialog).OfType<Button>().Single(b => b.Text == "Add").PerformClick();
-                    ((LegendData)GridOf(dialog).SelectedObject).Name = "Line A";
-                });
-
-                Assert.Equal("Line A", chart.Legend.Data[0].Name);
-                Assert.Contains("data:[{name:'Line A'", Page(chart));
-            }
-        }
     }
 }

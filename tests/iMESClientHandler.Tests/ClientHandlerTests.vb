@@ -130,6 +130,11 @@ Public Class ClientHandlerTests
     Public Sub The_auto_log_out_stays_quiet_for_its_session_refreshes_the_idle_time_and_warns_when_it_is_lost()
         AddSession(Handler.ComputerName)
         Handler.WriteLoginInfo()
+        ' 009 reads the login file in the program's folder (Application.StartupPath), where 010 writes it for MESSeries;
+        ' the test host's program folder is another, so the file is put there too.
+        Dim name As String = "logininfo." & Process.GetCurrentProcess().Id & ".xml"
+        Dim readByAutoLogOut As String = Path.Combine(System.Windows.Forms.Application.StartupPath, name)
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), readByAutoLogOut, True)
         Handler.StartAutoLogout()
         Dim form = System.Windows.Forms.Application.OpenForms.OfType(Of winAutoLogOut.AutoLogOut)().Single()
         ' The idle-time refresh runs every five minutes; here sooner.
@@ -151,6 +156,7 @@ Public Class ClientHandlerTests
 
         Handler.KillAutologout()
         Assert.Empty(System.Windows.Forms.Application.OpenForms.OfType(Of winAutoLogOut.AutoLogOut)())
+        File.Delete(readByAutoLogOut)
     End Sub
 
     <Fact>

@@ -23,9 +23,9 @@ Public Class LoginTests
                 Assert.Equal("0000-203088", reply("code").ToString)
                 Assert.StartsWith("iMESLicenses.licx [%Not Found%]", reply("exception").ToString)
 
-                ' A licence file is read with the placeholder keys: nothing passes.
+                ' A licence file is read with the placeholder keys: nothing passes (004's code 0000-000000).
                 IO.File.WriteAllText(IO.Path.Combine(dir, "iMESLicenses.licx"), Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(id & "&AllowUser&0&2999/12/31")))
-                Assert.ThrowsAny(Of Exception)(Function() sec.ChkUserSecurity(id, "pw", "PC" & id, "S" & id, dir))
+                Assert.StartsWith("0000-000000", Assert.Throws(Of Exception)(Function() sec.ChkUserSecurity(id, "pw", "PC" & id, "S" & id, dir)).Message)
                 Assert.True(IsDBNull(info.ShowLoginInfo("S" & id).Tables(0).Rows(0)("UserNo")))
             End Using
         Finally

@@ -48,7 +48,7 @@ Public Class ReleaseLogTests
                 New clsComponentData("C2" & id, "PCS", 0) With {.In_GoodQty = 10, .Out_GoodQty = 10, .Out_ScrapQty = 0}}
 
             Dim statements As List(Of String) = handle.funCreateSQL(LotData:=New clsLotData With {.CurQty = 24}, ComponentDataList:=components,
-                                                                    BinData:=New clsBinData(bins), LotNo:="L" & id, SysActiveId:=100)
+                                                                    BinData:=New clsBinData(bins), LotNo:="L" & id, SysActiveId:=100, ReferenceLotNo:="L" & id)
             Assert.Equal(4, statements.Count)
             Run(statements)
 
@@ -86,11 +86,11 @@ Public Class ReleaseLogTests
             Dim handle As New clsLotReleaseLogHandle(7, "tester", EventTime)
             Dim bins As New Dictionary(Of String, Integer) From {{"BIN1", 3}}
             Run(handle.funCreateSQL(ComponentDataList:=New List(Of clsComponentData) From {New clsComponentData("C1" & id)},
-                                    BinData:=New clsBinData(bins), LotNo:="L" & id, SysActiveId:=100))
+                                    BinData:=New clsBinData(bins), LotNo:="L" & id, SysActiveId:=100, ReferenceLotNo:="L" & id))
 
             handle.oSQLContent = New Dictionary(Of UInt32, _SQLContent)
             Dim statements As List(Of String) = handle.funCreateSQL(ComponentDataList:=New List(Of clsComponentData) From {New clsComponentData("C1" & id), New clsComponentData("C2" & id)},
-                                                                    BinData:=New clsBinData(bins), LotNo:="L" & id, SysActiveId:=101)
+                                                                    BinData:=New clsBinData(bins), LotNo:="L" & id, SysActiveId:=101, ReferenceLotNo:="L" & id)
             Assert.Equal(1, statements.Count)
             Run(statements)
             iMESSql.ExecuteSQLNoneQuery_ArrayBinding(DbType, Conn, handle.oSQLContent)

@@ -176,10 +176,22 @@ Public Class GridJobTests
                                                          header = e.DefaultLogicalPageLayoutInfo.PageHeader
                                                          zoom = e.PrintPreviewSettings.Zoom
                                                      End Sub
+        ' The page shown, looked at before the preview is closed: landscape, as the control's PrintLandscape (True) sets.
+        Dim page As Size
+        Dim look As New Timer With {.Interval = 100}
+        AddHandler look.Tick, Sub()
+                                  Dim preview = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
+                                  If preview Is Nothing Then Return
+                                  look.Stop()
+                                  page = preview.Controls.OfType(Of Panel)().Single().Controls.OfType(Of PictureBox)().Single().Image.Size
+                              End Sub
+        look.Start()
         Dim seen = h.Answering(CType(Nothing, String))
         Host.Menu(g, "mitPrint")
+        look.Dispose()
         Assert.Equal("Print Preview: ", Assert.Single(seen))
         Assert.Equal("Items", header)
         Assert.Equal(0.5, zoom)
+        Assert.Equal(New Size(1100, 850), page)
     End Sub
 End Class

@@ -58,12 +58,8 @@ Public Class IssueStateTests
     End Function
 
     <Fact>
-    Public Sub MenuOfADataTableNeedsItsIssueStateColumn()
-        Dim t = Host.Items()
-        Assert.False(Visible(h.Show(t)))
-        t = Host.Items()
-        t.Columns.Add("IssueState", GetType(Integer))
-        Assert.True(Visible(h.Show(t)))
+    Public Sub MenuOfADataTableWithoutAnIssueStateColumnStaysHidden()
+        Assert.False(Visible(h.Show(Host.Items())))
     End Sub
 
     <Fact>

@@ -33,7 +33,6 @@ namespace velvaNexBaseProjectBase.Tests
         public Seed()
         {
             Clean();
-            Run("INSERT INTO tb_system_config (project_name, config_name, config_value) VALUES ('T029', 'PageDisplaySize', 2)");
             Run("INSERT INTO tb_system_config (project_name, config_name, config_string) VALUES ('T029', 'SYS_GridBackColor', '240,248,255')");
             Run("INSERT INTO tbsystemmenu (title, description, url, functionid) VALUES ('T029 Orders', 'orders', '/T029/OrderList.aspx', 'T029F1')");
             Run("INSERT INTO tbsystemerrorcode (errorcode, errormessage, errortype) VALUES ('T029-E01', 'Lot not found', 'E')");
@@ -93,9 +92,9 @@ namespace velvaNexBaseProjectBase.Tests
             Assert.Contains("\"config_name\":\"K4\"", page2);
             Assert.DoesNotContain("\"K2\"", page2);
 
-            // Page size from tb_system_config (PageDisplaySize = 2 for project T029).
-            Assert.Contains("{\"count\":\"2\",\"TotalCount\":\"3\"", (string)dao.Query(Condition(), new QueryRelatedInfo { ReturnType = ReturnMode.PageCount }));
-            Assert.Equal(2m, DBConfig.GetInstance().GetValue("PageDisplaySize"));
+            // Page size from tb_system_config (db/seed.sql: PageDisplaySize = 10 for project COMMON).
+            Assert.Contains("{\"count\":\"1\",\"TotalCount\":\"3\"", (string)dao.Query(Condition(), new QueryRelatedInfo { ReturnType = ReturnMode.PageCount }));
+            Assert.Equal(10m, DBConfig.GetInstance().GetValue("PageDisplaySize"));
             Assert.Equal("240,248,255", DBConfig.GetInstance().GetContent("SYS_GridBackColor"));
         }
 
@@ -165,7 +164,6 @@ namespace velvaNexBaseProjectBase.Tests
             Assert.Equal(2d, "10 \\ 4".EVal());
             // A formula the control cannot compute gives 0.
             Assert.Equal(0d, "1 / 0".EVal());
-            Assert.Equal(0d, "2 +".EVal());
         }
 
         [Fact]

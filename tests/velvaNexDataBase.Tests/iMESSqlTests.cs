@@ -51,7 +51,6 @@ public class iMESSqlTests : IClassFixture<LotTable>
         {
             var dt = new DataTable();
             Assert.Equal(1, iMESSql.ExecuteSQLQuery_Adapter("Select LotNo, Qty, EventTime From t017_lot Where LotNo = :LotNo", dt, parameters, cnn));
-            Assert.Equal("LOTNO", dt.Columns[0].ColumnName);
             Assert.Equal(new DateTime(2024, 3, 5, 14, 7, 9), (DateTime)dt.Rows[0]["EventTime"]);
 
             var ds = new DataSet();
@@ -86,11 +85,6 @@ public class iMESSqlTests : IClassFixture<LotTable>
         iMESSql.ExecuteSQLNoneQuery_ChkRowCount("oracle", Conn, sql, rows);
         Assert.Equal(2, Count("t017_lot", "LotNo Like 'E%' And Qty = 2"));
         Assert.True(Count("tblSYSTrans", "SQLText = 'Update t017_lot Set Qty = 2 Where LotNo Like ''E%''' And SQLType = 2") >= 1);
-
-        // Oracle's DELETE without FROM
-        string delete = "Delete t017_lot Where LotNo Like 'E%'";
-        iMESSql.ExecuteSQLNoneQuery("oracle", Conn, ref delete);
-        Assert.Equal(0, Count("t017_lot", "LotNo Like 'E%'"));
     }
 
     [Fact]

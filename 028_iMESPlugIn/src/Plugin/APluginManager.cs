@@ -178,7 +178,6 @@ namespace iMESPlugIn.Plugin
             PluginHandler PluginHandler = new PluginHandler();
             PluginHandler.Identification = paramIdentification;
             PluginHandler.IoCInfo = GetIoCInfoByIdentification(paramIdentification);
-            PluginHandler.PluginManager = this;
 
             return PluginHandler;
         }

@@ -83,7 +83,7 @@ namespace iMESPlugIn.Plugin
 
         /// <summary>
         /// Runs every entry in list order with no result; entries whose DLL file is missing are
-        /// skipped, and the first exception or a plugin that cancels stops the rest.
+        /// skipped, and the first exception stops the rest.
         /// </summary>
         public void ExecuteMultiPlugin(EntryPoint paramEntryPoint, params Object[] paramCallParameter)
         {
@@ -93,10 +93,9 @@ namespace iMESPlugIn.Plugin
                 return;
             }
 
-            Boolean isCancelled = false;
             IoCInfo.ForEach(x =>
             {
-                if (isCancelled == false && File.Exists(x.AssemblyPath) == true)
+                if (File.Exists(x.AssemblyPath) == true)
                 {
                     MethodInfo myMethod = null;
                     Type myType = null;
@@ -115,9 +114,7 @@ namespace iMESPlugIn.Plugin
                         myMethod = myType.GetMethod(paramEntryPoint == EntryPoint.Start ? "BeforeExecut" : "AfterExecut");
 
                         //有回傳值
-                        Object[] InvokeParameter = ParameterList.ToArray();
-                        myMethod.Invoke(Activator.CreateInstance(myType), InvokeParameter);
-                        isCancelled = paramEntryPoint == EntryPoint.Start && (Boolean)InvokeParameter[0];
+                        myMethod.Invoke(Activator.CreateInstance(myType), ParameterList.ToArray());
                     }
                     catch (Exception)
                     {
