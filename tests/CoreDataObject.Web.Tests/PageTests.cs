@@ -1,5 +1,4 @@
 using System;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -118,7 +117,7 @@ namespace CoreDataObject.Web.Tests
             File.WriteAllText(file, html.Replace("</body>", "<script>" + probe + "</script></body>"));
             try
             {
-                string dom = Chromium("--dump-dom", "file://" + file);
+                string dom = Chromium.Run("--dump-dom", "file://" + file);
                 string title = WebUtility.HtmlDecode(Regex.Match(dom, "<title>(.*?)</title>", RegexOptions.Singleline).Groups[1].Value);
                 string[] said = Regex.Matches(title, "\"([^\"]*)\"").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
                 Assert.Equal(3, said.Length);
@@ -127,28 +126,6 @@ namespace CoreDataObject.Web.Tests
                 Assert.Equal("true ", said[2]);
             }
             finally { File.Delete(file); }
-        }
-
-        static string Chromium(string what, string url)
-        {
-            string profile = Path.Combine(Path.GetTempPath(), "coredataobject-web-chromium-" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(profile);
-            try
-            {
-                var psi = new ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-quic --no-first-run" +
-                    " --disable-background-networking --disable-component-update --disable-sync --user-data-dir=" + profile +
-                    " --virtual-time-budget=3000 " + what + " " + url)
-                { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
-                using (var p = Process.Start(psi))
-                {
-                    p.ErrorDataReceived += (s, e) => { };
-                    p.BeginErrorReadLine();
-                    string output = p.StandardOutput.ReadToEnd();
-                    if (!p.WaitForExit(60000)) p.Kill();
-                    return output;
-                }
-            }
-            finally { Directory.Delete(profile, true); }
         }
     }
 }

@@ -50,35 +50,13 @@ namespace iMESChart.Tests
             File.WriteAllText(probe, File.ReadAllText(page).Replace("</body>", "<script>" + probeJs + "</script></body>"));
             try
             {
-                string dom = Chromium("--dump-dom", "file://" + probe);
+                string dom = Chromium.Run("--dump-dom", "file://" + probe);
                 string shots = Environment.GetEnvironmentVariable("IMESCHART_SHOTS");
                 if (!string.IsNullOrEmpty(shots))
-                    Chromium("--screenshot=" + Path.Combine(shots, new StackTrace().GetFrame(1).GetMethod().Name + ".png"), "file://" + page);
+                    Chromium.Run("--screenshot=" + Path.Combine(shots, new StackTrace().GetFrame(1).GetMethod().Name + ".png"), "file://" + page);
                 return WebUtility.HtmlDecode(Regex.Match(dom, "<title>(.*?)</title>", RegexOptions.Singleline).Groups[1].Value);
             }
             finally { File.Delete(probe); }
-        }
-
-        private static string Chromium(string what, string url)
-        {
-            string profile = Path.Combine(Path.GetTempPath(), "imeschart-chromium-" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(profile);
-            try
-            {
-                var psi = new ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-quic --no-first-run" +
-                    " --disable-background-networking --disable-component-update --disable-sync --user-data-dir=" + profile +
-                    " --window-size=800,500 --virtual-time-budget=3000 --allow-file-access-from-files " + what + " " + url)
-                { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
-                using (var p = Process.Start(psi))
-                {
-                    p.ErrorDataReceived += (s, e) => { };
-                    p.BeginErrorReadLine();
-                    string output = p.StandardOutput.ReadToEnd();
-                    if (!p.WaitForExit(60000)) p.Kill();
-                    return output;
-                }
-            }
-            finally { Directory.Delete(profile, true); }
         }
 
         /// <summary>Waits for the background delete of a page left behind (MESChart waits 500 ms).</summary>

@@ -1,6 +1,6 @@
 Imports velvaNex.DataBase
 
-''' <summary>Rows the tests make and read back, through 017 with the settings of App.config.</summary>
+''' <summary>Rows the tests make and read back, through 017 with the settings of App.config (012's and 013's tests).</summary>
 Friend Module Db
     Friend ReadOnly DbType As String = New velvaNex.Settings.AppSettings().GetDataBaseType()
     Friend ReadOnly Conn As String = New velvaNex.Settings.AppSettings().GetConnectionString(DbType)

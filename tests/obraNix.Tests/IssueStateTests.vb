@@ -1,7 +1,4 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading
 Imports COM_Kit
 Imports Npgsql
 Imports obraNix
@@ -71,46 +68,14 @@ Public Class IssueStateTests
         Assert.Same(EventArgs.Empty, got)
     End Sub
 
-    ''' <summary>The MES web service started as README says (mono AspNetHost.exe MESws port) on a free port.</summary>
-    Private Shared Function StartService(ByRef url As String) As Process
-        Dim dir = AppDomain.CurrentDomain.BaseDirectory
-        While Not File.Exists(Path.Combine(dir, "MESws", "wsInvoke.asmx"))
-            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
-        End While
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AspNetHost.exe") & """ MESws " & port) With {
-            .WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Dim p = Process.Start(psi)
-        p.StandardOutput.ReadLine()
-        Call New Thread(Sub() p.StandardOutput.ReadToEnd()) With {.IsBackground = True}.Start()
-        Call New Thread(Sub() p.StandardError.ReadToEnd()) With {.IsBackground = True}.Start()
-        url = "127.0.0.1:" & port & "/MESws"
-        For i = 0 To 60
-            Try
-                Using wc As New WebClient()
-                    wc.DownloadString("http://" & url & "/wsInvoke.asmx?WSDL")
-                End Using
-                Exit For
-            Catch ex As WebException When i < 60
-                Thread.Sleep(500)
-            End Try
-        Next
-        Return p
-    End Function
-
     <Fact>
     Public Sub IssueStateChangeGoesToTheServiceForTheSelectedRowsOfAnAllowedUser()
-        Dim wsHost As String = Nothing
-        Dim service = StartService(wsHost)
+        Dim service As New Service()
         ' LocalizeWebService reads the host from MESSeries.exe.config beside the program
         Dim config = Path.Combine(Application.StartupPath, "MESSeries.exe.config")
         Dim table = "t_" & key
         Try
-            File.WriteAllText(config, "<configuration><Environment><Production MesWebServiceHost=""" & wsHost & """ /></Environment></configuration>")
+            File.WriteAllText(config, "<configuration><Environment><Production MesWebServiceHost=""" & service.HostName & """ /></Environment></configuration>")
             Rows("Create Table " & table & " (ItemNo varchar(50), Qty integer, IssueState integer)")
             Rows("Insert Into " & table & " Values ('PO1', 5, 2), ('PO2', 6, 2), ('PO3', 7, 1)")
             Rows("Delete From tblSYSIssueStateForm Where FormName = 'frmObraNixIssue'")
@@ -141,8 +106,7 @@ Public Class IssueStateTests
             Rows("Delete From tblSYSIssueStateForm Where FormName = 'frmObraNixIssue'")
             Rows("Delete From tblUSRUserGroup Where UserNo = $1", key)
             Rows("Delete From tblSYSParameter Where ParameterType = $1", key)
-            If Not service.HasExited Then service.Kill()
-            service.WaitForExit(10000)
+            service.Dispose()
         End Try
     End Sub
 End Class
