@@ -106,7 +106,7 @@ namespace Core.DataObject
         public int ExecuteNonQuery(string sql, List<IDbDataParameter> parameters)
         {
 
-            // Stays 0 when an exception is caught below and not rethrown.
+            // Holds the number of affected rows returned by the command.
             int ret = 0;
             
             try
@@ -144,15 +144,11 @@ namespace Core.DataObject
                     AccessConnection.Close();
             
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                // Errors are rethrown only when the compilation section is absent or has
-                // debug="true". Otherwise they are dropped and the method returns 0.
-                CompilationSection compilationSection = WebConfigurationManager.GetSection("system.web/compilation") == null 
-                    ? null 
-                    : (System.Web.Configuration.CompilationSection)WebConfigurationManager.GetSection("system.web/compilation");
-                if(compilationSection == null || compilationSection.Debug)
-                    throw ex;
+                // Errors are always rethrown with their original stack trace, so callers can
+                // tell a failure from zero affected rows.
+                throw;
             }
 
             return ret;
