@@ -206,7 +206,7 @@ namespace Core.DataObject.BasedWebForm
 					if(rowID == dataRows.Length-1)
 					{
 						if(columnNumber >0)hdGroupText.Append("<td Align='CENTER' colspan='"+ columnNumber.ToString()+"'>"+ lastHeaderGroupName +"</td>");
-						else hdGroupText.Append("<td>"+ columnName +"</td>");
+						else if(isEmptyHeaderGroup) hdGroupText.Append("<td>"+ columnName +"</td>");
 					}
 					headerTextBuilder.Append("<td><span style=\"width:" + columnWitdh + "px;\">" + columnName + "</span></td>");
 					
