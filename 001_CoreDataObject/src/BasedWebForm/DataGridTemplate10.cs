@@ -329,9 +329,10 @@ namespace Core.DataObject.BasedWebForm
             dropDownList.DataTextField = textColumn;
             dropDownList.DataValueField = valueColumn;
             //insert a empty row
-            DataRow newDataRow = dataTable.NewRow();
-            dataTable.Rows.InsertAt(newDataRow, 0);
-            dropDownList.DataSource = dataTable;
+            DataTable listTable = dataTable.Copy();
+            DataRow newDataRow = listTable.NewRow();
+            listTable.Rows.InsertAt(newDataRow, 0);
+            dropDownList.DataSource = listTable;
             dropDownList.SelectedValue = ((DataRowView)dataGridItem.DataItem)[columnName].ToString();
         }
 
