@@ -161,10 +161,26 @@ namespace Core.DataObject.BasedWebForm
         public WebDataGridAudiBase(DataGrid newDataGrid,
             string newDatabaseTableName,
             string newConfigurationTableName,
-            Page newPage, Control newDetailBasedControl) : this(newDataGrid, newDatabaseTableName, newConfigurationTableName, newPage)
+            Page newPage, Control newDetailBasedControl)
         {
             detailBasedControl = newDetailBasedControl;
-           
+            dataGrid = newDataGrid;
+            tableName = newDatabaseTableName;
+            configTableName = newConfigurationTableName;
+            page = newPage;
+            InitDataObject();
+            //開發階段的Data Check
+            dataChecker.CheckData();
+
+            pageName = page.GetType().ToString() + "_";
+            initialDataGridColumnNumber = dataGrid.Columns.Count;
+            dataTable = (DataTable)page.Session[pageName + configTableName + DATA_TABLE];
+            if (dataTable == null)
+            {
+                CreateEmptyDataTable();
+                BindDataGridData(emptyDataTable);
+                page.Session[pageName + configTableName + DATA_TABLE] = null;
+            }
         }
 
         ///<summary>
@@ -281,6 +297,7 @@ namespace Core.DataObject.BasedWebForm
                 basedDataObject = new SchemaDataObject(tableName);
             }
             dataTable = basedDataObject.GetDataTableBySql(newSql);
+            page.Session[pageName + configTableName + DATA_SQL] = newSql;
             page.Session[pageName + configTableName + DATA_TABLE] = dataTable;
             //將DataTable物件塞進DataGrid物件。
             BindDataGridData(dataTable);
@@ -312,6 +329,7 @@ namespace Core.DataObject.BasedWebForm
             uiCordinator.Query(false);
             string sql = uiCordinator.ExecutedSql;
             dataTable = basedDataObject.GetDataTableBySql(sql);
+            page.Session[pageName + configTableName + DATA_SQL] = sql;
             page.Session[pageName + configTableName + DATA_TABLE] = dataTable;
             //將DataTable物件塞進DataGrid物件。
             BindDataGridData(dataTable);           
@@ -329,6 +347,7 @@ namespace Core.DataObject.BasedWebForm
         public void QueryData(DataTable newDataTable)
         {
             page.Session[pageName + configTableName + DATA_TABLE] = newDataTable;
+            page.Session[pageName + configTableName + DATA_SQL] = null;
             //將DataTable物件塞進DataGrid物件。
             BindDataGridData(newDataTable);
             if (displayDefault && newDataTable.Rows.Count > 0)
@@ -612,7 +631,8 @@ namespace Core.DataObject.BasedWebForm
             basedDataObject.ExecuteNonQuery(sql);
 
             //重新載入資料表格。
-            dataTable = basedDataObject.GetDataTableBySql("Select * From " + tableName);
+            string reloadSql = (string)page.Session[pageName + configTableName + DATA_SQL];
+            dataTable = basedDataObject.GetDataTableBySql(reloadSql ?? "Select * From " + tableName);
             page.Session[pageName + configTableName + DATA_TABLE] = dataTable;
             dataGrid.EditItemIndex = -1;
             dataGrid.DataSource = dataTable;
@@ -718,6 +738,10 @@ namespace Core.DataObject.BasedWebForm
         /// 資料表格常數。
         /// </summary>
         private const string DATA_TABLE = "DataTable";
+        /// <summary>
+        /// 查詢語法常數。
+        /// </summary>
+        private const string DATA_SQL = "DataSql";
         ///<summary>
         /// DataGrid Position的設定。
         ///<summary>
