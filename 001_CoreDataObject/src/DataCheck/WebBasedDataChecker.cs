@@ -341,9 +341,8 @@ namespace Core.DataObject.DataCheck
 			}
 			
 			Type dataType = schemaTable.Columns[i].DataType;
-			// MaxLength is -1 when the schema gives no limit, which makes every non-empty value
-			// fail as too long.
-			if(dataType==typeof(String))
+			// MaxLength is -1 when the schema gives no limit, so no length check is emitted then.
+			if(dataType==typeof(String) && schemaTable.Columns[i].MaxLength>=0)
 			{
 				script.Append("if(" + formName + "." + controlId + ".value.length>"
 					+schemaTable.Columns[i].MaxLength.ToString() + "){");
