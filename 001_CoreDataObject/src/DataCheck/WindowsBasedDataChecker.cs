@@ -170,8 +170,8 @@ namespace Core.DataObject.DataCheck
             }
         }
 		/// <summary>
-		/// With isShowError false, isError is never set, so CheckData always returns true and shows
-		/// nothing.
+		/// With isShowError false, errors are still detected and reported in the result, but nothing
+		/// is shown.
 		/// </summary>
 		private bool CheckError(bool isShowError)
 		{		
@@ -241,6 +241,7 @@ namespace Core.DataObject.DataCheck
 					//檢查是否有錯誤訊息並顯示訊息
 					if(errorSb.Length>0)
 					{
+						isError = true;
 						if(isShowError && usedErrorMethod == ShowErrorMethod.ErrorProvider)
 						{
 							this.errorMsg.Append(errorSb);
