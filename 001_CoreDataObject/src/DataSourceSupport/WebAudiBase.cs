@@ -303,45 +303,48 @@ namespace Core.DataObject.DataSourceSupport
             // The dictionary indexer throws KeyNotFoundException for a missing key. Every
             // dictionary must therefore hold this session id before it is cleared here, and a
             // second call for the same session throws.
-            object o = dictTableName[sessionID];
-            if (o != null)
-                o = null;
-            dictTableName.Remove(sessionID);
+            lock (dictLock)
+            {
+                object o = dictTableName[sessionID];
+                if (o != null)
+                    o = null;
+                dictTableName.Remove(sessionID);
 
-            o = dictBasedDataObject[sessionID];
-            if (o != null)
-                o = null;
-            dictBasedDataObject.Remove(sessionID);
+                o = dictBasedDataObject[sessionID];
+                if (o != null)
+                    o = null;
+                dictBasedDataObject.Remove(sessionID);
 
-            o = dictUiCoordinator[sessionID];
-            if (o != null)
-                o = null;
-            dictUiCoordinator.Remove(sessionID);
+                o = dictUiCoordinator[sessionID];
+                if (o != null)
+                    o = null;
+                dictUiCoordinator.Remove(sessionID);
 
-            o = dictFormView[sessionID];
-            if (o != null)
-                o = null;
-            dictFormView.Remove(sessionID);
+                o = dictFormView[sessionID];
+                if (o != null)
+                    o = null;
+                dictFormView.Remove(sessionID);
 
-            o = dictGridViewQuerySql[sessionID];
-            if (o != null)
-                o = null;
-            dictGridViewQuerySql.Remove(sessionID);
+                o = dictGridViewQuerySql[sessionID];
+                if (o != null)
+                    o = null;
+                dictGridViewQuerySql.Remove(sessionID);
 
-            o = dictDataChecker[sessionID];
-            if (o != null)
-                o = null;
-            dictDataChecker.Remove(sessionID);
+                o = dictDataChecker[sessionID];
+                if (o != null)
+                    o = null;
+                dictDataChecker.Remove(sessionID);
 
-            o = dictBasedPage[sessionID];
-            if (o != null)
-                o = null;
-            dictBasedPage.Remove(sessionID);
+                o = dictBasedPage[sessionID];
+                if (o != null)
+                    o = null;
+                dictBasedPage.Remove(sessionID);
 
-            o = dictIsUsingListQuerySql[sessionID];
-            if (o != null)
-                o = null;
-            dictIsUsingListQuerySql.Remove(sessionID);
+                o = dictIsUsingListQuerySql[sessionID];
+                if (o != null)
+                    o = null;
+                dictIsUsingListQuerySql.Remove(sessionID);
+            }
         }
         #region 成員：欄位
 
@@ -353,6 +356,10 @@ namespace Core.DataObject.DataSourceSupport
         /// 存取  資料庫資料表名稱(Dictionary)
         /// </summary>
         static Dictionary<string, string> dictTableName = new Dictionary<string, string>();
+        /// <summary>
+        /// 同步寫入各 Dictionary 用的物件
+        /// </summary>
+        private static readonly object dictLock = new object();
         /// <summary>
         /// 存取  SchemaDataObject(Dictionary)
         /// </summary>
@@ -417,14 +424,17 @@ namespace Core.DataObject.DataSourceSupport
             inSessionID = sessionID;
             // No list SQL is given here, so the flag is false and any earlier list SQL for this
             // session is dropped.
-            if (dictIsUsingListQuerySql.ContainsKey(sessionID))
-                dictIsUsingListQuerySql[sessionID] = false;
-            else
-                dictIsUsingListQuerySql.Add(sessionID, false);
-            if (dictGridViewQuerySql.ContainsKey(sessionID))
-                dictGridViewQuerySql[sessionID] = null;
-            else
-                dictGridViewQuerySql.Add(sessionID, null);
+            lock (dictLock)
+            {
+                if (dictIsUsingListQuerySql.ContainsKey(sessionID))
+                    dictIsUsingListQuerySql[sessionID] = false;
+                else
+                    dictIsUsingListQuerySql.Add(sessionID, false);
+                if (dictGridViewQuerySql.ContainsKey(sessionID))
+                    dictGridViewQuerySql[sessionID] = null;
+                else
+                    dictGridViewQuerySql.Add(sessionID, null);
+            }
             Initial(newDatabaseTableName, newFormView, newBasedPage);
         }
         /// <summary>
@@ -440,22 +450,25 @@ namespace Core.DataObject.DataSourceSupport
             // This constructor skips Initial. No table name, data object, coordinator or data
             // checker is stored for the session, so the query and save methods depend on entries
             // made earlier.
-            if (dictFormView.ContainsKey(sessionID))
-                dictFormView[sessionID] = newFormView;
-            else
-                dictFormView.Add(sessionID, newFormView);
-            if (dictBasedPage.ContainsKey(sessionID))
-                dictBasedPage[sessionID] = newBasedPage;
-            else
-                dictBasedPage.Add(sessionID, newBasedPage);
-            if (dictIsUsingListQuerySql.ContainsKey(sessionID))
-                dictIsUsingListQuerySql[sessionID] = false;
-            else
-                dictIsUsingListQuerySql.Add(sessionID, false);
-            if (dictGridViewQuerySql.ContainsKey(sessionID))
-                dictGridViewQuerySql[sessionID] = null;
-            else
-                dictGridViewQuerySql.Add(sessionID, null);
+            lock (dictLock)
+            {
+                if (dictFormView.ContainsKey(sessionID))
+                    dictFormView[sessionID] = newFormView;
+                else
+                    dictFormView.Add(sessionID, newFormView);
+                if (dictBasedPage.ContainsKey(sessionID))
+                    dictBasedPage[sessionID] = newBasedPage;
+                else
+                    dictBasedPage.Add(sessionID, newBasedPage);
+                if (dictIsUsingListQuerySql.ContainsKey(sessionID))
+                    dictIsUsingListQuerySql[sessionID] = false;
+                else
+                    dictIsUsingListQuerySql.Add(sessionID, false);
+                if (dictGridViewQuerySql.ContainsKey(sessionID))
+                    dictGridViewQuerySql[sessionID] = null;
+                else
+                    dictGridViewQuerySql.Add(sessionID, null);
+            }
         }
         /// <summary>
         /// Constructor
@@ -471,14 +484,17 @@ namespace Core.DataObject.DataSourceSupport
             inSessionID = sessionID;
             // With the flag true and no SQL yet, ListQuerySql must be set before Query(sessionID)
             // is called, or that call throws.
-            if (dictIsUsingListQuerySql.ContainsKey(sessionID))
-                dictIsUsingListQuerySql[sessionID] = newIsUseListQuerySql;
-            else
-                dictIsUsingListQuerySql.Add(sessionID, newIsUseListQuerySql);
-            if (dictGridViewQuerySql.ContainsKey(sessionID))
-                dictGridViewQuerySql[sessionID] = null;
-            else
-                dictGridViewQuerySql.Add(sessionID, null);
+            lock (dictLock)
+            {
+                if (dictIsUsingListQuerySql.ContainsKey(sessionID))
+                    dictIsUsingListQuerySql[sessionID] = newIsUseListQuerySql;
+                else
+                    dictIsUsingListQuerySql.Add(sessionID, newIsUseListQuerySql);
+                if (dictGridViewQuerySql.ContainsKey(sessionID))
+                    dictGridViewQuerySql[sessionID] = null;
+                else
+                    dictGridViewQuerySql.Add(sessionID, null);
+            }
             Initial(newDatabaseTableName, newFormView, newBasedPage);
         }
         /// <summary>
@@ -495,14 +511,17 @@ namespace Core.DataObject.DataSourceSupport
             inSessionID = sessionID;
             // Passing list SQL always turns the flag on. A null or empty string here still makes
             // Query(sessionID) throw until ListQuerySql is set.
-            if (dictIsUsingListQuerySql.ContainsKey(sessionID))
-                dictIsUsingListQuerySql[sessionID] = true;
-            else
-                dictIsUsingListQuerySql.Add(sessionID, true);
-            if (dictGridViewQuerySql.ContainsKey(sessionID))
-                dictGridViewQuerySql[sessionID] = newListQuerySql;
-            else
-                dictGridViewQuerySql.Add(sessionID, newListQuerySql);
+            lock (dictLock)
+            {
+                if (dictIsUsingListQuerySql.ContainsKey(sessionID))
+                    dictIsUsingListQuerySql[sessionID] = true;
+                else
+                    dictIsUsingListQuerySql.Add(sessionID, true);
+                if (dictGridViewQuerySql.ContainsKey(sessionID))
+                    dictGridViewQuerySql[sessionID] = newListQuerySql;
+                else
+                    dictGridViewQuerySql.Add(sessionID, newListQuerySql);
+            }
             Initial(newDatabaseTableName, newFormView, newBasedPage);
         }
         #endregion
@@ -526,7 +545,8 @@ namespace Core.DataObject.DataSourceSupport
             {
                 if (inSessionID == null || inSessionID.Equals(""))
                     throw new WebAudiBaseException("SessionID not set!");
-                dictGridViewQuerySql[inSessionID] = value;
+                lock (dictLock)
+                    dictGridViewQuerySql[inSessionID] = value;
             }
         }
         /// <summary>
@@ -544,7 +564,8 @@ namespace Core.DataObject.DataSourceSupport
             {
                 if (inSessionID == null || inSessionID.Equals(""))
                     throw new WebAudiBaseException("SessionID not set!");
-                dictBasedDataObject[inSessionID] = value;
+                lock (dictLock)
+                    dictBasedDataObject[inSessionID] = value;
             }
         }
         /// <summary>
@@ -631,22 +652,25 @@ namespace Core.DataObject.DataSourceSupport
 
             // The table name, form view and page must be stored before InitDataObject, which reads
             // all three from the dictionaries.
-            if (dictTableName.ContainsKey(sessionID))
-                dictTableName[sessionID] = newDatabaseTableName;
-            else
-                dictTableName.Add(sessionID, newDatabaseTableName);
-            if (dictFormView.ContainsKey(sessionID))
-                dictFormView[sessionID] = newFormView;
-            else
-                dictFormView.Add(sessionID, newFormView);
-            if (dictBasedPage.ContainsKey(sessionID))
-                dictBasedPage[sessionID] = newBasedPage;
-            else
-                dictBasedPage.Add(sessionID, newBasedPage);
+            lock (dictLock)
+            {
+                if (dictTableName.ContainsKey(sessionID))
+                    dictTableName[sessionID] = newDatabaseTableName;
+                else
+                    dictTableName.Add(sessionID, newDatabaseTableName);
+                if (dictFormView.ContainsKey(sessionID))
+                    dictFormView[sessionID] = newFormView;
+                else
+                    dictFormView.Add(sessionID, newFormView);
+                if (dictBasedPage.ContainsKey(sessionID))
+                    dictBasedPage[sessionID] = newBasedPage;
+                else
+                    dictBasedPage.Add(sessionID, newBasedPage);
 
-            // The data checker registers the client-side checkData script. It depends on the data
-            // object, form view and form id set up just before.
-            InitDataObject(sessionID);
+                // The data checker registers the client-side checkData script. It depends on the data
+                // object, form view and form id set up just before.
+                InitDataObject(sessionID);
+            }
             dictDataChecker[sessionID].CheckData();
         }
         /// <summary>
@@ -712,19 +736,29 @@ namespace Core.DataObject.DataSourceSupport
             // columns.
             if (dictIsUsingListQuerySql[sessionID] && dictGridViewQuerySql[sessionID] != null && !dictGridViewQuerySql[sessionID].Equals(""))
             {
-                // Everything after the first "where" that follows the last "from " is cut off, and
-                // a condition that always holds is appended. Example: "SELECT a, b FROM t WHERE x
-                // = 1" becomes "select a, b from t  where 1 <> 2 ". Only the columns of the result
-                // are used, never its rows.
+                // The condition of the outer "where" is dropped, and a condition that always holds
+                // is put before any outer group, having or order clause. Example: "SELECT a, b FROM
+                // t WHERE x = 1" becomes "select a, b from t  where 1 <> 2 ". Only the columns of
+                // the result are used, never its rows.
                 string sql = dictGridViewQuerySql[sessionID].ToLower();
-                int fromIndex = sql.LastIndexOf("from ");
-                int whereIndex = sql.IndexOf("where", fromIndex);
-                // A value of zero or less means no "where" was found after the "from", so the text
-                // is kept whole before the condition is appended.
-                if (whereIndex > 0)
+                int fromIndex = FindTopLevelWord(sql, "from", 0);
+                int whereIndex = FindTopLevelWord(sql, "where", fromIndex);
+                int tailIndex = -1;
+                foreach (string word in new string[] { "group", "having", "order" })
+                {
+                    int index = FindTopLevelWord(sql, word, fromIndex);
+                    if (index >= 0 && (tailIndex < 0 || index < tailIndex))
+                        tailIndex = index;
+                }
+                string tail = tailIndex >= 0 ? " " + sql.Substring(tailIndex) : "";
+                // A negative value means the clause was not found outside parentheses after the
+                // "from", so the text is kept whole before the condition is appended.
+                if (whereIndex >= 0 && (tailIndex < 0 || whereIndex < tailIndex))
                     sql = sql.Substring(0, whereIndex);
+                else if (tailIndex >= 0)
+                    sql = sql.Substring(0, tailIndex);
 
-                DataTable schemaTable = dictBasedDataObject[sessionID].GetDataTableBySql(sql + " where 1 <> 2 ");
+                DataTable schemaTable = dictBasedDataObject[sessionID].GetDataTableBySql(sql + " where 1 <> 2 " + tail);
                 foreach (DataColumn col in schemaTable.Columns)
                 {
                     DataColumn newCol = new DataColumn(col.ColumnName, col.DataType);
@@ -752,6 +786,27 @@ namespace Core.DataObject.DataSourceSupport
             DataRow dr = dt.NewRow();
             dt.Rows.Add(dr);
             return dt;
+        }
+        /// <summary>
+        /// 尋找不在括號內的關鍵字位置，找不到為 -1
+        /// </summary>
+        private static int FindTopLevelWord(string sql, string word, int start)
+        {
+            int depth = 0;
+            for (int i = 0; i < sql.Length; i++)
+            {
+                char c = sql[i];
+                if (c == '(')
+                    depth++;
+                else if (c == ')')
+                    depth--;
+                else if (depth == 0 && i >= start && i + word.Length <= sql.Length
+                    && string.CompareOrdinal(sql, i, word, 0, word.Length) == 0
+                    && (i == 0 || !(char.IsLetterOrDigit(sql[i - 1]) || sql[i - 1] == '_'))
+                    && (i + word.Length == sql.Length || !(char.IsLetterOrDigit(sql[i + word.Length]) || sql[i + word.Length] == '_')))
+                    return i;
+            }
+            return -1;
         }
         /// <summary>
         /// 依 key 值查詢，無 key 值時回傳空白資料表
