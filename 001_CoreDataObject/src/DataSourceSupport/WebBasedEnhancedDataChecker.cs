@@ -320,7 +320,7 @@ using Core.DataObject.DataCheck;
 
             Type colType = schemaTable.Columns[i].DataType;                      
             //判別欄位長度
-            if (colType == typeof(string))
+            if (colType == typeof(string) && schemaTable.Columns[i].MaxLength != -1)
             {
                 string fieldLengthTooLong;
                 if(rm==null)
@@ -353,7 +353,7 @@ using Core.DataObject.DataCheck;
                 script.Append(JavaScriptCheckNumber(schemaTable.Columns[i].ColumnName, controlId));
                 isError = true;
             }
-            else if (colType == typeof(DateTime))
+            if (colType == typeof(DateTime) || isCheckDate)
             {
                 // An empty date field skips ValidateDate, so an optional date may be left blank. A
                 // required one is caught by the not-null check above.
