@@ -187,8 +187,8 @@ namespace Core.DataObject.DataSourceSupport
         {
             StringBuilder sqlSB = new StringBuilder();
             StringBuilder orderSB = new StringBuilder();
-            newQuerySql = newQuerySql.ToUpper();
-            int order=newQuerySql.IndexOf("ORDER BY");
+            string upperQuerySql = newQuerySql.ToUpperInvariant();
+            int order=upperQuerySql.IndexOf("ORDER BY", StringComparison.Ordinal);
             if (order>0)
             {
                 sqlSB.Append(newQuerySql.Substring(0, order));
@@ -328,7 +328,7 @@ namespace Core.DataObject.DataSourceSupport
                 try
                 {
                     int retNum = this.schemaDataObject.ExecuteNonQuery(usedExecutedSql);
-                    if (retNum <  0)
+                    if (retNum <= 0)
                     {
                         throw new UiCordinatorException("No data affected! sql=" + usedExecutedSql);                      
                     }
@@ -438,7 +438,7 @@ namespace Core.DataObject.DataSourceSupport
             }
             else if(dataType==typeof(DateTime))
             {
-                return columnName + " = '" + Convert.ToDateTime(value).ToString("yyyy/MM/dd HH:mm:ss") + "' AND ";
+                return columnName + " = '" + Convert.ToDateTime(value).ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture) + "' AND ";
             }
             string number = FormatSqlNumber(value, dataType);
             if (number != null)
