@@ -304,9 +304,8 @@ namespace Core.DataObject
                 catch (Exception ex)
                 {
                     System.Threading.Thread.Sleep(100);
-                    // When paramRepeatCount is below 3, the final failure is swallowed and 0 is
-                    // returned.
-                    if (i == 3) throw ex;
+                    // When paramRepeatCount is below 3, the final failure is rethrown as it is.
+                    if (i == 3 || i == paramRepeatCount) throw ex;
                 }
             }
 
@@ -1282,7 +1281,8 @@ namespace Core.DataObject
 
                 mSQL.Length = 0;
                 // The "WHERE 1 = 1" lets each key condition begin with AND. If no key column has a
-                // value, the UPDATE has no narrowing condition.
+                // value, the UPDATE is refused.
+                if (mPKColumn.Length == 0) throw new Exception("PK欄位：必須要有設定資料!!");
                 mSQL.Append("UPDATE " + mTableName + " SET " + mColumn.Substring(1) + " WHERE 1 = 1 " + mPKColumn + "\n");
                 mParamList.AddRange(mPKParamList);
 
@@ -1390,6 +1390,7 @@ namespace Core.DataObject
                     {
                         try
                         {
+                            if (PKColumn.Length == 0) throw new Exception("PK欄位：必須要有設定資料!!");
                             CommandText.Append("UPDATE " + TableName + " SET " + Column.Substring(1) + " WHERE 1 = 1 " + PKColumn + ";\n");
                         }
                         catch (Exception e)
@@ -1514,8 +1515,8 @@ namespace Core.DataObject
                 }
 
                 mSQL.Length = 0;
-                // As with UPDATE, if no condition is collected, the statement is "WHERE 1 = 1"
-                // alone.
+                // As with UPDATE, if no condition is collected, the statement is refused.
+                if (mPKColumn.Length == 0) throw new Exception("PK欄位：必須要有設定資料!!");
                 mSQL.Append("DELETE FROM " + mTableName + " WHERE 1 = 1 " + mPKColumn + "\n");
 
                 return ExecuteNonQuery(mSQL.ToString(), mParamList, 3, paramIsSaveLog);
