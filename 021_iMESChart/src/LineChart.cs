@@ -349,12 +349,12 @@ namespace iMESChart
             [Description("數據的時間")]
             public DateTime Time { get; set; }
             /// <summary>
-            /// Writes a JavaScript pair of [time, value]; the value is not escaped, so a single
-            /// quote inside it ends the string early.
+            /// Writes a JavaScript pair of [time, value]; the value is escaped for a
+            /// single-quoted JavaScript string literal.
             /// </summary>
             public override string Serialization(Dictionary<string, object> setting)
             {
-                return string.Format("['{0}','{1}']", this.Time.ToString(this.TimeFormat), this.Value);
+                return string.Format("['{0}','{1}']", this.Time.ToString(this.TimeFormat), Common.Escape(this.Value ?? ""));
             }
 
             [Description("時間的格式化字串")]
