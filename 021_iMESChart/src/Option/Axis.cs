@@ -667,7 +667,7 @@ namespace iMESChart.Option
         public double Opacity { get; set; } = int.MinValue;
         [Description("圆角半径，单位px,部分Option不支援")]
         [DefaultValue((double)int.MinValue)]
-        [Serialization(true, SerializationType.isNumber_0To1, "borderRadius")]
+        [Serialization(true, SerializationType.isNumber_Positive, "borderRadius")]
         public double BorderRadius { get; set; } = int.MinValue;
         [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private Color? _Color = null;
