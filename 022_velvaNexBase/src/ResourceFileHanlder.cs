@@ -155,8 +155,8 @@ namespace velvaNex.Base
                 if (TempLanguageMode != "")
                     TempLanguageMode = TempLanguageMode.Substring(1);
 
-                sResourceFile = TempFile.Split(new char[] { '|' });
-                sLanguageMode = TempLanguageMode.Split(new char[] { '|' });
+                sResourceFile = TempFile.Split(new char[] { '|' }, StringSplitOptions.RemoveEmptyEntries);
+                sLanguageMode = TempLanguageMode.Split(new char[] { '|' }, StringSplitOptions.RemoveEmptyEntries);
 
                 //冒泡排序
                 for (int i = 0; i <= sLanguageMode.Length - 2; i++)
