@@ -106,11 +106,26 @@ namespace iMESPlugIn.Plugin
             List<Type> TypeList = null;
             string InterfaceName = InterfaceType.Name;
 
-            myDll = Assembly.LoadFile(paramAssemblyFile.FullName);
+            try
+            {
+                myDll = Assembly.LoadFile(paramAssemblyFile.FullName);
+            }
+            catch (BadImageFormatException)
+            {
+                return;
+            }
             // Matches interfaces by simple name only, so an interface with the same name from
-            // another namespace also matches. GetTypes throws if any type in the DLL cannot be
-            // loaded.
-            TypeList = myDll.GetTypes().Where(x => x.GetInterfaces().Select(i => i.Name).ToArray().Contains(InterfaceName)).ToList();
+            // another namespace also matches. Types in the DLL that cannot be loaded are skipped.
+            Type[] AllTypes;
+            try
+            {
+                AllTypes = myDll.GetTypes();
+            }
+            catch (ReflectionTypeLoadException ex)
+            {
+                AllTypes = ex.Types.Where(t => t != null).ToArray();
+            }
+            TypeList = AllTypes.Where(x => !x.IsAbstract && x.GetInterfaces().Select(i => i.Name).ToArray().Contains(InterfaceName)).ToList();
             if (TypeList == null) return;
 
             //取得所有類別，展開比對
