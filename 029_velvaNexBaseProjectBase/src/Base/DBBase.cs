@@ -471,6 +471,7 @@ AND {2} * {3}";
 
                 foreach (PropertyInfo CDO_RuntimeProperty in AssemblyType.GetProperties())
                 {
+                    CDOAttr = null;
                     #region @取得屬性
                     foreach (object CDO_ObjectAttributes in CDO_RuntimeProperty.GetCustomAttributes(false))
                     {
@@ -482,7 +483,7 @@ AND {2} * {3}";
                     }
                     #endregion
                     //確認欄位是否要寫入DB
-                    if (CDOAttr.DBColumn == false)
+                    if (CDOAttr == null || CDOAttr.DBColumn == false)
                     {
                         continue;
                     }
@@ -513,15 +514,15 @@ AND {2} * {3}";
                             || (CDO_RuntimeProperty.PropertyType == typeof(ulong) || CDO_RuntimeProperty.PropertyType == typeof(ulong?))
                         )
                     {
-                        SetWhereConditionByInt(CDO_RuntimeProperty.Name, ref paramCommand, ParamList, Value, CDOAttr);
+                        SetWhereConditionByInt(CDOAttr.ColumnName, ref paramCommand, ParamList, Value, CDOAttr);
                     }
                     else if (CDOAttr.DBColumn && (CDO_RuntimeProperty.PropertyType == typeof(string) || CDO_RuntimeProperty.PropertyType == typeof(char)))
                     {
-                        SetWhereConditionByStr(CDO_RuntimeProperty.Name, ref paramCommand, ParamList, Value, CDOAttr);
+                        SetWhereConditionByStr(CDOAttr.ColumnName, ref paramCommand, ParamList, Value, CDOAttr);
                     }
                     else if (CDO_RuntimeProperty.PropertyType == typeof(System.DateTime))
                     {
-                        SetWhereConditionByDate(CDO_RuntimeProperty.Name, ref paramCommand, ParamList, Value, CDOAttr);
+                        SetWhereConditionByDate(CDOAttr.ColumnName, ref paramCommand, ParamList, Value, CDOAttr);
                     }
                 }
                 //子類實作(是否有需要多SQL參數。若有則實作該方法)
@@ -598,7 +599,7 @@ AND {2} * {3}";
         /// <param name="paramValue"></param>
         protected void SetWhereConditionByDate(string paramColumnName, ref StringBuilder paramCommand, List<IDbDataParameter> paramList, object paramValue, CDOAttribute paramCDOAttr)
         {
-            if (paramValue == null || paramValue.ToString() == "0") return;
+            if (paramValue == null || paramValue.ToString() == "0" || (paramValue is DateTime && (DateTime)paramValue == DateTime.MinValue)) return;
             paramCommand.AppendLine("AND " + paramColumnName + " = " + Mark + paramColumnName + " ");
             paramList.Add(Base_GetDbParamInstance(Mark + paramColumnName, paramValue));
         }
