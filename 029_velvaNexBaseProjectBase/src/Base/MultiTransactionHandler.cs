@@ -13,23 +13,23 @@ namespace velvaNex.Base.ProjectBase.Base
     public class MultiTransactionHandler : IDisposable
     {
         /// <summary>
-        /// Shared by every instance and summed from worker threads, so it is only changed through
+        /// Summed from worker threads, so it is only changed through
         /// Interlocked.
         /// </summary>
-        private static int TotalTransactionCount = 0;
+        private int TotalTransactionCount = 0;
 
-        private static DBBaseClassbyMSSQL DBTransaction = null;
+        private DBBaseClassbyMSSQL DBTransaction = null;
 
         /// <summary>
         /// Counts batches queued but not yet finished. Flush polls it until it reaches zero.
         /// </summary>
-        private static int TransactionFlag = 0;
+        private int TransactionFlag = 0;
 
         /// <summary>
-        /// Static and cleared by every constructor, so a second handler created while batches are
-        /// running also drops the first one's errors.
+        /// Belongs to this handler and is cleared by its constructor, so other handlers keep
+        /// their own errors.
         /// </summary>
-        private static Queue<Exception> ErrorQueue = new Queue<Exception>();
+        private Queue<Exception> ErrorQueue = new Queue<Exception>();
 
         private StringBuilder CommandText = null;
 
@@ -37,7 +37,7 @@ namespace velvaNex.Base.ProjectBase.Base
 
         public MultiTransactionHandler(int paramSingleTransactionMaxBuffer)
         {
-            // Replaces the static connection for every instance, not just this one.
+            // Each instance has its own connection.
             DBTransaction = new DBBaseClassbyMSSQL();
             this.CommandText = new StringBuilder();
             this.SingleTransactionMaxBuffer = paramSingleTransactionMaxBuffer;
