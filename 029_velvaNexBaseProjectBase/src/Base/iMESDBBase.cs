@@ -354,6 +354,7 @@ AND {2} * {3}";
                 cdoType = paramCDO.GetType();
                 foreach (PropertyInfo p in cdoType.GetProperties())
                 {
+                    cAttr = null;
                     foreach (object o in p.GetCustomAttributes(false))
                     {
                         if (o is CDOAttribute)
@@ -363,7 +364,7 @@ AND {2} * {3}";
                         }
                     }
 
-                    if (!cAttr.DBColumn)
+                    if (cAttr == null || !cAttr.DBColumn)
                         continue;
 
                     colValue = p.GetValue(paramCDO, null);
@@ -399,7 +400,7 @@ AND {2} * {3}";
                     {
                         SetWhereConditionByStr(p.Name, ref paramCommand, paramList, colValue, cAttr);
                     }
-                    else if (p.PropertyType == typeof(DateTime))
+                    else if (p.PropertyType == typeof(DateTime) && (DateTime)colValue != DateTime.MinValue)
                     {
                         SetWhereConditionByDate(p.Name, ref paramCommand, paramList, colValue, cAttr);
                     }
