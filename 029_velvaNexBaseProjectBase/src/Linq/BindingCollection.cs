@@ -118,9 +118,13 @@ namespace velvaNex.Base.ProjectBase.Linq
             object yValue = y.GetType().GetProperty(this.property.Name).GetValue(y, null);
 
             int result;
-            // Comparison order is IComparable on x first, then equality, then comparison of the
-            // two ToString texts.
-            if (xValue is IComparable)
+            // Null values sort first; otherwise comparison order is IComparable on x first, then
+            // equality, then comparison of the two ToString texts.
+            if (xValue == null || yValue == null)
+            {
+                result = xValue == null ? (yValue == null ? 0 : -1) : 1;
+            }
+            else if (xValue is IComparable)
             {
                 result = ((IComparable)xValue).CompareTo(yValue);
             }
