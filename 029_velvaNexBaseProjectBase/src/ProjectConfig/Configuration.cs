@@ -100,9 +100,13 @@ namespace velvaNex.Base.ProjectBase.ProjectConfig
 
                 try
                 {
-                    // GetConfigurationData would spin forever here, because this method has
-                    // already set the flag; it gets past only if the flag is cleared elsewhere.
-                    if (ConfigurationData == null) GetConfigurationData();
+                    // The data is loaded directly here, because GetConfigurationData would wait
+                    // on the flag this method has already set.
+                    if (ConfigurationData == null)
+                    {
+                        PublicUtility.GetInstance().ResetDataSet(ref ConfigurationData);
+                        ConfigurationData.ReadXml(XML_CONFIG_PATH);
+                    }
 
                     if (ConfigurationData == null) GetConfigurationData();
 
@@ -144,7 +148,11 @@ namespace velvaNex.Base.ProjectBase.ProjectConfig
                 CheckUseConfigFlag = true;
                 try
                 {
-                    if (ConfigurationData == null) GetConfigurationData();
+                    if (ConfigurationData == null)
+                    {
+                        PublicUtility.GetInstance().ResetDataSet(ref ConfigurationData);
+                        ConfigurationData.ReadXml(XML_CONFIG_PATH);
+                    }
 
                     if (ConfigurationData == null) GetConfigurationData();
 
