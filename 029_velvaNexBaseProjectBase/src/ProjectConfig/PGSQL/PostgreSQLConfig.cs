@@ -68,9 +68,8 @@ namespace velvaNex.Base.ProjectBase.ProjectConfig.PGSQL
             // shared settings use project name COMMON.
             CommandText.AppendLine("WHERE project_name = 'COMMON' OR project_name = N'" + PublicUtility.ProjectName + "' ");
 
-            // Defaults the ordering, so COMMON rows come before the project's rows when its name
-            // sorts later.
-            if (paramInfo.OrderBy == null || paramInfo.OrderBy.Trim() == "") paramInfo.OrderBy = "project_name, config_name";
+            // Defaults the ordering, so the project's rows come before COMMON rows.
+            if (paramInfo.OrderBy == null || paramInfo.OrderBy.Trim() == "") paramInfo.OrderBy = "project_name = 'COMMON', config_name";
 
             return base.Base_GetMultiTypeData<CDOtb_system_config>(CommandText, Params, paramInfo);
         }
@@ -114,28 +113,31 @@ namespace velvaNex.Base.ProjectBase.ProjectConfig.PGSQL
         /// </summary>
         public void GetConfigurationData()
         {
-            while (CheckUseConfigFlag)
+            lock (UtilityLock)
             {
-                System.Threading.Thread.Sleep(100);
-            }
+                while (CheckUseConfigFlag)
+                {
+                    System.Threading.Thread.Sleep(100);
+                }
 
-            CheckUseConfigFlag = true;
+                CheckUseConfigFlag = true;
 
-            DAOtb_system_config dao = new DAOtb_system_config();
+                DAOtb_system_config dao = new DAOtb_system_config();
 
-            try
-            {
-                // Cleared first, so a failed query leaves ConfigData null and the next getter
-                // reloads.
-                ConfigData = null;
-                ConfigData = (List<CDOtb_system_config>)dao.QueryByCurrentProject(new QueryRelatedInfo() { PageNum = 0, ReturnType = ReturnMode.List });
+                try
+                {
+                    // Cleared first, so a failed query leaves ConfigData null and the next getter
+                    // reloads.
+                    ConfigData = null;
+                    ConfigData = (List<CDOtb_system_config>)dao.QueryByCurrentProject(new QueryRelatedInfo() { PageNum = 0, ReturnType = ReturnMode.List });
 
-                // Throws if any config_name is null.
-                KeyList = ConfigData.AsEnumerable().Select(x => x.config_name.ToString()).ToList();
-            }
-            finally
-            {
-                CheckUseConfigFlag = false;
+                    // Throws if any config_name is null.
+                    KeyList = ConfigData.AsEnumerable().Select(x => x.config_name.ToString()).ToList();
+                }
+                finally
+                {
+                    CheckUseConfigFlag = false;
+                }
             }
         }
 
@@ -146,8 +148,8 @@ namespace velvaNex.Base.ProjectBase.ProjectConfig.PGSQL
         /// <returns>回傳的值</returns>
         public decimal GetValue(string paramKey)
         {
-            // Lock on the key string only serialises callers that pass the same instance.
-            lock (paramKey)
+            // One shared lock serialises all readers and reloads.
+            lock (UtilityLock)
             {
                 while (CheckUseConfigFlag)
                 {
@@ -192,7 +194,7 @@ namespace velvaNex.Base.ProjectBase.ProjectConfig.PGSQL
         /// <returns>回傳的值</returns>
         public string GetContent(string paramKey)
         {
-            lock (paramKey)
+            lock (UtilityLock)
             {
                 while (CheckUseConfigFlag)
                 {
@@ -229,7 +231,7 @@ namespace velvaNex.Base.ProjectBase.ProjectConfig.PGSQL
 
         public bool Contains(string paramKey)
         {
-            lock (paramKey)
+            lock (UtilityLock)
             {
                 while (CheckUseConfigFlag)
                 {
