@@ -34,6 +34,8 @@ namespace velvaNex.Base.ProjectBase.ProjectException.MSSQL
         /// exception is ever saved.
         /// </summary>
         private DBBase DataObject = new DBBase();
+        private readonly object HandlerLock = new object();
+        private bool IsClearServiceStarted = false;
 
         /// <summary>
         /// 異常處理
@@ -76,14 +78,16 @@ namespace velvaNex.Base.ProjectBase.ProjectException.MSSQL
         {
             string ExceptionURL = "?";
 
-            // Error code is the session ID followed by the timestamp to fractions of a second.
-            ErrorCode = paramPage.Session.SessionID + DateTime.Now.ToString("yyyyMMddHHmmssfffff");
-            HandlerException(paramException, paramFunctionName, true);
-            ExceptionURL = paramPage.Request.Url.AbsoluteUri.IndexOf("?") < 0 ? "?" : "&";
+            lock (HandlerLock)
+            {
+                // Error code is the session ID followed by the timestamp to fractions of a second.
+                ErrorCode = paramPage.Session.SessionID + DateTime.Now.ToString("yyyyMMddHHmmssfffff");
+                HandlerException(paramException, paramFunctionName, false);
+                ExceptionURL = paramPage.Request.Url.AbsoluteUri.IndexOf("?") < 0 ? "?" : "&";
 
-            // Shows the shared ExceptionData, which another thread handling a different exception
-            // may have replaced.
-            if (paramShowMessage) ScriptUtility.GetInstance().ShowMessageBox(paramPage, ExceptionData.ToString(), null);
+                // Shows the shared ExceptionData, read while the handler lock is held.
+                if (paramShowMessage) ScriptUtility.GetInstance().ShowMessageBox(paramPage, ExceptionData.ToString(), null);
+            }
         }
 
         /// <summary>
@@ -134,9 +138,9 @@ namespace velvaNex.Base.ProjectBase.ProjectException.MSSQL
         /// <param name="ShowMessageBox">是否秀出訊息對話窗，提供給非使用者互動介面物件(Web Service,DAO,DBBase)使用後可取得Message欄位.</param>
         public void HandlerException(Exception paramException, string paramFunctionName, bool paramShowStackTrace)
         {
-            // Lock is per exception object; calls on different exceptions still race on the shared
-            // builders.
-            lock (paramException)
+            // Lock is shared by all calls on this instance, so the shared builders are used by one
+            // call at a time.
+            lock (HandlerLock)
             {
                 ExceptionData.Length = 0;
                 CommandText.Length = 0;
@@ -193,8 +197,15 @@ namespace velvaNex.Base.ProjectBase.ProjectException.MSSQL
         {
             if (!IS_SAVE_DB) return;
 
-            // Foreground thread with an endless loop; each call starts another one.
+            lock (HandlerLock)
+            {
+                if (IsClearServiceStarted) return;
+                IsClearServiceStarted = true;
+            }
+
+            // Background thread with an endless loop; started only once.
             Thread ClearOverdueDataThread = new Thread(HandleClearOverdueData);
+            ClearOverdueDataThread.IsBackground = true;
             ClearOverdueDataThread.Start();
         }
 
@@ -202,7 +213,14 @@ namespace velvaNex.Base.ProjectBase.ProjectException.MSSQL
         {
             while (true)
             {
-                ClearOverdueData();
+                try
+                {
+                    ClearOverdueData();
+                }
+                catch (Exception ex)
+                {
+                    Console.WriteLine(ex.ToString());
+                }
                 // Sleeps 24 hours (86400000 ms) after each purge; the first purge is immediate.
                 Thread.Sleep(86400000);
             }
