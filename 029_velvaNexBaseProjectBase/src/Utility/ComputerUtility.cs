@@ -267,8 +267,8 @@ namespace velvaNex.Base.ProjectBase.Utility
         /// <param name="paramMin"></param>
         public void Reboot(int paramMin)
         {
-            // The number is appended as given, for example 5 gives "/r /t 5".
-            StartProcess("shutdown.exe", "/r /t " + paramMin);
+            // The minutes are converted to seconds, for example 5 gives "/r /t 300".
+            StartProcess("shutdown.exe", "/r /t " + (paramMin * 60));
         }
         /// <summary>
         /// 用shutdown命令关机
@@ -277,7 +277,7 @@ namespace velvaNex.Base.ProjectBase.Utility
         public void Shutdown(int paramMin)
         {
             // /f forces running applications to close without prompting.
-            StartProcess("shutdown.exe", "/f /s /t " + paramMin);
+            StartProcess("shutdown.exe", "/f /s /t " + (paramMin * 60));
 
         }
         /// <summary>
