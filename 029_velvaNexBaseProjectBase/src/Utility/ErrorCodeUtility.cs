@@ -47,6 +47,11 @@ namespace velvaNex.Base.ProjectBase.Utility
         private bool CheckUseConfigFlag = false;
 
         /// <summary>
+        /// 資料表存取LOCK專用參數
+        /// </summary>
+        private readonly object DataLock = new object();
+
+        /// <summary>
         /// 字串建構器物件
         /// </summary>
         private StringBuilder CommandText = new StringBuilder();
@@ -88,27 +93,30 @@ namespace velvaNex.Base.ProjectBase.Utility
         {
             // CheckUseConfigFlag marks the table as busy; callers poll every 100 ms until it
             // clears before reloading.
-            while (CheckUseConfigFlag)
+            lock (DataLock)
             {
-                System.Threading.Thread.Sleep(100);
-            }
-            CheckUseConfigFlag = true;
-            try
-            {
-                //清空DataTable
-                Utility.PublicUtility.GetInstance().ResetDataTable(ref UtilityData);
-                //清空SQL
-                CommandText.Length = 0;
-                //取得資料庫中全部錯誤代碼
-                CommandText.Append("SELECT ErrorCode, ErrorMessage, ErrorType FROM TbSystemErrorCode;");
-                //查詢資料語法
-                UtilityData = DataObject.GetDataTableBySql(CommandText.ToString());
-            }
-            finally
-            {
-                // Cleared in finally so waiting callers are released even when the query throws.
-                CommandText.Length = 0;
-                CheckUseConfigFlag = false;
+                while (CheckUseConfigFlag)
+                {
+                    System.Threading.Thread.Sleep(100);
+                }
+                CheckUseConfigFlag = true;
+                try
+                {
+                    //清空DataTable
+                    Utility.PublicUtility.GetInstance().ResetDataTable(ref UtilityData);
+                    //清空SQL
+                    CommandText.Length = 0;
+                    //取得資料庫中全部錯誤代碼
+                    CommandText.Append("SELECT ErrorCode, ErrorMessage, ErrorType FROM TbSystemErrorCode;");
+                    //查詢資料語法
+                    UtilityData = DataObject.GetDataTableBySql(CommandText.ToString());
+                }
+                finally
+                {
+                    // Cleared in finally so waiting callers are released even when the query throws.
+                    CommandText.Length = 0;
+                    CheckUseConfigFlag = false;
+                }
             }
         }
 
@@ -119,9 +127,8 @@ namespace velvaNex.Base.ProjectBase.Utility
         /// <returns>錯誤訊息</returns>
         public string GetErrorMessage(string paramErrorCode)
         {
-            // The lock is taken on the argument string, so a null code throws
-            // ArgumentNullException here.
-            lock (paramErrorCode)
+            // The lock is taken on the shared data lock of this instance.
+            lock (DataLock)
             {
                 while (CheckUseConfigFlag)
                 {
