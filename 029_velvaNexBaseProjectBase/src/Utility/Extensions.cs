@@ -205,7 +205,9 @@ namespace velvaNex.Base.ProjectBase.Utility
                         // Each named property must be a string, because a formatted string is
                         // written back. For example, "1234.5" is read and stored as "1,234.50"
                         // under the current culture. The list is changed in place and returned.
-                        PI.SetValue(x, string.Format("{0:N2}", PI.GetValue(x, null)), null);
+                        object val = PI.GetValue(x, null);
+                        decimal num;
+                        PI.SetValue(x, decimal.TryParse(Convert.ToString(val), out num) ? string.Format("{0:N2}", num) : val, null);
                     }
                 }
             );
@@ -248,7 +250,7 @@ namespace velvaNex.Base.ProjectBase.Utility
                 else if (prop.PropertyType == typeof(bool?))
                     myTable.Columns.Add(prop.Name, typeof(bool));
                 else
-                    myTable.Columns.Add(prop.Name, prop.PropertyType);
+                    myTable.Columns.Add(prop.Name, Nullable.GetUnderlyingType(prop.PropertyType) ?? prop.PropertyType);
             }
             foreach (var item in lst)
             {
@@ -336,9 +338,9 @@ namespace velvaNex.Base.ProjectBase.Utility
                     for (int i = 0; i < dt.Columns.Count; i++)
                     {
                         if(prlist[i].PropertyType==typeof(decimal?))
-                        prlist[i].SetValue(ob, row[i] == null ? 0 : decimal.Parse(row[i].ToString()), null);
+                        prlist[i].SetValue(ob, row.IsNull(i) ? 0 : decimal.Parse(row[i].ToString()), null);
                         else
-                        prlist[i].SetValue(ob, row[i] == null ? "" : row[i], null);
+                        prlist[i].SetValue(ob, row.IsNull(i) ? (prlist[i].PropertyType == typeof(string) ? "" : null) : row[i], null);
                     }
                     list.Add(ob);
                 }
