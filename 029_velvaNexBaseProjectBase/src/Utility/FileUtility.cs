@@ -297,13 +297,13 @@ namespace velvaNex.Base.ProjectBase.Utility
             }
 
             // handling value.
+            HSSFCellStyle DataStyle = (HSSFCellStyle)Workbook.CreateCellStyle();
+            DataStyle.FillForegroundColor = 39;
             foreach (DataRow _row in paramExportTable.Rows)
             {
                 HSSFRow dataRow = (HSSFRow)Sheet.CreateRow(rowIndex);
                 foreach (DataColumn column in paramExportTable.Columns)
                 {
-                    HSSFCellStyle DataStyle = (HSSFCellStyle)Workbook.CreateCellStyle();
-                    DataStyle.FillForegroundColor = 39;
                     ICell DataCell = dataRow.CreateCell(column.Ordinal);
                     DataCell.CellStyle = DataStyle;
                     // Every value is written as text, so numbers and dates are not numeric in
