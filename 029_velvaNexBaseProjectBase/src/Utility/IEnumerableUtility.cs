@@ -134,7 +134,13 @@ namespace velvaNex.Base.ProjectBase.Utility
             //sample:   value=2.556999     post=3    result=2.556
             //          value=2.556666     post=3    result=2.556
             //          value=2.000        post=1    result=2.0
-            return (decimal)((double)paramValue).NoRound(paramPost);
+            if (paramPost <= 0)
+                return System.Math.Floor(paramValue);
+
+            decimal tempPostValue = 1;
+            for (int i = 0; i < paramPost; i++)
+                tempPostValue *= 10;
+            return System.Math.Floor(paramValue * tempPostValue) / tempPostValue;
         }
         
     }
