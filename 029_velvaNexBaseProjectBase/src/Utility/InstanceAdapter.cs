@@ -101,7 +101,7 @@ namespace velvaNex.Base.ProjectBase.Utility
         ///<param name="paramMethodName">方法名稱</param>
         public MethodInfo GetMethodInstance(ref System.Type paramClassInstance, string paramMethodName)
         {
-            foreach (MethodInfo loMethodInfo in paramClassInstance.GetMembers())
+            foreach (MethodInfo loMethodInfo in paramClassInstance.GetMethods())
             {
                 // The match is exact and case-sensitive. With overloads, the first one found is
                 // returned.
