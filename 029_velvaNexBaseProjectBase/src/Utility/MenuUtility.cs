@@ -20,10 +20,11 @@ namespace velvaNex.Base.ProjectBase.Utility
 
         private DataTable MenuUtilityData = null;
         /// <summary>
-        /// Busy flag shared by the loader and the lookup; callers poll it every 100 ms instead of
-        /// locking.
+        /// Busy flag shared by the loader and the lookup; callers check and set it while holding
+        /// DataLock.
         /// </summary>
         private bool CheckUseConfigFlag = false;
+        private readonly object DataLock = new object();
 
         private StringBuilder CommandText = new StringBuilder();
         private DBBase DataObject = new DBBase();
@@ -55,27 +56,30 @@ namespace velvaNex.Base.ProjectBase.Utility
         /// </summary>
         public void GetConfigurationData()
         {
-            while (CheckUseConfigFlag)
+            lock (DataLock)
             {
-                Thread.Sleep(100); //檢查中則進行等待
-            }
-            CheckUseConfigFlag = true; //確認要檢查時紀錄
+                while (CheckUseConfigFlag)
+                {
+                    Thread.Sleep(100); //檢查中則進行等待
+                }
+                CheckUseConfigFlag = true; //確認要檢查時紀錄
 
-            try
-            {
-                // The old table is disposed before the query, so a failed query leaves an empty
-                // table rather than stale rows.
-                PublicUtility.GetInstance().ResetDataTable(ref MenuUtilityData);
-                CommandText.Length = 0;
-                CommandText.Append("SELECT Title, Description, Url, FunctionId FROM TbSystemMenu;");
-                MenuUtilityData = DataObject.GetDataTableBySql(CommandText.ToString());
-            }
-            finally
-            {
-                CommandText.Length = 0;
-                // Released in finally so a failed query does not leave later callers waiting
-                // forever.
-                CheckUseConfigFlag = false;
+                try
+                {
+                    // The old table is disposed before the query, so a failed query leaves an empty
+                    // table rather than stale rows.
+                    PublicUtility.GetInstance().ResetDataTable(ref MenuUtilityData);
+                    CommandText.Length = 0;
+                    CommandText.Append("SELECT Title, Description, Url, FunctionId FROM TbSystemMenu;");
+                    MenuUtilityData = DataObject.GetDataTableBySql(CommandText.ToString());
+                }
+                finally
+                {
+                    CommandText.Length = 0;
+                    // Released in finally so a failed query does not leave later callers waiting
+                    // forever.
+                    CheckUseConfigFlag = false;
+                }
             }
         }
 
@@ -85,9 +89,8 @@ namespace velvaNex.Base.ProjectBase.Utility
         /// </summary>
         public string GetPageTitle(System.Web.UI.Page paramPage)
         {
-            // Locks only on the page instance, so lookups for different pages are coordinated
-            // solely by the busy flag.
-            lock (paramPage)
+            // Locks on the shared data lock, so lookups and reloads never run at the same time.
+            lock (DataLock)
             {
                 while (CheckUseConfigFlag)
                 {
