@@ -635,10 +635,11 @@ namespace velvaNex.Base.ProjectBase.Utility
         {
             System.Threading.Monitor.Enter(this);
             StreamWriter sw = null;
-            EstablishFolder(paramFileName);
 
             try
             {
+                EstablishFolder(paramFileName);
+
                 // Create a file to write to if file doesn't already exists.
                 if (!File.Exists(paramFileName))
                     sw = File.CreateText(paramFileName);
@@ -685,9 +686,11 @@ namespace velvaNex.Base.ProjectBase.Utility
             {
                 ExceptionHandler.GetInstance().HandlerException(exception, "AppendTextToFile");
             }
-            // Exit is reached because every exception is caught above; an exception thrown by
-            // EstablishFolder or by a handler would leave the monitor held.
-            System.Threading.Monitor.Exit(this);
+            finally
+            {
+                // Exit runs in finally, so the monitor is released even when a handler throws.
+                System.Threading.Monitor.Exit(this);
+            }
         }
         #endregion
 
