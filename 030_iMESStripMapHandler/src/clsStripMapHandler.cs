@@ -521,17 +521,35 @@ namespace iMESStripMapHandler
             {
                 Dictionary<string, string> dicSQLType = new Dictionary<string, string>();
                 Dictionary<string, string[]> dic_S = new Dictionary<string, string[]>();
+                Dictionary<string, DateTime[]> dic_D = new Dictionary<string, DateTime[]>();
                 // This is removed before both the parameter build and the column list, so neither
                 // one includes it.
                 if (dtSubStrateMAPState.Columns.Contains("ATTACHSTATUS"))
                     dtSubStrateMAPState.Columns.Remove("ATTACHSTATUS");
                 foreach (DataColumn dataColumn in dtSubStrateMAPState.Columns)
                 {
+                    bool blnIsDate = dataColumn.ColumnName == "ATTACHEVENTTIME" || dataColumn.ColumnName == "REVISEDATE";
                     List<string> ColumnContents = new List<string>();
+                    List<DateTime> ColumnContents_DT = new List<DateTime>();
                     foreach (DataRow dataRow in dtSubStrateMAPState.Rows)
-                        ColumnContents.Add(dataRow[dataColumn].ToString());
-                    dicSQLType.Add(dataColumn.ColumnName, "Varchar");
-                    dic_S.Add(dataColumn.ColumnName, ColumnContents.ToArray());
+                    {
+                        if (!blnIsDate)
+                            ColumnContents.Add(dataRow[dataColumn].ToString());
+                        else if (string.IsNullOrEmpty(dataRow[dataColumn].ToString()))
+                            ColumnContents_DT.Add(DateTime.MinValue);
+                        else
+                            ColumnContents_DT.Add(Convert.ToDateTime(dataRow[dataColumn]));
+                    }
+                    if (blnIsDate)
+                    {
+                        dicSQLType.Add(dataColumn.ColumnName, "DateTime");
+                        dic_D.Add(dataColumn.ColumnName, ColumnContents_DT.ToArray());
+                    }
+                    else
+                    {
+                        dicSQLType.Add(dataColumn.ColumnName, "Varchar");
+                        dic_S.Add(dataColumn.ColumnName, ColumnContents.ToArray());
+                    }
                 }
                 string strSQL = "INSERT INTO tbl_BSubStrateMAPState (";
                 foreach (DataColumn dataColumn in dtSubStrateMAPState.Columns)
@@ -547,7 +565,7 @@ namespace iMESStripMapHandler
 
                 strSQL = strSQL.TrimEnd(new char[] { ',', ' ' });
                 strSQL += ")";
-                iMESSql.funAddSQLContent_Parameter(oSQLContent, ref intSQLIndex, strSQL, dtSubStrateMAPState.Rows.Count, true, dicSQLType, defInteger, dic_S, null, null, null, null);
+                iMESSql.funAddSQLContent_Parameter(oSQLContent, ref intSQLIndex, strSQL, dtSubStrateMAPState.Rows.Count, true, dicSQLType, defInteger, dic_S, null, null, dic_D, null);
             }
             catch
             {
