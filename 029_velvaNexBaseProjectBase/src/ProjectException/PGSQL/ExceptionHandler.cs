@@ -34,6 +34,7 @@ namespace velvaNex.Base.ProjectBase.ProjectException.PGSQL
         private StringBuilder CommandText = new StringBuilder();
         private string ErrorCode = "";
         private readonly bool IS_SAVE_DB = true;
+        private int ClearServiceStarted = 0;
         private DBBase DataObject = null;
 
         /// <summary>
@@ -87,17 +88,18 @@ namespace velvaNex.Base.ProjectBase.ProjectException.PGSQL
         {
             string ExceptionURL = "?";
 
-            // Error code is the session ID followed by the current time down to the fraction of a
-            // second, such as the session ID plus "2024010112300512345".
-            ErrorCode = paramPage.Session.SessionID + DateTime.Now.ToString("yyyyMMddHHmmssfffff");
-            // Stack trace is always included on the web path, so the message box text holds it
-            // too.
-            HandlerException(paramException, paramFunctionName, true);
-            ExceptionURL = paramPage.Request.Url.AbsoluteUri.IndexOf("?") < 0 ? "?" : "&";
+            lock (CommandText)
+            {
+                // Error code is the session ID followed by the current time down to the fraction of a
+                // second, such as the session ID plus "2024010112300512345".
+                ErrorCode = paramPage.Session.SessionID + DateTime.Now.ToString("yyyyMMddHHmmssfffff");
+                // Stack trace is left out on the web path, so the message box text does not hold it.
+                HandlerException(paramException, paramFunctionName, false);
+                ExceptionURL = paramPage.Request.Url.AbsoluteUri.IndexOf("?") < 0 ? "?" : "&";
 
-            // Reads the shared ExceptionData after the inner call; a concurrent call on another
-            // exception may have overwritten it by now.
-            if (paramShowMessage) ScriptUtility.GetInstance().ShowMessageBox(paramPage, ExceptionData.ToString(), null);
+                // Reads the shared ExceptionData while the lock is held, so it is this call's text.
+                if (paramShowMessage) ScriptUtility.GetInstance().ShowMessageBox(paramPage, ExceptionData.ToString(), null);
+            }
         }
 
         /// <summary>
@@ -149,9 +151,9 @@ namespace velvaNex.Base.ProjectBase.ProjectException.PGSQL
         /// <param name="ShowMessageBox">是否秀出訊息對話窗，提供給非使用者互動介面物件(Web Service,DAO,DBBase)使用後可取得Message欄位.</param>
         public void HandlerException(Exception paramException, string paramFunctionName, bool paramShowStackTrace)
         {
-            // Locking on the exception only serialises calls for the same exception object;
-            // different exceptions still share ExceptionData and CommandText concurrently.
-            lock (paramException)
+            // Locking on the shared builder serialises every call that writes ExceptionData and
+            // CommandText.
+            lock (CommandText)
             {
                 ExceptionData.Length = 0;
                 CommandText.Length = 0;
@@ -212,8 +214,10 @@ namespace velvaNex.Base.ProjectBase.ProjectException.PGSQL
             // starts.
             if (!IS_SAVE_DB) return;
 
-            // Foreground thread looping forever; each call to this method starts another one.
+            // Background thread looping forever; only the first call to this method starts it.
+            if (Interlocked.Exchange(ref ClearServiceStarted, 1) == 1) return;
             Thread ClearOverdueDataThread = new Thread(HandleClearOverdueData);
+            ClearOverdueDataThread.IsBackground = true;
             ClearOverdueDataThread.Start();
         }
 
@@ -221,7 +225,14 @@ namespace velvaNex.Base.ProjectBase.ProjectException.PGSQL
         {
             while (true)
             {
-                ClearOverdueData();
+                try
+                {
+                    ClearOverdueData();
+                }
+                catch (Exception ex)
+                {
+                    Console.WriteLine(ex.ToString());
+                }
                 // 86400000 ms is 24 hours; the first purge runs immediately on start.
                 Thread.Sleep(86400000);
             }
