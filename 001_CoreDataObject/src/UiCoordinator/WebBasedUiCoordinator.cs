@@ -282,7 +282,7 @@ namespace Core.DataObject.UiCoordinator
 				try
 				{
 					int result = dataObject.ExecuteNonQuery(usedExecutedSql);
-					if(result < 0)
+					if(result <= 0)
 					{
 						throw new Exceptions.UiCordinatorException("No data affected! sql=" + usedExecutedSql);
 					}
