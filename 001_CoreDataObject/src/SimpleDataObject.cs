@@ -1008,6 +1008,7 @@ namespace Core.DataObject
                 {
                     mParameterValue = attribute.GetValue(paramCDO, null);
 
+                    mCDOAttr = null;
                     foreach (var item in attribute.GetCustomAttributes(false))
                     {
                         if (item is CDOAttribute)
@@ -1018,7 +1019,7 @@ namespace Core.DataObject
                     }
 
                     //當此欄位資料為空白的時候
-                    if (mParameterValue == null && !mCDOAttr.UseGuid)
+                    if (mCDOAttr == null || mParameterValue == null && !mCDOAttr.UseGuid)
                     {
                         continue;
                     }
@@ -1109,6 +1110,7 @@ namespace Core.DataObject
                         // one.
                         if (ParameterValue == null) { continue;}
 
+                        CDOAttr = null;
                         foreach (var item in attribute.GetCustomAttributes(false))
                         {
                             if (item is CDOAttribute)
@@ -1118,7 +1120,7 @@ namespace Core.DataObject
                             }
                         }
 
-                        if (!CDOAttr.DBColumn) continue;
+                        if (CDOAttr == null || !CDOAttr.DBColumn) continue;
 
                         Column = Column + ", " + CDOAttr.ColumnName;
                         if (String.IsNullOrEmpty(CDOAttr.UseOracleIdentifier))
@@ -1223,6 +1225,7 @@ namespace Core.DataObject
                     if (mParameterValue == null && paramDBNullColumnName == null) { continue;}
 
                     // 取得是資料庫中的哪一個欄位
+                    mCDOAttr = null;
                     foreach (var item in attribute.GetCustomAttributes(false))
                     {
                         if (item is CDOAttribute)
@@ -1231,7 +1234,7 @@ namespace Core.DataObject
                             break;
                         }
                     }
-                    if (!mCDOAttr.DBColumn) continue;
+                    if (mCDOAttr == null || !mCDOAttr.DBColumn) continue;
 
                     // A property named in paramDBNullColumnName is written as DBNull even when it
                     // has a value. Names are matched on the property name without regard to case,
@@ -1338,6 +1341,7 @@ namespace Core.DataObject
                         ParameterValue = attribute.GetValue(x, null);
                         if (ParameterValue == null && paramDBNullColumnName == null) { continue; }
 
+                        CDOAttr = null;
                         foreach (var item in attribute.GetCustomAttributes(false))
                         {
                             if (item is CDOAttribute)
@@ -1476,6 +1480,7 @@ namespace Core.DataObject
                     // left null does not narrow the DELETE.
                     if (mParameterValue == null) { continue;}
 
+                    mCDOAttr = null;
                     foreach (var item in attribute.GetCustomAttributes(false))
                     {
                         if (item is CDOAttribute)
@@ -1485,7 +1490,7 @@ namespace Core.DataObject
                         }
                     }
 
-                    if (!mCDOAttr.DBColumn) continue;
+                    if (mCDOAttr == null || !mCDOAttr.DBColumn) continue;
 
                     // When condition names are given, they replace the primary-key conditions
                     // completely. The matching property name is used directly as both the column
@@ -1564,6 +1569,7 @@ namespace Core.DataObject
 
                     foreach ( var attribute in CDOType.GetProperties())
                     {
+                        CDOAttr = null;
                         foreach (var item in attribute.GetCustomAttributes(false))
                         {
                             if (item is CDOAttribute)
