@@ -126,6 +126,21 @@ namespace Core.DataObject.Tests
         }
 
         [Fact]
+        public void UpdateAndDeleteWithoutAKey_AreRefusedAndTheTableStays()
+        {
+            using (var db = new SimpleDataObject("MES", false))
+            {
+                db.SubmitMultiInsert(new List<Item> { new Item { code = "K1", name = "one" }, new Item { code = "K2", name = "two" } });
+                Assert.ThrowsAny<Exception>(() => db.SubmitUpdate(new Item { name = "all" }));
+                Assert.ThrowsAny<Exception>(() => db.SubmitMultiUpdate(new List<Item> { new Item { name = "all" } }));
+                Assert.ThrowsAny<Exception>(() => db.SubmitDelete(new Item { name = "one" }));
+                List<Item> items = db.MapData<Item>("SELECT * FROM t001_item WHERE code LIKE 'K%' ORDER BY code");
+                Assert.Equal(new[] { "K1:one", "K2:two" }, items.ConvertAll(x => x.code + ":" + x.name).ToArray());
+                db.ExecuteNonQuery("DELETE FROM t001_item WHERE code LIKE 'K%'");
+            }
+        }
+
+        [Fact]
         public void EncryptedColumn_FailsWithoutTheKeyBundle_PlainColumnsRun()
         {
             // The CPK key bundle is a placeholder: an encrypted column cannot be written, while
@@ -147,6 +162,8 @@ namespace Core.DataObject.Tests
                 var ex = Assert.Throws<SqlErrorException>(() => db.ExecuteNonQuery("INSERT INTO t001_item (code) VALUES (@code)", Params(db, "@code", null), 3));
                 Assert.Contains("INSERT INTO t001_item", ex.Message);
                 Assert.Contains("@code:", ex.Message);
+                // With fewer than three tries the last failure is still reported.
+                Assert.ThrowsAny<Exception>(() => db.ExecuteNonQuery("INSERT INTO t001_item (code) VALUES (@code)", Params(db, "@code", null), 1));
                 // The object stays usable after the failure.
                 Assert.Equal(0, db.GetDataTableBySql("SELECT * FROM t001_item WHERE code = 'none'").Rows.Count);
             }

@@ -34,6 +34,7 @@ namespace velvaNexBaseProjectBase.Tests
         {
             Clean();
             Run("INSERT INTO tb_system_config (project_name, config_name, config_string) VALUES ('T029', 'SYS_GridBackColor', '240,248,255')");
+            Run("INSERT INTO tb_system_config (project_name, config_name, config_value) VALUES ('COMMON', 'T029Size', 5), ('T029', 'T029Size', 7)");
             Run("INSERT INTO tbsystemmenu (title, description, url, functionid) VALUES ('T029 Orders', 'orders', '/T029/OrderList.aspx', 'T029F1')");
             Run("INSERT INTO tbsystemerrorcode (errorcode, errormessage, errortype) VALUES ('T029-E01', 'Lot not found', 'E')");
         }
@@ -51,7 +52,7 @@ namespace velvaNexBaseProjectBase.Tests
 
         void Clean()
         {
-            Run("DELETE FROM tb_system_config WHERE project_name LIKE 'T029%'");
+            Run("DELETE FROM tb_system_config WHERE project_name LIKE 'T029%' OR config_name = 'T029Size'");
             Run("DELETE FROM tb_system_event_log WHERE form_name LIKE 'T029%'");
             Run("DELETE FROM tb_system_maintain_log WHERE project_name = 'T029'");
             Run("DELETE FROM tb_system_exception WHERE function_name LIKE 'T029%'");
@@ -95,6 +96,8 @@ namespace velvaNexBaseProjectBase.Tests
             // Page size from tb_system_config (db/seed.sql: PageDisplaySize = 10 for project COMMON).
             Assert.Contains("{\"count\":\"1\",\"TotalCount\":\"3\"", (string)dao.Query(Condition(), new QueryRelatedInfo { ReturnType = ReturnMode.PageCount }));
             Assert.Equal(10m, DBConfig.GetInstance().GetValue("PageDisplaySize"));
+            // The project's own value wins over the COMMON one of the same name.
+            Assert.Equal(7m, DBConfig.GetInstance().GetValue("T029Size"));
             Assert.Equal("240,248,255", DBConfig.GetInstance().GetContent("SYS_GridBackColor"));
         }
 
