@@ -1,7 +1,7 @@
 Imports Infragistics.Win
 ''' <summary>
-''' One bar of the bar chart or histogram (missing from the first commit; written like Box with the
-''' members lorviDorControl uses). Colors use the VB RGB layout, read with ColorTranslator.FromWin32.
+''' One bar of the bar chart or histogram, written like Box with the members lorviDorControl uses.
+''' Colors use the VB RGB layout, read with ColorTranslator.FromWin32.
 ''' SortValue starts at defInteger, so Add copies Value into it unless the caller set one.
 ''' </summary>
 Public Class Bar

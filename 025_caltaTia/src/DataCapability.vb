@@ -1,6 +1,6 @@
 ''' <summary>
-''' Capability indices that DataGroup.CalculateCapability fills in (the holder DataGroup names;
-''' missing from the first commit). The two switches start off, like DataStatistic's.
+''' Capability indices that DataGroup.CalculateCapability fills in (the holder DataGroup names).
+''' The two switches start off, like DataStatistic's.
 ''' </summary>
 Public Class DataCapability
     Private bolEnablePpPpk As Boolean = False
