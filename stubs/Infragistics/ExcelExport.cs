@@ -63,7 +63,7 @@ namespace Infragistics.Win.UltraWinGrid.ExcelExport
         public void Export(UltraGrid grid, string fileName, WorkbookFormat format)
         {
             IWorkbook wb = format == WorkbookFormat.Excel97To2003 ? new HSSFWorkbook()
-                : (IWorkbook)new XSSFWorkbook(XSSFWorkbookType.XLSX);
+                : new XSSFWorkbook(XSSFWorkbookType.XLSX);
             UltraGridBand band = grid.DisplayLayout.Bands.Count > 0 ? grid.DisplayLayout.Bands[0] : null;
             ISheet sheet = wb.CreateSheet(string.IsNullOrEmpty(band?.Key) ? "Sheet1" : band.Key);
             var worksheet = new Worksheet(sheet);
@@ -78,9 +78,7 @@ namespace Infragistics.Win.UltraWinGrid.ExcelExport
             for (int i = 0; i < cols.Count; i++)
             {
                 UltraGridColumn c = cols[i];
-                string frameworkFormat = c.Format;
-                string excelFormat = c.DataType == typeof(DateTime) ? "yyyy/mm/dd hh:mm:ss" : null;
-                var ce = new InitializeColumnEventArgs(c, frameworkFormat, excelFormat);
+                var ce = new InitializeColumnEventArgs(c, c.Format, c.DataType == typeof(DateTime) ? "yyyy/mm/dd hh:mm:ss" : null);
                 InitializeColumn?.Invoke(this, ce);
                 if (!string.IsNullOrEmpty(ce.ExcelFormatStr))
                 {

@@ -62,8 +62,8 @@ namespace Infragistics.Win.UltraWinGrid
                 using (Graphics g = Graphics.FromImage(bmp))
                 {
                     g.Clear(Color.White);
-                    var m = new Rectangle(margins.Left, margins.Top, paper.Width - margins.Left - margins.Right, paper.Height - margins.Top - margins.Bottom);
-                    first = PrintPage(g, m, PageInfo(info), cols, lines, first);
+                    var marginBounds = new Rectangle(margins.Left, margins.Top, paper.Width - margins.Left - margins.Right, paper.Height - margins.Top - margins.Bottom);
+                    first = PrintPage(g, marginBounds, PageInfo(info), cols, lines, first);
                 }
                 pages.Add(bmp);
             } while (first < lines.Count);
@@ -140,20 +140,20 @@ namespace Infragistics.Win.UltraWinGrid
         }
 
         /// <summary>Draws one page from row index <paramref name="first"/>; returns the next row to print.</summary>
-        private int PrintPage(Graphics g, Rectangle m, LogicalPageLayoutInfo info, List<UltraGridColumn> cols, List<UltraGridRow> lines, int first)
+        private int PrintPage(Graphics g, Rectangle marginBounds, LogicalPageLayoutInfo info, List<UltraGridColumn> cols, List<UltraGridRow> lines, int first)
         {
-            DrawBand(g, info.PageHeader, new Rectangle(m.Left, m.Top, m.Width, info.PageHeaderHeight), info.PageHeaderAppearance);
-            DrawBand(g, info.PageFooter, new Rectangle(m.Left, m.Bottom - info.PageFooterHeight, m.Width, info.PageFooterHeight), info.PageFooterAppearance);
+            DrawBand(g, info.PageHeader, new Rectangle(marginBounds.Left, marginBounds.Top, marginBounds.Width, info.PageHeaderHeight), info.PageHeaderAppearance);
+            DrawBand(g, info.PageFooter, new Rectangle(marginBounds.Left, marginBounds.Bottom - info.PageFooterHeight, marginBounds.Width, info.PageFooterHeight), info.PageFooterAppearance);
 
             int total = Math.Max(1, cols.Sum(c => c.Width));
-            float scale = info.FitWidthToPages > 0 || total > m.Width ? Math.Min(1f, (float)m.Width / total) : 1f;
+            float scale = info.FitWidthToPages > 0 || total > marginBounds.Width ? Math.Min(1f, (float)marginBounds.Width / total) : 1f;
             int rowHeight = Font.Height + 6;
-            int y = m.Top + info.PageHeaderHeight;
-            int bottom = m.Bottom - info.PageFooterHeight;
+            int y = marginBounds.Top + info.PageHeaderHeight;
+            int bottom = marginBounds.Bottom - info.PageFooterHeight;
             using (var font = new Font(Font.FontFamily, Font.Size * Math.Max(scale, 0.5f)))
             using (var cellFormat = new StringFormat(StringFormatFlags.NoWrap) { Trimming = StringTrimming.EllipsisCharacter, LineAlignment = StringAlignment.Center })
             {
-                int x = m.Left;
+                int x = marginBounds.Left;
                 foreach (UltraGridColumn c in cols)
                 {
                     var r = new Rectangle(x, y, (int)(c.Width * scale), rowHeight);
@@ -169,13 +169,13 @@ namespace Infragistics.Win.UltraWinGrid
                     UltraGridRow row = lines[i];
                     if (row is UltraGridGroupByRow gr)
                     {
-                        var r = new Rectangle(m.Left, y, x - m.Left, rowHeight);
+                        var r = new Rectangle(marginBounds.Left, y, x - marginBounds.Left, rowHeight);
                         g.FillRectangle(Brushes.Lavender, r);
                         g.DrawRectangle(Pens.Gray, r);
                         g.DrawString(gr.Description, font, Brushes.Black, new Rectangle(r.Left + gr.Depth * 12, r.Top, r.Width, r.Height), cellFormat);
                         continue;
                     }
-                    int cx = m.Left;
+                    int cx = marginBounds.Left;
                     foreach (UltraGridColumn c in cols)
                     {
                         var r = new Rectangle(cx, y, (int)(c.Width * scale), rowHeight);

@@ -255,12 +255,12 @@ namespace Infragistics.Win.UltraWinGrid
             foreach (IGrouping<object, UltraGridRow> g in rows.GroupBy(r => r.Cells[col].Value).OrderBy(g => g.Key, new ValueComparer()))
             {
                 string key = path + "\u0001" + col.Key + "=" + Convert.ToString(g.Key);
-                if (!_groupObjects.TryGetValue(key, out UltraGridGroupByRow grow))
-                    grow = new UltraGridGroupByRow(this, band, col, g.Key);
-                groups[key] = grow;
-                Group(g.ToList(), band, level + 1, grow, key, groups);
-                grow.FilteredOut = grow.Rows.List.All(r => r.FilteredOut);
-                coll.Add(grow);
+                if (!_groupObjects.TryGetValue(key, out UltraGridGroupByRow groupRow))
+                    groupRow = new UltraGridGroupByRow(this, band, col, g.Key);
+                groups[key] = groupRow;
+                Group(g.ToList(), band, level + 1, groupRow, key, groups);
+                groupRow.FilteredOut = groupRow.Rows.List.All(r => r.FilteredOut);
+                coll.Add(groupRow);
             }
             return coll;
         }
@@ -547,8 +547,7 @@ namespace Infragistics.Win.UltraWinGrid
             {
                 UltraGridCell cell = DisplayCell(e.RowIndex, e.ColumnIndex);
                 if (cell == null || Equals(_view[e.ColumnIndex, e.RowIndex].Value, cell.Text)) return;
-                var ce = new CancelableCellEventArgs(cell);
-                BeforeCellCancelUpdate?.Invoke(this, ce);
+                BeforeCellCancelUpdate?.Invoke(this, new CancelableCellEventArgs(cell));
                 AfterCellCancelUpdate?.Invoke(this, new CellEventArgs(cell));
             };
             _view.MouseClick += View_MouseClick;
@@ -579,7 +578,7 @@ namespace Infragistics.Win.UltraWinGrid
             object value;
             try
             {
-                value = text.Length == 0 ? (object)DBNull.Value : Convert.ChangeType(text, cell.Column.DataType);
+                value = text.Length == 0 ? DBNull.Value : Convert.ChangeType(text, cell.Column.DataType);
             }
             catch (Exception) { value = null; }
             var before = new BeforeCellUpdateEventArgs(cell);
@@ -756,7 +755,7 @@ namespace Infragistics.Win.UltraWinGrid
             if (row == null) return null;
             var rowEl = new RowUIElement(root, r, row);
             UltraGridCell cell = DisplayCell(rowIndex, colIndex);
-            return cell == null ? (UIElement)rowEl : new TextUIElement(new CellUIElement(rowEl, r, cell), r);
+            return cell == null ? rowEl : new TextUIElement(new CellUIElement(rowEl, r, cell), r);
         }
 
         internal UIElement ElementFromPoint(Point point)

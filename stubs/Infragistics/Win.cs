@@ -1,6 +1,6 @@
 // STAND-IN for the commercial Infragistics.Win base assembly (shared enums and the UIElement hit-test
 // tree) and Infragistics.Shared's ResourceCustomizer, with the members 015, 005 and 016 use.
-// The Appearance, GradientStyle and UltraLabel types live in Misc.cs (written for 020).
+// The Appearance, GradientStyle and UltraLabel types live in Misc.cs.
 using System;
 using System.Collections.Generic;
 using System.Drawing;

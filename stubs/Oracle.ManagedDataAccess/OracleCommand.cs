@@ -125,7 +125,7 @@ namespace Oracle.ManagedDataAccess.Client
         protected override DbDataReader ExecuteDbDataReader(CommandBehavior behavior)
         {
             // The savepoint stays until the transaction ends: nothing else may run while the reader is open.
-            return Statement(() => (DbDataReader)new OracleDataReader(Build(-1).ExecuteReader(behavior)), false);
+            return Statement(() => new OracleDataReader(Build(-1).ExecuteReader(behavior)), false);
         }
     }
 
