@@ -13,8 +13,8 @@ Public Class frmSearchInfo
         cboLookIn.Items.Add(columnKey)
         cboLookIn.Items.Add(AllColumns)
         cboLookIn.SelectedIndex = 0
-        If cboMatch.SelectedIndex < 0 Then cboMatch.SelectedIndex = CInt(obraNixControl.SearchContentEnum.AnyPartOfField)
-        If cboSearch.SelectedIndex < 0 Then cboSearch.SelectedIndex = CInt(obraNixControl.SearchDirectionEnum.All)
+        If cboMatch.SelectedIndex < 0 Then cboMatch.SelectedIndex = obraNixControl.SearchContentEnum.AnyPartOfField
+        If cboSearch.SelectedIndex < 0 Then cboSearch.SelectedIndex = obraNixControl.SearchDirectionEnum.All
         If Not Me.Visible Then Me.Show(grid.FindForm)
         Me.Activate()
         txtFind.Focus()

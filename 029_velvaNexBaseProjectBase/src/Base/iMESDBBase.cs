@@ -23,9 +23,9 @@ namespace velvaNex.Base.ProjectBase.Base
         //资料库类型
         private static ConnectionStringSettings GetConnectSetting(string pDataBaseType)
         {
-            velvaNex.Settings.AppSettings dbCom = new velvaNex.Settings.AppSettings();
+            velvaNex.Settings.AppSettings appSettings = new velvaNex.Settings.AppSettings();
             ConnectionStringSettings setting = null;
-            setting = new ConnectionStringSettings { Name = "MainConn", ConnectionString = dbCom.GetConnectionString(pDataBaseType), ProviderName = dbCom.GetDataBaseType().ToLower() == "mssql" ? "MSSQL" : "OLEDB" };
+            setting = new ConnectionStringSettings { Name = "MainConn", ConnectionString = appSettings.GetConnectionString(pDataBaseType), ProviderName = appSettings.GetDataBaseType().ToLower() == "mssql" ? "MSSQL" : "OLEDB" };
             return setting;
         }
         public Core.DataObject.SimpleDataObject Base_GetDataObject { get; private set; }
