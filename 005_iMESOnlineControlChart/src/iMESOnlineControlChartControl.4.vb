@@ -29,7 +29,7 @@ Partial Public Class iMESOnlineControlChartControl
         Dim tmpMin As Decimal
         Dim tmpTotal As Decimal
         Dim tmpTotalSquare As Decimal
-        Dim tmpStandardDeviation As Decimal
+        Dim tmpVariance As Decimal
         Dim tmpSamples As Integer = 0
         Dim tmpDataPointsCount As Integer = 0
         Dim tmpYCoordinate As Integer = 1
@@ -330,13 +330,13 @@ Partial Public Class iMESOnlineControlChartControl
                                 ' Variance is (sum of squares - n * mean^2) / (n - 1), and Abs
                                 ' absorbs a small negative from rounding. Example: readings 2, 4
                                 ' and 6 give 56 - 3 * 16 = 8, then 8 / 2 = 4, so S = 2.
-                                tmpStandardDeviation = Math.Abs(CDbl(tmpTotalSquare) - tmpSamples * CDbl(tmpAverage) * CDbl(tmpAverage)) / (tmpSamples - 1)
+                                tmpVariance = Math.Abs(CDbl(tmpTotalSquare) - tmpSamples * CDbl(tmpAverage) * CDbl(tmpAverage)) / (tmpSamples - 1)
                                 ' Near-zero variance is treated as zero rather than taking its
                                 ' square root.
-                                If tmpStandardDeviation < 0.0000000001 Then
+                                If tmpVariance < 0.0000000001 Then
                                     tmpRange = 0
                                 Else
-                                    tmpRange = System.Math.Sqrt(tmpStandardDeviation)
+                                    tmpRange = System.Math.Sqrt(tmpVariance)
                                 End If
                             Else
                                 tmpRange = 0
@@ -403,7 +403,7 @@ Partial Public Class iMESOnlineControlChartControl
                         tmpDataPointsCount = 0
                         tmpTotal = 0
                         tmpTotalSquare = 0
-                        tmpStandardDeviation = 0
+                        tmpVariance = 0
                         tmpXCoordinate += 1
                         tmpSPCSerial = dvTemp(idx).Item("SPCSerial")
                         drCurrentSPC = dsSPC.Tables(strFactorOnLine).Select("SPCSerial='" & tmpSPCSerial & "'")(0)

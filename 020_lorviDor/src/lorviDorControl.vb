@@ -78,8 +78,8 @@ Partial Public Class lorviDorControl
     Private dblYFrom As Double = 0.0
     Private dblYTo As Double = 0.0
     Private dblHMean, decHNormalMean As Decimal
-    Private dblHVariance As Decimal
-    Private decHCpkVariance, decHNormalVariance, decHCa As Decimal
+    Private decHStdDev As Decimal
+    Private decHCpkVariance, decHNormalStdDev, decHCa As Decimal
     Private decHCpk, decHCp, decHPp, decHPpk As String
     Private decHSkew As Decimal
     Private decHKurtosis As Decimal
@@ -669,12 +669,12 @@ Partial Public Class lorviDorControl
     ''' </summary>
     Public Property HistogramVariance() As Decimal
         Get
-            Return dblHVariance
+            Return decHStdDev
         End Get
         Set(ByVal Value As Decimal)
             ' Used as the standard deviation: it divides the z values and sets the ±3SD lines,
             ' and -999 prints N/A.
-            dblHVariance = Value
+            decHStdDev = Value
         End Set
     End Property
 
@@ -695,10 +695,10 @@ Partial Public Class lorviDorControl
     ''' </summary>
     Public Property HistogramNormalVariance() As Decimal
         Get
-            Return decHNormalVariance
+            Return decHNormalStdDev
         End Get
         Set(ByVal Value As Decimal)
-            decHNormalVariance = Value
+            decHNormalStdDev = Value
         End Set
     End Property
 
@@ -1420,8 +1420,8 @@ Partial Public Class lorviDorControl
         Dim intLeftOfLegend, intTopOfLegend, intYAxisMarkX, intYAxisMarkY, intChartLeft, intChartBottom As Integer
         Dim intLeftSpaceOfChart As Integer = 60, intTopSpaceOfChart As Integer = 50, intBottomSpaceOfChart As Integer = 0
         Dim brushXLabel As SolidBrush, brush5 As Brush, brushT As SolidBrush, brushF As SolidBrush, brush3 As SolidBrush, brush1 As SolidBrush
-        Dim tan As SolidBrush = New SolidBrush(Color.Black)
-        Dim tan2 As SolidBrush = New SolidBrush(Color.Black)
+        Dim brushTitleText As SolidBrush = New SolidBrush(Color.Black)
+        Dim brushLegendText As SolidBrush = New SolidBrush(Color.Black)
         Dim intYAxisValue As Decimal, intMark As Integer, intYAxisValueSpacing As Decimal, intYAxisValueInterval As Integer
         Dim SF As New StringFormat, rectangle1 As RectangleF, bm2 As System.Drawing.Bitmap, graphic2 As Graphics
         Dim msMemoryStreamforBarChart As New MemoryStream
@@ -1441,7 +1441,7 @@ Partial Public Class lorviDorControl
         ' get how many bars to display
         GetBarsToDisplay()
 
-        Dim arrNormal(), arrKeepStandard() As Double
+        Dim arrNormal(), arrSigmaNormalCurve() As Double
 
         ' Colours are collected first so that arrColors(i) lines up with colBars(i), both for
         ' the bar fills and for the legend. In histogram mode every displayed bar's Name must
@@ -1478,16 +1478,16 @@ Partial Public Class lorviDorControl
             decHDataCount += tmpBar.Value * intYRatio
         Next
 
-        Dim a As Double, e As Double, x As Double
+        Dim a As Double, dblStep As Double, x As Double
         Dim maxX As Double, minX As Double
         ' points of the process normal curve
         If bolHistogram = True Then
-            If dblHVariance > 0 Then
+            If decHStdDev > 0 Then
                 If Not arrHParameter.Contains("ProcessNormal") Then
                     ' Expresses the histogram min and max as z values of the process mean and
                     ' standard deviation; the curve is sampled across that span.
-                    maxX = (dblHMax - dblHMean) / dblHVariance
-                    minX = (dblHMin - dblHMean) / dblHVariance
+                    maxX = (dblHMax - dblHMean) / decHStdDev
+                    minX = (dblHMin - dblHMean) / decHStdDev
 
                     ' Uses 20 samples per unit of z, with at least 200 and at most 10000. A
                     ' span of 6 standard deviations gives 120, raised to 200; a span of 15
@@ -1500,13 +1500,13 @@ Partial Public Class lorviDorControl
                     If intNoOfPointNormalCurve > 10000 Then
                         intNoOfPointNormalCurve = 10000
                     End If
-                    e = (maxX - minX) / intNoOfPointNormalCurve
+                    dblStep = (maxX - minX) / intNoOfPointNormalCurve
                     ' ReDim with an upper bound of n gives n + 1 elements, so samples 0
                     ' through n cover both ends of the span.
                     ReDim arrNormal(intNoOfPointNormalCurve)
 
                     For i = 0 To intNoOfPointNormalCurve Step 1
-                        x = minX + e * i
+                        x = minX + dblStep * i
                         a = Math.Exp(-0.5 * (x ^ 2))
                         ' Computes the standard normal density e^(-x²/2)/√(2π) at each z
                         ' value, scaled by the total count so the curve sits on the bar scale.
@@ -1524,10 +1524,10 @@ Partial Public Class lorviDorControl
         ' points of the sigma normal curve
         Dim maxXNormal As Double, minXNormal As Double
         If bolHistogram = True Then
-            If decHNormalVariance > 0 Then
+            If decHNormalStdDev > 0 Then
                 If Not arrHParameter.Contains("SigmaNormal") Then
-                    maxXNormal = (dblHMax - decHNormalMean) / decHNormalVariance
-                    minXNormal = (dblHMin - decHNormalMean) / decHNormalVariance
+                    maxXNormal = (dblHMax - decHNormalMean) / decHNormalStdDev
+                    minXNormal = (dblHMin - decHNormalMean) / decHNormalStdDev
 
                     If 20 * CInt(maxXNormal - minXNormal) < 200 Then
                         intNoOfPointNormalCurveNormal = 200
@@ -1538,15 +1538,15 @@ Partial Public Class lorviDorControl
                     If intNoOfPointNormalCurveNormal > 10000 Then
                         intNoOfPointNormalCurveNormal = 10000
                     End If
-                    e = (maxXNormal - minXNormal) / intNoOfPointNormalCurveNormal
-                    ReDim arrKeepStandard(intNoOfPointNormalCurveNormal)
+                    dblStep = (maxXNormal - minXNormal) / intNoOfPointNormalCurveNormal
+                    ReDim arrSigmaNormalCurve(intNoOfPointNormalCurveNormal)
 
                     For i = 0 To intNoOfPointNormalCurveNormal Step 1
-                        x = minXNormal + e * i
+                        x = minXNormal + dblStep * i
                         a = Math.Exp(-0.5 * (x ^ 2))
-                        arrKeepStandard(i) = 1 / Math.Sqrt(2 * Math.PI) * a
-                        arrKeepStandard(i) *= CType(decHDataCount, Double)
-                        decHeightOfTallestBar = Math.Max(decHeightOfTallestBar, arrKeepStandard(i))
+                        arrSigmaNormalCurve(i) = 1 / Math.Sqrt(2 * Math.PI) * a
+                        arrSigmaNormalCurve(i) *= CType(decHDataCount, Double)
+                        decHeightOfTallestBar = Math.Max(decHeightOfTallestBar, arrSigmaNormalCurve(i))
                     Next
                 End If
             End If
@@ -1735,7 +1735,7 @@ Partial Public Class lorviDorControl
                 End If
             End If
 
-            graphic2.DrawString(strTmp, fontTitle, tan, rectangle4, s1)
+            graphic2.DrawString(strTmp, fontTitle, brushTitleText, rectangle4, s1)
         Else
             rectangle4 = New RectangleF(0, 10, intWidthOfChart, intTopBarAreaSpace)
             brush1 = New SolidBrush(Color.Blue)
@@ -1979,7 +1979,7 @@ Partial Public Class lorviDorControl
                 graphic2.DrawLine(myPen, intChartLeft + intGapBetweenTwoBars, intChartBottom, intChartLeft + intGapBetweenTwoBars, intYAxisMarkY)
                 ' draw legend
                 graphic2.DrawLine(myPen, intChartLeft, intYAxisMarkY - fontYLabel.Height * 2 + 10, intChartLeft + 20, intYAxisMarkY - fontYLabel.Height * 2 + 10)
-                graphic2.DrawString("US", fontLegend, tan2, intChartLeft + 20, intYAxisMarkY - fontYLabel.Height * 2)
+                graphic2.DrawString("US", fontLegend, brushLegendText, intChartLeft + 20, intYAxisMarkY - fontYLabel.Height * 2)
                 ' intDimForDash is the x offset of the next legend entry above the chart. When
                 ' both limits are set, they share one dotted sample labelled "US & LS".
                 intDimForDash += 40
@@ -1990,12 +1990,12 @@ Partial Public Class lorviDorControl
                 graphic2.DrawLine(myPen, intChartLeft + intGapBetweenTwoBars, intChartBottom, intChartLeft + intGapBetweenTwoBars, intYAxisMarkY)
 
                 If intDimForDash > 0 Then
-                    graphic2.DrawString("& LS", fontLegend, tan2, intChartLeft + intDimForDash, intYAxisMarkY - fontYLabel.Height * 2)
+                    graphic2.DrawString("& LS", fontLegend, brushLegendText, intChartLeft + intDimForDash, intYAxisMarkY - fontYLabel.Height * 2)
                     intDimForDash += 30
                 Else
                     ' draw legend
                     graphic2.DrawLine(myPen, intChartLeft, intYAxisMarkY - fontYLabel.Height * 2 + 10, intChartLeft + 20, intYAxisMarkY - fontYLabel.Height * 2 + 10)
-                    graphic2.DrawString("LS", fontLegend, tan2, intChartLeft + 20, intYAxisMarkY - fontYLabel.Height * 2)
+                    graphic2.DrawString("LS", fontLegend, brushLegendText, intChartLeft + 20, intYAxisMarkY - fontYLabel.Height * 2)
                     intDimForDash += 40
                 End If
             End If
@@ -2007,7 +2007,7 @@ Partial Public Class lorviDorControl
                 graphic2.DrawLine(myPen, intChartLeft + intGapBetweenTwoBars, intChartBottom, intChartLeft + intGapBetweenTwoBars, intYAxisMarkY)
                 ' draw legend
                 graphic2.DrawLine(myPen, intChartLeft + intDimForDash, intYAxisMarkY - fontYLabel.Height * 2 + 10, intChartLeft + intDimForDash + 20, intYAxisMarkY - fontYLabel.Height * 2 + 10)
-                graphic2.DrawString("Target", fontLegend, tan2, intChartLeft + intDimForDash + 20, intYAxisMarkY - fontYLabel.Height * 2)
+                graphic2.DrawString("Target", fontLegend, brushLegendText, intChartLeft + intDimForDash + 20, intYAxisMarkY - fontYLabel.Height * 2)
                 intDimForDash += 59
             End If
 
@@ -2020,7 +2020,7 @@ Partial Public Class lorviDorControl
             graphic2.DrawLine(myPen, intChartLeft + intGapBetweenTwoBars, intChartBottom, intChartLeft + intGapBetweenTwoBars, intYAxisMarkY)
             ' draw legend
             graphic2.DrawLine(myPen, intChartLeft + intDimForDash, intYAxisMarkY - fontYLabel.Height * 2 + 10, intChartLeft + intDimForDash + 20, intYAxisMarkY - fontYLabel.Height * 2 + 10)
-            graphic2.DrawString("Mean", fontLegend, tan2, intChartLeft + intDimForDash + 20, intYAxisMarkY - fontYLabel.Height * 2)
+            graphic2.DrawString("Mean", fontLegend, brushLegendText, intChartLeft + intDimForDash + 20, intYAxisMarkY - fontYLabel.Height * 2)
             myPen = Nothing
         End If
 
@@ -2030,7 +2030,7 @@ Partial Public Class lorviDorControl
         Dim tempValue2 As Integer, AreaOfPoint2 As Integer
         If bolHistogram = True Then
 
-            If decHNormalVariance > 0 Then
+            If decHNormalStdDev > 0 Then
                 ' the sigma normal curve is hidden when SigmaNormal is listed
                 If Not arrHParameter.Contains("SigmaNormal") Then
                     ' The curve spans the same width as the bars, with sample i at width / n ×
@@ -2038,7 +2038,7 @@ Partial Public Class lorviDorControl
                     ' segment starts at the baseline and sample 0 is not used.
                     intCurveWidth = intGapBetweenBars * (colBars.Count + 1) + intBarWidth * colBars.Count
                     For i = 1 To intNoOfPointNormalCurveNormal
-                        tempValue = ((arrKeepStandard(i) - YFrom) / (intYAxisValue - YFrom)) * intHeightOfBarArea
+                        tempValue = ((arrSigmaNormalCurve(i) - YFrom) / (intYAxisValue - YFrom)) * intHeightOfBarArea
                         graphic2.DrawLine(New Pen(Color.Brown, 1), intChartLeft + CInt(intCurveWidth / intNoOfPointNormalCurveNormal * (i - 1)), intChartBottom - AreaOfPoint, intChartLeft + CInt(intCurveWidth / intNoOfPointNormalCurveNormal * i), intChartBottom - tempValue)
                         AreaOfPoint = tempValue
                     Next
@@ -2046,7 +2046,7 @@ Partial Public Class lorviDorControl
             End If
 
             ' display process normal curve
-            If dblHVariance > 0 Then
+            If decHStdDev > 0 Then
                 If Not arrHParameter.Contains("ProcessNormal") Then
                     intCurveWidth = intGapBetweenBars * (colBars.Count + 1) + intBarWidth * colBars.Count
                     For i = 1 To intNoOfPointNormalCurve
@@ -2082,10 +2082,10 @@ Partial Public Class lorviDorControl
             End If
             If arrHParameter.Contains("StdDev") = False Then
                 leftTmp = IIf(leftTmp = "", "StdDev" & " :" & vbNewLine, leftTmp + "StdDev" & " :" & vbNewLine)
-                If dblHVariance = defInteger Then
+                If decHStdDev = defInteger Then
                     rightTmp = IIf(rightTmp = "", "N/A" & vbNewLine, rightTmp + "N/A" & vbNewLine)
                 Else
-                    rightTmp = IIf(rightTmp = "", Format(dblHVariance, "0.0000") & vbNewLine, rightTmp + Format(dblHVariance, "0.0000") & vbNewLine)
+                    rightTmp = IIf(rightTmp = "", Format(decHStdDev, "0.0000") & vbNewLine, rightTmp + Format(decHStdDev, "0.0000") & vbNewLine)
                 End If
             End If
             If arrHParameter.Contains("Max") = False Then
@@ -2122,18 +2122,18 @@ Partial Public Class lorviDorControl
             ' values of +3SD and -3SD
             If arrHParameter.Contains("+3SD") = False Then
                 leftTmp = IIf(leftTmp = "", "+3SD" & " :" & vbNewLine, leftTmp + "+3SD" & " :" & vbNewLine)
-                If dblHVariance = defInteger Then
+                If decHStdDev = defInteger Then
                     rightTmp = IIf(rightTmp = "", "N/A" & vbNewLine, rightTmp + "N/A" & vbNewLine)
                 Else
-                    rightTmp = IIf(rightTmp = "", Format(dblHMean + 3 * dblHVariance, "0.0000") & vbNewLine, rightTmp + Format(dblHMean + 3 * dblHVariance, "0.0000") & vbNewLine)
+                    rightTmp = IIf(rightTmp = "", Format(dblHMean + 3 * decHStdDev, "0.0000") & vbNewLine, rightTmp + Format(dblHMean + 3 * decHStdDev, "0.0000") & vbNewLine)
                 End If
             End If
             If arrHParameter.Contains("-3SD") = False Then
                 leftTmp = IIf(leftTmp = "", "-3SD" & " :" & vbNewLine, leftTmp + "-3SD" & " :" & vbNewLine)
-                If dblHVariance = defInteger Then
+                If decHStdDev = defInteger Then
                     rightTmp = IIf(rightTmp = "", "N/A" & vbNewLine, rightTmp + "N/A" & vbNewLine)
                 Else
-                    rightTmp = IIf(rightTmp = "", Format(dblHMean - 3 * dblHVariance, "0.0000") & vbNewLine, rightTmp + Format(dblHMean - 3 * dblHVariance, "0.0000") & vbNewLine)
+                    rightTmp = IIf(rightTmp = "", Format(dblHMean - 3 * decHStdDev, "0.0000") & vbNewLine, rightTmp + Format(dblHMean - 3 * decHStdDev, "0.0000") & vbNewLine)
                 End If
             End If
             If arrHParameter.Contains("Skew") = False Then
@@ -2281,7 +2281,7 @@ Partial Public Class lorviDorControl
                     End If
 
                     graphic2.FillRectangle(New SolidBrush(arrColors(i)), intLegendItemX + 7, intLegendItemY + fontLegend.Height * (index Mod 10) + 7, 10, 10)
-                    graphic2.DrawString(tmpBar.Name, fontLegend, tan2, intLegendItemX + 17, intLegendItemY + fontLegend.Height * (index Mod 10) + 7)
+                    graphic2.DrawString(tmpBar.Name, fontLegend, brushLegendText, intLegendItemX + 17, intLegendItemY + fontLegend.Height * (index Mod 10) + 7)
                     index = index + 1
                     arrActualBarName.Add(tmpBar.Name)
                 End If
@@ -2342,27 +2342,27 @@ Partial Public Class lorviDorControl
     Private Function funOOSCapability(ByVal decZValue As Decimal)
         Dim arrNormal() As Double
         Dim i As Integer, intNoOfPoint As Integer
-        Dim a As Double, e As Double, x As Double, dblProbability As Double
+        Dim a As Double, dblStep As Double, x As Double, dblProbability As Double
         If decZValue > 7 Then
             dblProbability = 1
             Return dblProbability
         Else
-            e = decZValue - (-7)
-            If Math.Round(e) > 0 Then
-                intNoOfPoint = 200 * CInt(Math.Round(e))
+            dblStep = decZValue - (-7)
+            If Math.Round(dblStep) > 0 Then
+                intNoOfPoint = 200 * CInt(Math.Round(dblStep))
             Else
                 intNoOfPoint = 200
             End If
             ReDim arrNormal(intNoOfPoint)
-            e = e / intNoOfPoint
+            dblStep = dblStep / intNoOfPoint
             For i = 0 To intNoOfPoint
-                x = -7 + e * i
+                x = -7 + dblStep * i
                 a = Math.Exp(-0.5 * (x ^ 2))
                 arrNormal(i) = 1 / Math.Sqrt(2 * Math.PI) * a
             Next
             ' integrate the normal density with the trapezoid rule
             For i = 1 To intNoOfPoint
-                arrNormal(i - 1) = (arrNormal(i - 1) + arrNormal(i)) * e / 2
+                arrNormal(i - 1) = (arrNormal(i - 1) + arrNormal(i)) * dblStep / 2
                 dblProbability += arrNormal(i - 1)
             Next
             Return dblProbability
@@ -2902,10 +2902,10 @@ Partial Public Class lorviDorControl
                     intCurveY2 = New Decimal(intYAxisMarkY - (CSng(decYCurveInterval) - dreYAxis.DisplayFrom) * CSng(decXCurveInterval))
                     ' Each point is shifted left by DisplayFrom and clamped to the chart area,
                     ' so the curve never leaves the frame horizontally.
-                    intCurveX2 = New Decimal(Math.Min(Math.Max(CSng(intStartX + fundNorm(decYCurveInterval, dblHMean, dblHVariance) * decXValueInterval) - dreXAxis.DisplayFrom * CSng(intGapBetweenIntervalXAxis), intStartX), intStartX + intWidthOfChartArea))
+                    intCurveX2 = New Decimal(Math.Min(Math.Max(CSng(intStartX + fundNorm(decYCurveInterval, dblHMean, decHStdDev) * decXValueInterval) - dreXAxis.DisplayFrom * CSng(intGapBetweenIntervalXAxis), intStartX), intStartX + intWidthOfChartArea))
                     decYCurveInterval += decYValueInterval
                     intCurveY = New Decimal(intYAxisMarkY - (CSng(decYCurveInterval) - dreYAxis.DisplayFrom) * CSng(decXCurveInterval))
-                    intCurveX = New Decimal(Math.Min(Math.Max(CSng(intStartX + fundNorm(decYCurveInterval, dblHMean, dblHVariance) * decXValueInterval) - dreXAxis.DisplayFrom * CSng(intGapBetweenIntervalXAxis), intStartX), intStartX + intWidthOfChartArea))
+                    intCurveX = New Decimal(Math.Min(Math.Max(CSng(intStartX + fundNorm(decYCurveInterval, dblHMean, decHStdDev) * decXValueInterval) - dreXAxis.DisplayFrom * CSng(intGapBetweenIntervalXAxis), intStartX), intStartX + intWidthOfChartArea))
 
                     grapBarChart.DrawLine(New Pen(ColorCurveColor), CSng(intCurveX2), CSng(intCurveY2), CSng(intCurveX), CSng(intCurveY))
                 End While

@@ -125,11 +125,11 @@ namespace velvaNex.Base
                 // that, for example "mesresource.en.resources01".
                 foreach (string file in Directory.GetFiles(ResourceDir, ResourceFile + ".resources*").OrderByDescending(x => x))
                 {
-                    // sign1 - 1 is the index of the dot after the language part. sign2 is the
+                    // suffixStart - 1 is the index of the dot after the language part. suffixLength is the
                     // length of the remainder, so sLanguageCode is ".resources" plus any suffix.
-                    int sign1 = ResourceDir.Length + 1 + ResourceFile.Length + 1;
-                    int sign2 = file.Length - (ResourceDir.Length + 1 + ResourceFile.Length);
-                    string sLanguageCode = file.Substring(sign1 - 1, sign2);
+                    int suffixStart = ResourceDir.Length + 1 + ResourceFile.Length + 1;
+                    int suffixLength = file.Length - (ResourceDir.Length + 1 + ResourceFile.Length);
+                    string sLanguageCode = file.Substring(suffixStart - 1, suffixLength);
                     if (sLanguageCode == ".resources")
                     {
                         TempFile = TempFile + "|" + file;
@@ -181,15 +181,15 @@ namespace velvaNex.Base
 
                 for (int i = 0; i <= sLanguageMode.Length - 1; i++)
                 {
-                    Dictionary<string, string> DstinTempReadResourceFile = new Dictionary<string, string>();
+                    Dictionary<string, string> dicNextResourceFile = new Dictionary<string, string>();
                     // The first file read becomes ret. Later files only add keys that ret does not
                     // yet have.
                     if (ret.Count.Equals(0))
                         ret = ReadResourceFile(sResourceFile[i]);
                     else
                     {
-                        DstinTempReadResourceFile = ReadResourceFile(sResourceFile[i]);
-                        MergeResourceDictionary(ref ret, ref DstinTempReadResourceFile);
+                        dicNextResourceFile = ReadResourceFile(sResourceFile[i]);
+                        MergeResourceDictionary(ref ret, ref dicNextResourceFile);
                     }
                 }
                 // The cache is updated only after every file has loaded. A failure partway through

@@ -245,14 +245,14 @@ Public Class DataGroup
         Dim decValueTemp As Decimal
         Dim decSum As Decimal
         Dim decSqrSum As Double
-        Dim decStroke As Double
-        Dim decQuadruplexed As Double
+        Dim decSumCubedDev As Double
+        Dim decSumFourthPowerDev As Double
         Dim decMax As Decimal
         Dim decMin As Decimal
         Dim decRng As Decimal
         Dim decAvg As Decimal
         Dim decValueCnt As Long = 0
-        Dim decFirmanceVar As Decimal
+        Dim decVariance As Decimal
         Dim decStandarDev As Decimal
         Dim decSkew As Decimal
         Dim decKurtosis As Decimal
@@ -286,13 +286,13 @@ Public Class DataGroup
                 ' Uses the one-pass sum-of-squares form. For 2, 4, 6: 56 - 3*4*4 = 8, divided by 2
                 ' gives 4, so the deviation is 2. Abs keeps rounding noise from producing a
                 ' negative variance.
-                decFirmanceVar = Math.Abs(decSqrSum - decValueCnt * decAvg * decAvg) / (decValueCnt - 1)
+                decVariance = Math.Abs(decSqrSum - decValueCnt * decAvg * decAvg) / (decValueCnt - 1)
                 ' Near-zero variance is forced to a deviation of exactly 0. That zero then keeps
                 ' skew and kurtosis at 0 instead of dividing by a tiny number.
-                If decFirmanceVar < 0.0000000001 Then
+                If decVariance < 0.0000000001 Then
                     decStandarDev = 0
                 Else
-                    decStandarDev = Math.Sqrt(decFirmanceVar)
+                    decStandarDev = Math.Sqrt(decVariance)
                 End If
                 'calculate skew and kurtosis
             End If
@@ -302,15 +302,15 @@ Public Class DataGroup
                         DataPointTemp = colDataPoint.Item(lngCnt)
                         If DataPointTemp.Excluded = False And DataPointTemp.Isolated = False And DataPointTemp.NotWorking = False Then
                             decValueTemp = DataPointTemp.YAxisValue
-                            decStroke = decStroke + Math.Pow(decValueTemp - decAvg, 3)
-                            decQuadruplexed = decQuadruplexed + Math.Pow(decValueTemp - decAvg, 4)
+                            decSumCubedDev = decSumCubedDev + Math.Pow(decValueTemp - decAvg, 3)
+                            decSumFourthPowerDev = decSumFourthPowerDev + Math.Pow(decValueTemp - decAvg, 4)
                         End If
                     Next lngCnt
-                    If DataStatistic.EnableSkew Then decSkew = decStroke / ((decValueCnt - 1) * (Math.Pow(decStandarDev, 3)))
+                    If DataStatistic.EnableSkew Then decSkew = decSumCubedDev / ((decValueCnt - 1) * (Math.Pow(decStandarDev, 3)))
                     ' Subtracting 3 gives excess kurtosis, so a normal shape scores about 0. Skew
                     ' and kurtosis both use (n - 1) times the matching power of the deviation as
                     ' divisor.
-                    If DataStatistic.EnableKurtosis Then decKurtosis = decQuadruplexed / ((decValueCnt - 1) * (Math.Pow(decStandarDev, 4))) - 3
+                    If DataStatistic.EnableKurtosis Then decKurtosis = decSumFourthPowerDev / ((decValueCnt - 1) * (Math.Pow(decStandarDev, 4))) - 3
                 End If
             End If
             With DataStatistic
@@ -320,7 +320,7 @@ Public Class DataGroup
                 .Min = decMin
                 .Range = decRng
                 .StdDev = decStandarDev
-                .Variance = decFirmanceVar
+                .Variance = decVariance
                 .Skew = decSkew
                 .Kurtosis = decKurtosis
                 .UsableValueCount = decValueCnt

@@ -2358,7 +2358,7 @@ namespace iMESStripMapHandler
             {
                 try
                 {
-                    List<byte[]> mux_DieContent = new List<byte[]>();
+                    List<byte[]> chunks = new List<byte[]>();
                     for (int i = 0; i < array.Length; i += chunkSize)
                     {
                         // The last chunk is shorter when the length is not a multiple of
@@ -2366,9 +2366,9 @@ namespace iMESStripMapHandler
                         int length = Math.Min(chunkSize, array.Length - i);
                         byte[] chunk = new byte[length];
                         Array.Copy(array, i, chunk, 0, length);
-                        mux_DieContent.Add(chunk);
+                        chunks.Add(chunk);
                     }
-                    return mux_DieContent;
+                    return chunks;
                 }
                 catch
                 {

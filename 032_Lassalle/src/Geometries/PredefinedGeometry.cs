@@ -650,7 +650,7 @@ namespace Lassalle.Geometries
 		/// </summary>
 		private static PointF[]	GetPolyPoint( NodeShapeStyle style, RectangleF rc)
 		{
-			float		angle, decal, teta;
+			float		angle, degToRad, angleStep;
 
 			PointF[]	points = null;
 			switch (style)
@@ -715,21 +715,21 @@ namespace Lassalle.Geometries
 				
 					// This factor converts degrees to radians, about pi/180. The angle is kept in
 					// degrees between steps and converted only for the Sin and Cos calls.
-					decal = 0.017453333f;
+					degToRad = 0.017453333f;
 					// 360 / num is the step between vertices: 90 degrees for 4 points and 45 for
 					// 8.
-					teta =  360 / num;
+					angleStep =  360 / num;
 					
 					for (int i = 0; i < num; i++)
 					{
-						angle = (angle)*decal;
+						angle = (angle)*degToRad;
 						// Sin gives X and Cos gives Y, so angle 0 is the bottom middle and
 						// vertices run counter-clockwise on screen. With 4 points the diamond is
 						// (0.5,1), (1,0.5), (0.5,0), (0,0.5). Starting at 90 puts the first vertex
 						// at the right middle.
 						points[i].X = (rc.Left + rc.Width/2 + (rc.Width/2)*(float)Math.Sin(angle));
 						points[i].Y = (rc.Top + rc.Height/2 + (rc.Height/2)*(float)Math.Cos(angle));
-						angle =  (angle)/decal + teta;
+						angle =  (angle)/degToRad + angleStep;
 					}
 					break;
 				}
@@ -796,7 +796,7 @@ namespace Lassalle.Geometries
 			case	NodeShapeStyle.SequentialAccessStorage:
 			{
 				points = new PointF[24];
-				decal = (0.017453333f);
+				degToRad = (0.017453333f);
 				angle = -45.0f;
 				
 				// 22 points from -45 degrees in 15-degree steps, ending at 270, which is the
@@ -804,10 +804,10 @@ namespace Lassalle.Geometries
 				// screen.
 				for (int i = 0; i < 22; i++)
 				{
-					angle = (angle)*decal;
+					angle = (angle)*degToRad;
 					points[i].X = (rc.Left + (rc.Width/2) + ((rc.Width/2) * (float)Math.Cos(angle)));
 					points[i].Y = (rc.Top + (rc.Height/2) - ((rc.Height/2)*(float)Math.Sin(angle)));
-					angle = (angle)/decal + 15.0f;
+					angle = (angle)/degToRad + 15.0f;
 				}
 				
 				// The tail runs from the bottom middle to the right edge, then up to the height of
