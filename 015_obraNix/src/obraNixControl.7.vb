@@ -381,14 +381,14 @@ Partial Public Class obraNixControl
     ' Under ClickOnce the config is read next to the deployment. The activation URI is preferred
     ' and the update location is used when the app was not started from a URI.
     If System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed Then
-      Dim strMESPath As String = String.Empty, stb As Uri
-      stb = CType(IIf(System.Deployment.Application.ApplicationDeployment.CurrentDeployment.ActivationUri Is Nothing, _
+      Dim strMESPath As String = String.Empty, deployUri As Uri
+      deployUri = CType(IIf(System.Deployment.Application.ApplicationDeployment.CurrentDeployment.ActivationUri Is Nothing, _
                                               System.Deployment.Application.ApplicationDeployment.CurrentDeployment.UpdateLocation, _
                                               System.Deployment.Application.ApplicationDeployment.CurrentDeployment.ActivationUri), Uri)
 
       ' Only this exact manifest suffix is stripped. A deployment published under another path
       ' keeps the full manifest URI, and the config path is built from that.
-      strMESPath = stb.ToString.Replace("/ClickOnce/MESSeries.application", "")
+      strMESPath = deployUri.ToString.Replace("/ClickOnce/MESSeries.application", "")
       strMESConfig = strMESPath + "/MESSeries.exe.config"
 
     Else

@@ -156,7 +156,7 @@ Public Class Figure
         Dim intWidth As Integer = objFigure.FigureSize.Width
         Dim objTempPen As New Pen(System.Drawing.Color.FromArgb(objFigure.BorderColor), objFigure.Width)					'20130425 	Modified
         Dim objTempBrush As Brush
-        Dim ur_point() As Point
+        Dim polygonPoints() As Point
 
         If FillColor = 0 Then                                                           '20130426	Modified
             objTempBrush = New SolidBrush(System.Drawing.Color.FromArgb(objFigure.FillColor))  '20130426	Modified
@@ -185,21 +185,21 @@ Public Class Figure
             End If
 
         ElseIf (objFigure.Shape = FigureShape.ShapeTriangle) Or (objFigure.Shape = FigureShape.ShapeX) Then
-            ReDim ur_point(3)
+            ReDim polygonPoints(3)
             intX = intX
             ' intY moves to the bottom edge. The points run bottom-left, bottom-right, the apex at
             ' mid-width on the top edge, and back to bottom-left to close the outline.
             intY = intY + intHeight
-            ur_point(0) = New System.Drawing.Point(intX, intY)
-            ur_point(1) = New System.Drawing.Point(intX + intWidth, intY)
+            polygonPoints(0) = New System.Drawing.Point(intX, intY)
+            polygonPoints(1) = New System.Drawing.Point(intX + intWidth, intY)
             ' intWidth / 2 is floating division, and the conversion to Integer rounds halves to
             ' even: width 5 gives 2.5 and so 2.
-            ur_point(2) = New System.Drawing.Point((intX + intWidth / 2), (intY - intHeight))
-            ur_point(3) = New System.Drawing.Point(intX, intY)
+            polygonPoints(2) = New System.Drawing.Point((intX + intWidth / 2), (intY - intHeight))
+            polygonPoints(3) = New System.Drawing.Point(intX, intY)
             If objFigure.Filled Then
-                objTempGraphics.FillPolygon(objTempBrush, ur_point)
+                objTempGraphics.FillPolygon(objTempBrush, polygonPoints)
             End If
-            objTempGraphics.DrawPolygon(objTempPen, ur_point)
+            objTempGraphics.DrawPolygon(objTempPen, polygonPoints)
             ' ShapeX draws the triangle and then the cross. intY - intHeight restores the top edge
             ' for the cross's box.
             If objFigure.Shape = FigureShape.ShapeX Then                   'draw x
@@ -229,16 +229,16 @@ Public Class Figure
 
         ElseIf (objFigure.Shape = FigureShape.ShapeDiamond) Then
             ' Five points, the last repeating the top one: top, left, bottom, right.
-            ReDim ur_point(4)
-            ur_point(0) = New System.Drawing.Point(intX + intWidth / 2, intY)
-            ur_point(1) = New System.Drawing.Point(intX, intY + intHeight / 2)
-            ur_point(2) = New System.Drawing.Point(intX + intWidth / 2, intY + intHeight)
-            ur_point(3) = New System.Drawing.Point(intX + intWidth, intY + intHeight / 2)
-            ur_point(4) = New System.Drawing.Point(intX + intWidth / 2, intY)
+            ReDim polygonPoints(4)
+            polygonPoints(0) = New System.Drawing.Point(intX + intWidth / 2, intY)
+            polygonPoints(1) = New System.Drawing.Point(intX, intY + intHeight / 2)
+            polygonPoints(2) = New System.Drawing.Point(intX + intWidth / 2, intY + intHeight)
+            polygonPoints(3) = New System.Drawing.Point(intX + intWidth, intY + intHeight / 2)
+            polygonPoints(4) = New System.Drawing.Point(intX + intWidth / 2, intY)
             If objFigure.Filled Then
-                objTempGraphics.FillPolygon(objTempBrush, ur_point)
+                objTempGraphics.FillPolygon(objTempBrush, polygonPoints)
             End If
-            objTempGraphics.DrawPolygon(objTempPen, ur_point)
+            objTempGraphics.DrawPolygon(objTempPen, polygonPoints)
 
         ElseIf (objFigure.Shape = FigureShape.ShapeDot) Then              '20130609 	Modified
             ' The quarter size rounds to even: 6 gives 1.5 and so 2, which puts the outline 4 by 4

@@ -162,25 +162,25 @@ namespace velvaNex.Base.ProjectBase.Utility
             Type objectType = myobj.GetType();
             Type target = typeof(T);
             // The target type needs a public parameterless constructor.
-            var x = Activator.CreateInstance(target, false);
+            var result = Activator.CreateInstance(target, false);
 
-            var z = from source in objectType.GetMembers().ToList()
+            var sourceProps = from source in objectType.GetMembers().ToList()
                     where source.MemberType == MemberTypes.Property
                     select source;
-            var d = from source in target.GetMembers().ToList()
+            var targetProps = from source in target.GetMembers().ToList()
                     where source.MemberType == MemberTypes.Property
                     select source;
-            List<string> memberlist = d.Select(a => a.Name).ToList();
-            var members = z.Where(s => memberlist.Contains(s.Name)).ToList();
+            List<string> memberlist = targetProps.Select(a => a.Name).ToList();
+            var members = sourceProps.Where(s => memberlist.Contains(s.Name)).ToList();
 
             foreach (var item in members)
             {
                 PropertyInfo propertyInfo = typeof(T).GetProperty(item.Name);
                 Object value = myobj.GetType().GetProperty(item.Name).GetValue(myobj, null);
-                propertyInfo.SetValue(x, value, null);
+                propertyInfo.SetValue(result, value, null);
             }
 
-            return (T)x;
+            return (T)result;
         }
 
         /// <summary>
