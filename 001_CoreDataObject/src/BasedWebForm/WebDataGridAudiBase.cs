@@ -129,25 +129,8 @@ namespace Core.DataObject.BasedWebForm
         public WebDataGridAudiBase(DataGrid newDataGrid,
                                         string newDatabaseTableName,
                                         string newConfigurationTableName,
-                                        Page newPage)
+                                        Page newPage) : this(newDataGrid, newDatabaseTableName, newConfigurationTableName, newPage, null)
         {
-            dataGrid = newDataGrid;
-            tableName = newDatabaseTableName;
-            configTableName = newConfigurationTableName;
-            page = newPage;
-            InitDataObject();
-            //開發階段的Data Check
-            dataChecker.CheckData();
-
-            pageName = page.GetType().ToString() + "_";
-            initialDataGridColumnNumber = dataGrid.Columns.Count;
-            dataTable = (DataTable)page.Session[pageName + configTableName + DATA_TABLE];
-            if (dataTable == null)
-            {
-                CreateEmptyDataTable();
-                BindDataGridData(emptyDataTable);
-                page.Session[pageName + configTableName + DATA_TABLE] = null;
-            }
         }
 
         /// <summary>
