@@ -123,7 +123,7 @@ Partial Public Class iMESOnlineControlChartControl
 
             If ChkExecutionSuccess(xmlServerReturn) Then
                 'Return message, Handle data returned.
-                If DS.Tables(0) Is Nothing Then
+                If DS.Tables.Count = 0 OrElse DS.Tables(0) Is Nothing Then
                     MsgBox(ChgTranslateName_Msg("0000-203006", "Get Rule Check Result fail !"), MsgBoxStyle.Exclamation, Me.Text)
                     Exit Function
                 End If
