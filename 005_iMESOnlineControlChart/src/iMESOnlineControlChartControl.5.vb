@@ -335,7 +335,10 @@ Partial Public Class iMESOnlineControlChartControl
         Catch ex As Exception
 
         Finally
-
+            If fs IsNot Nothing Then fs.Close()
+            If grTo IsNot Nothing Then grTo.Dispose()
+            If bm IsNot Nothing Then bm.Dispose()
+            If grFrom IsNot Nothing Then grFrom.Dispose()
         End Try
     End Function
 
