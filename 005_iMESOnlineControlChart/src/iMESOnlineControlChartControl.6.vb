@@ -223,11 +223,11 @@ Partial Public Class iMESOnlineControlChartControl
                 End If
             Next
 
-            ' When every value is the same, spread by 10% of that value: 50 gives 45..55. Zero
+            ' When every value is the same, spread by 10% of its size: 50 gives 45..55, -50 -55..-45. Zero
             ' stays zero, which the next check handles.
             If dblYMaxValue = dblYMinValue Then
-                dblYMaxValue = dblYMaxValue + dblYMaxValue * 0.1
-                dblYMinValue = dblYMinValue - dblYMinValue * 0.1
+                dblYMaxValue = dblYMaxValue + Math.Abs(dblYMaxValue) * 0.1
+                dblYMinValue = dblYMinValue - Math.Abs(dblYMinValue) * 0.1
 
             End If
 
@@ -325,7 +325,7 @@ Partial Public Class iMESOnlineControlChartControl
             ChartT.Size = New System.Drawing.Size(ChartWidth * 10, ChartHeight)
             ChartR.Size = New System.Drawing.Size(ChartWidth * 10, ChartHeight)
 
-            If ChartWidth * 8 < 400 Then
+            If ChartWidth * 10 < 400 Then
                 ChartT.ChartWidth = intChartWidth
                 ChartT.ChartHeight = ChartHeight - 30
                 ChartR.ChartWidth = intChartWidth
@@ -383,6 +383,7 @@ Partial Public Class iMESOnlineControlChartControl
     ''' </summary>
     Private Sub funCaptureScreen()
         Dim myGraphics As Graphics = Me.CreateGraphics
+        If Not IsNothing(memoryImage) Then memoryImage.Dispose()
         memoryImage = New Bitmap(Me.ClientRectangle.Width, Me.ClientRectangle.Height, myGraphics)
         Dim memoryGraphics As Graphics = Graphics.FromImage(memoryImage)
         Dim dc1 As IntPtr = myGraphics.GetHdc
@@ -390,6 +391,8 @@ Partial Public Class iMESOnlineControlChartControl
         BitBlt(dc2, 0, 0, Me.ClientRectangle.Width, Me.ClientRectangle.Height, dc1, 0, 0, 13369376)
         myGraphics.ReleaseHdc(dc1)
         memoryGraphics.ReleaseHdc(dc2)
+        memoryGraphics.Dispose()
+        myGraphics.Dispose()
     End Sub
 
     Private Sub iMESOnlineControlChart_LostFocus(sender As Object, e As EventArgs) Handles Me.LostFocus
