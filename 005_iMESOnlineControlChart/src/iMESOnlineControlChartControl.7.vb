@@ -203,19 +203,20 @@ Partial Public Class iMESOnlineControlChartControl
                 funCaptureScreen()
 
                 ' OpenFile creates the file or overwrites an existing one.
-                Dim fsSave As System.IO.FileStream = fileSave.OpenFile
-                ' FilterIndex is 1-based and follows the filter order. The chosen filter, not the
-                ' typed extension, decides the format.
-                Select Case fileSave.FilterIndex
-                    Case 1
-                        memoryImage.Save(fsSave, Drawing.Imaging.ImageFormat.Jpeg)
-                    Case 2
-                        memoryImage.Save(fsSave, Drawing.Imaging.ImageFormat.Bmp)
-                    Case 3
-                        memoryImage.Save(fsSave, Drawing.Imaging.ImageFormat.Gif)
-                End Select
+                Using fsSave As System.IO.FileStream = fileSave.OpenFile
+                    ' FilterIndex is 1-based and follows the filter order. The chosen filter, not the
+                    ' typed extension, decides the format.
+                    Select Case fileSave.FilterIndex
+                        Case 1
+                            memoryImage.Save(fsSave, Drawing.Imaging.ImageFormat.Jpeg)
+                        Case 2
+                            memoryImage.Save(fsSave, Drawing.Imaging.ImageFormat.Bmp)
+                        Case 3
+                            memoryImage.Save(fsSave, Drawing.Imaging.ImageFormat.Gif)
+                    End Select
 
-                fsSave.Close()
+                    fsSave.Close()
+                End Using
                 Cursor.Current = Cursors.Default
                 MsgBox("Save Chart OK!")
             Catch ex As Exception
