@@ -47,7 +47,7 @@ Partial Public Class iMESOnlineControlChartControl
 
     Public dtViolation As DataTable
     Public blnDtQCItemClear As Boolean = False
-    Public iugQCItemInControl As obraNixControl = iugQCItem
+    Public iugQCItemInControl As obraNixControl
 
     ''' <summary>
     ''' Created with the control, so it can be used before any data is loaded.
@@ -107,6 +107,7 @@ Partial Public Class iMESOnlineControlChartControl
     ''' </summary>
     Public Sub New()
         InitializeComponent()
+        iugQCItemInControl = iugQCItem
     End Sub
 
     'UserControl overrides dispose to clean up the component list.
