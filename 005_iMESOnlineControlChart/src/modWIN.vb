@@ -438,6 +438,8 @@ Module modWIN
                 Else
                     Return -1
                 End If
+            Else
+                Return -1
             End If
         Catch
             Return -1
@@ -495,7 +497,7 @@ Module modWIN
 
             Else
                 If FoundRow.Cells.Exists(strColumnName) Then
-                    If FoundRow.Cells(strColumnName).Value = strFindValue Then
+                    If FoundRow.Cells(strColumnName).Value.ToString = strFindValue Then
                         Return FoundRow
                     End If
                 End If
@@ -573,7 +575,7 @@ Module modWIN
                 For i = 0 To TmpPmyKey.Length - 1
                     If Not FoundRow.Cells.Exists(TmpPmyKey(i).ColumnName) Then
                         blnFind = False
-                        Return Nothing
+                        Exit For
                     End If
                 Next
                 If blnFind Then
@@ -634,7 +636,12 @@ Module modWIN
                 Next
                 If blnFind Then
                     For i = 0 To TmpPmyKey.Length - 1
-                        If Not FoundRow.Cells(TmpPmyKey(i).ColumnName).Value = TmpVals(i) Then
+                        If Not FoundRow.Cells(TmpPmyKey(i).ColumnName).Value Is System.DBNull.Value Then
+                            If Not FoundRow.Cells(TmpPmyKey(i).ColumnName).Value = TmpVals(i) Then
+                                blnFind = False
+                                Exit For
+                            End If
+                        Else
                             blnFind = False
                             Exit For
                         End If
@@ -1052,7 +1059,7 @@ Module modWIN
                 Dim ActivationPath As String = ActivationUrl.ToString().Replace("/ClickOnce/MESSeries.application", "") & "/MESSeries.exe.config"
                 Dim XMLDOC As New XmlDocument
                 XMLDOC.Load(ActivationPath)
-                If IsNothing(XMLDOC.SelectSingleNode("//" & gSettingMode).Attributes(key)) Then
+                If gSettingMode = "" OrElse IsNothing(XMLDOC.SelectSingleNode("//" & gSettingMode).Attributes(key)) Then
                     value = XMLDOC.SelectSingleNode("//appSettings/add[@key='" & key & "']").Attributes("value").Value.ToString
                 Else
                     value = XMLDOC.SelectSingleNode("//" & gSettingMode).Attributes(key).Value.ToString
@@ -1614,12 +1621,13 @@ Module modWIN
             xw.WriteEndElement()
             xw.WriteEndDocument()
             xw.Flush()
-            Dim strBuff As Byte() = ms.GetBuffer()
+            Dim strBuff As Byte() = ms.ToArray()
             Dim d As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
 
             Dim c As Char() = New Char(strBuff.Length) {}
-            d.GetChars(strBuff, 2, strBuff.Length - 2, c, 0)
-            SoapMessage = New String(c)
+            Dim intPre As Integer = System.Text.Encoding.UTF8.GetPreamble().Length
+            Dim intLen As Integer = d.GetChars(strBuff, intPre, strBuff.Length - intPre, c, 0)
+            SoapMessage = New String(c, 0, intLen)
             xw.Close()
             ms.Close()
         Catch ex As Exception
@@ -1848,7 +1856,7 @@ Module modWIN
                 blnUseControl = False
             End If
 
-            If dsTemp.Tables(0) Is Nothing OrElse dsTemp.Tables(0).Rows.Count = 0 Then
+            If dsTemp.Tables.Count = 0 OrElse dsTemp.Tables(0) Is Nothing OrElse dsTemp.Tables(0).Rows.Count = 0 Then
                 blnUseControl = False
             Else
                 blnUseControl = True
