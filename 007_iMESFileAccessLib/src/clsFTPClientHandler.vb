@@ -551,11 +551,11 @@ Public Class clsFTPClientHandler
                 End If
 
                 If StartLine = True Then
-                    If str_Input.Chars(0) <> "/" Then
+                    If Not str_Input.StartsWith("/") Then
                         str_Input = "/" + str_Input
                     End If
                 Else
-                    If str_Input.Chars(0) = "/" Then
+                    If str_Input.StartsWith("/") Then
                         str_Input = Mid(str_Input, 2, str_Input.Length - 1)
                     End If
                 End If

@@ -118,6 +118,9 @@ Public Class FTPClientHandlerTests
             Assert.Equal(0, ftp.funFTPDownload(local, folder, "b.txt"))
             Assert.Equal("12345", File.ReadAllText(Path.Combine(local, "b.txt")))
             Assert.Equal(0, ftp.funFTPDeleteFile(folder, "b.txt"))
+            ' The server's root given as its address, with no "/" after it.
+            Assert.Equal(0, ftp.funFTPUpload(local, "up.txt", "ftp://127.0.0.1:2121", folder & "/c.txt"))
+            Assert.Equal(0, ftp.funFTPDeleteFile(folder, "c.txt"))
             Assert.False(ftp.funCheckIfFtpFileExists("/" & folder & "/b.txt"))
         Finally
             Directory.Delete(local, True)
