@@ -262,6 +262,7 @@ Partial Public Class AutoLogOut
             txtMessage.Text = "Last detect:" & Now.ToLongDateString & " " & Now.ToLongTimeString
             System.Windows.Forms.Application.DoEvents()
         Catch ex As Exception
+            iMESMsgBoxShowDialog("系統連線發生異常,請重新登入(" & ex.Message & ") MESWebServiceHost:" & gMESWebServiceHost, MsgBoxStyle.Exclamation, Nothing)
         Finally
             If Not IsNothing(dsLoginInfo) Then dsLoginInfo.Dispose()
         End Try
