@@ -100,6 +100,7 @@ Public Module modWIN
         ' Argument : datat view and column name
         ' Return  : integer
 
+        FindRecordPosition = -1
         Try
             If strFindValue <> "" Then
                 Dim iPos As Integer
