@@ -798,6 +798,7 @@ Public Class clsLotReleaseLogHandle
             strSQL = "  Delete From  tblWIPReleaseLogComponent" & _
                      " Where LotSerial = '" & funSqlText(LotSerial) & "'"
             If Me.ColSQL IsNot Nothing Then Me.ColSQL.Add(strSQL)   '回傳sql
+            If Me.ColSQL_Rows IsNot Nothing Then Me.ColSQL_Rows.Add(-1)   '回傳sql
             Return strSQL
         Catch ex As Exception
             Throw
@@ -816,6 +817,7 @@ Public Class clsLotReleaseLogHandle
             strSQL = "  Delete From  tblWIPReleaseLogBin" & _
                      " Where LotSerial = '" & funSqlText(LotSerial) & "'"
             If Me.ColSQL IsNot Nothing Then Me.ColSQL.Add(strSQL)   '回傳sql
+            If Me.ColSQL_Rows IsNot Nothing Then Me.ColSQL_Rows.Add(-1)   '回傳sql
             Return strSQL
         Catch ex As Exception
             Throw
