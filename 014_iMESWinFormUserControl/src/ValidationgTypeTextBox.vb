@@ -208,9 +208,9 @@ Public Class ValidationgTypeTextBox
         If MyTextBox.Text.Length > 0 And _autotoupper Then MyTextBox.Text = MyTextBox.Text.Trim.ToUpper
         If ValueType = ValMode.Num Then
             If MyTextBox.Text <> "" Then
-                ' A lone "-" or "." passes the key filter but is not a number, so it is rejected
-                ' here before the CSng conversions below.
-                If MyTextBox.Text.Length = 1 And (InStr(MyTextBox.Text, ".") <> 0 Or InStr(MyTextBox.Text, "-") <> 0) Then
+                ' A lone "-" or ".", or "-." together, passes the key filter but is not a number,
+                ' so it is rejected here before the CSng conversions below.
+                If (MyTextBox.Text.Length = 1 And (InStr(MyTextBox.Text, ".") <> 0 Or InStr(MyTextBox.Text, "-") <> 0)) Or MyTextBox.Text = "-." Then
                     RaiseEvent ValidationFailed(Me, New EventArgs())
                     MyTextBox.Focus()
                     Exit Sub

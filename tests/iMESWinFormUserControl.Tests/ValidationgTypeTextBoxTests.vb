@@ -100,6 +100,7 @@ Public Class ValidationgTypeTextBoxTests
         Assert.Equal(1, LeaveWith("100.5"))
         Assert.Equal(1, LeaveWith("-1"))
         Assert.Equal(1, LeaveWith("-"))
+        Assert.Equal(1, LeaveWith("-."))
         Assert.Equal(0, LeaveWith(""))
 
         box.ValueType = ValMode.AlphaNum
