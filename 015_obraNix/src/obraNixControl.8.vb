@@ -93,7 +93,7 @@ Partial Public Class obraNixControl
             ' The column object comes from band 0, and the row's cell is looked up by that
             ' column's key.
             oColumn = UltraGrid1.DisplayLayout.Bands(0).Columns(sSearchColumn)
-            If Not (oColumn.Hidden) Then
+            If Not (oColumn.Hidden) AndAlso oRow.Band.Columns.Exists(oColumn.Key) Then
                 If oRow.Cells(oColumn.Key).Value Is Nothing Then
                 ElseIf oRow.Cells(oColumn.Key).Value.GetType Is Type.GetType("System.Byte[]") Then
                 Else
