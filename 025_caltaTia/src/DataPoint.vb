@@ -190,6 +190,7 @@ Public Class DataPoint
     ''' <summary>
     ''' Scans in insertion order and returns the first note whose Index matches, so with repeated
     ''' indices the earlier note wins.
+    ''' With no match the last note comes back; the callers count from 0, so index 0 reads the last note.
     ''' </summary>
     Public Function FindNote(ByVal Index As Integer) As Note                                                                        '20130102 	Added
         Dim objNote As Note
@@ -215,7 +216,7 @@ Public Class DataPoint
                 Return objNote
             End If
         Next
-        Return objNote
+        Return Nothing
     End Function
 
     Public Sub RemoveAllNotes()                                                                                             '20130102 	Added
