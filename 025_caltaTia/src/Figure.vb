@@ -167,21 +167,21 @@ Public Class Figure
         ' The fill is drawn before the outline so the border stays on top.
         If (objFigure.Shape = FigureShape.ShapeCircle) Or (objFigure.Shape = FigureShape.ShapeCircleX) Then
             If objFigure.Filled Then
-                objTempGraphics.FillEllipse(objTempBrush, intX, intY, intHeight, intWidth)
+                objTempGraphics.FillEllipse(objTempBrush, intX, intY, intWidth, intHeight)
             End If
-            objTempGraphics.DrawEllipse(objTempPen, intX, intY, intHeight, intWidth)
+            objTempGraphics.DrawEllipse(objTempPen, intX, intY, intWidth, intHeight)
             If objFigure.Shape = FigureShape.ShapeCircleX Then             'draw X
-                funDrawX(objTempGraphics, objTempPen, intX, intY, intHeight, intWidth)
+                funDrawX(objTempGraphics, objTempPen, intX, intY, intWidth, intHeight)
             End If
 
         ElseIf (objFigure.Shape = FigureShape.ShapeSquare) Or (objFigure.Shape = FigureShape.ShapeSquareX) Then                               '20131218	Modified
             If objFigure.Filled Then
-                objTempGraphics.FillRectangle(objTempBrush, intX, intY, intHeight, intWidth)
+                objTempGraphics.FillRectangle(objTempBrush, intX, intY, intWidth, intHeight)
             End If
-            objTempGraphics.DrawRectangle(objTempPen, intX, intY, intHeight, intWidth)
+            objTempGraphics.DrawRectangle(objTempPen, intX, intY, intWidth, intHeight)
 
             If objFigure.Shape = FigureShape.ShapeSquareX Then             'draw X
-                funDrawX(objTempGraphics, objTempPen, intX, intY, intHeight, intWidth)
+                funDrawX(objTempGraphics, objTempPen, intX, intY, intWidth, intHeight)
             End If
 
         ElseIf (objFigure.Shape = FigureShape.ShapeTriangle) Or (objFigure.Shape = FigureShape.ShapeX) Then
@@ -246,7 +246,7 @@ Public Class Figure
             intHeight = intHeight / 4
             intWidth = intWidth / 4
             If objFigure.Filled Then
-                objTempGraphics.FillEllipse(objTempBrush, intX + intWidth, intY + intHeight, intHeight, intWidth)
+                objTempGraphics.FillEllipse(objTempBrush, intX + intWidth, intY + intHeight, intHeight * 2, intWidth * 2)
             End If
             objTempGraphics.DrawEllipse(objTempPen, intX + intWidth, intY + intHeight, intHeight * 2, intWidth * 2)
 
@@ -260,6 +260,8 @@ Public Class Figure
 
         End If
 
+        objTempPen.Dispose()
+        objTempBrush.Dispose()
     End Sub
 
     ''' <summary>
