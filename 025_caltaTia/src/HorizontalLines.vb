@@ -50,10 +50,14 @@ Public Class HorizontalLines
 #Region "Add HorizontalLine"
     Public Sub AddHorizontalLine(ByVal Value As HorizontalLine)
 
-        ' The new index is the count before adding, so the first line gets 0. Removals do not
-        ' renumber, so a later add can reuse an index still in use; look-ups then act on the first
-        ' match.
-        Value.SetIndex = colHorizontalLine.Count
+        ' The new index is at least the count before adding, so the first line gets 0. Removals do
+        ' not renumber, so the new index is also kept above every index still in use.
+        Dim i As Integer
+        Dim intNext As Integer = colHorizontalLine.Count
+        For i = 0 To colHorizontalLine.Count - 1
+            If colHorizontalLine(i).index >= intNext Then intNext = colHorizontalLine(i).index + 1
+        Next i
+        Value.SetIndex = intNext
         colHorizontalLine.Add(Value)
     End Sub
 #End Region
@@ -111,7 +115,8 @@ Public Class HorizontalLines
 
         For i = 0 To colHorizontalLine.Count - 1
             If colHorizontalLine(i).index = index Then
-                ' The incoming line keeps its own Index and is not set to index.
+                ' The incoming line takes over index, so it is found where the old line was.
+                InputHorizontalLine.SetIndex = index
                 colHorizontalLine(i) = InputHorizontalLine
                 Exit For
             End If
