@@ -10,12 +10,12 @@ Partial Class caltaTiaControl
         End If
         MyBase.Dispose(disposing)
 
-        arlDataGroup.Clear()
-        arlFigures.Clear()
-        arlSeparateLines.Clear()
-        arlHorizontalLines.Clear()
-        arlClickedDataPoints.Clear()
-        arlPictureBox.Clear()
+        If Not IsNothing(arlDataGroup) Then arlDataGroup.Clear()
+        If Not IsNothing(arlFigures) Then arlFigures.Clear()
+        If Not IsNothing(arlSeparateLines) Then arlSeparateLines.Clear()
+        If Not IsNothing(arlHorizontalLines) Then arlHorizontalLines.Clear()
+        If Not IsNothing(arlClickedDataPoints) Then arlClickedDataPoints.Clear()
+        If Not IsNothing(arlPictureBox) Then arlPictureBox.Clear()
 
         dreXAxis = Nothing
         dreYAxis = Nothing
