@@ -203,22 +203,22 @@ Public Class Figure
             ' ShapeX draws the triangle and then the cross. intY - intHeight restores the top edge
             ' for the cross's box.
             If objFigure.Shape = FigureShape.ShapeX Then                   'draw x
-                Call funDrawX(objTempGraphics, objTempPen, intX, intY - intHeight, intHeight, intWidth)
+                Call funDrawX(objTempGraphics, objTempPen, intX, intY - intHeight, intWidth, intHeight)
             End If
 
         ElseIf (objFigure.Shape = FigureShape.ShapeBullet) Then            '20130609 	Modified
             If objFigure.Filled Then
-                objTempGraphics.FillEllipse(objTempBrush, intX, intY, intHeight, intWidth)
+                objTempGraphics.FillEllipse(objTempBrush, intX, intY, intWidth, intHeight)
 
             End If
-            objTempGraphics.DrawEllipse(objTempPen, intX, intY, intHeight, intWidth)
+            objTempGraphics.DrawEllipse(objTempPen, intX, intY, intWidth, intHeight)
             ' The inner ring is half size and shifted by a quarter. For a 6 by 6 box at (10, 10)
             ' it is 3 by 3 at (12, 12), since 11.5 rounds to even.
             intHeight = intHeight / 2
             intWidth = intWidth / 2
             intX = intX + intWidth / 2
             intY = intY + intHeight / 2
-            objTempGraphics.DrawEllipse(objTempPen, intX, intY, intHeight, intWidth)
+            objTempGraphics.DrawEllipse(objTempPen, intX, intY, intWidth, intHeight)
         ElseIf (objFigure.Shape = FigureShape.ShapeDash) Then      '20130609 	Modified
             ' The line starts at the box centre and runs one full width to the right, past the box
             ' edge: for 6 by 6 at (10, 10), from (13, 13) to (19, 13).
@@ -246,9 +246,9 @@ Public Class Figure
             intHeight = intHeight / 4
             intWidth = intWidth / 4
             If objFigure.Filled Then
-                objTempGraphics.FillEllipse(objTempBrush, intX + intWidth, intY + intHeight, intHeight * 2, intWidth * 2)
+                objTempGraphics.FillEllipse(objTempBrush, intX + intWidth, intY + intHeight, intWidth * 2, intHeight * 2)
             End If
-            objTempGraphics.DrawEllipse(objTempPen, intX + intWidth, intY + intHeight, intHeight * 2, intWidth * 2)
+            objTempGraphics.DrawEllipse(objTempPen, intX + intWidth, intY + intHeight, intWidth * 2, intHeight * 2)
 
         ElseIf (objFigure.Shape = FigureShape.ShapeFlag) Then          '20130727 	Modified
             ' Integer division truncates here. For 6 by 6 at (10, 10): base from (10, 16) to (16,
