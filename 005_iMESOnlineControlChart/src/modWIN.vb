@@ -631,7 +631,7 @@ Module modWIN
                 For i = 0 To TmpPmyKey.Length - 1
                     If Not FoundRow.Cells.Exists(TmpPmyKey(i).ColumnName) Then
                         blnFind = False
-                        Return Nothing
+                        Exit For
                     End If
                 Next
                 If blnFind Then
