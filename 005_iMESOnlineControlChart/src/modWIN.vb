@@ -1265,7 +1265,7 @@ Module modWIN
             Exit Function
         End If
 
-        If dsTemp.Tables(0) Is Nothing OrElse dsTemp.Tables(0).Rows.Count = 0 Then
+        If dsTemp.Tables.Count = 0 OrElse dsTemp.Tables(0) Is Nothing OrElse dsTemp.Tables(0).Rows.Count = 0 Then
             funIssueControl_ReadOnly(colControl)
             Exit Function
         End If
