@@ -186,7 +186,6 @@ Public Class Figure
 
         ElseIf (objFigure.Shape = FigureShape.ShapeTriangle) Or (objFigure.Shape = FigureShape.ShapeX) Then
             ReDim polygonPoints(3)
-            intX = intX
             ' intY moves to the bottom edge. The points run bottom-left, bottom-right, the apex at
             ' mid-width on the top edge, and back to bottom-left to close the outline.
             intY = intY + intHeight
