@@ -449,41 +449,7 @@ Module modWIN
 
     'check if there has more extrainfo displayed after the HB modification which more than one records in mroutedetail
     Public Function FindRecordPosition(ByRef grd As obraNix.obraNixControl, ByRef strColumnName As String, ByRef strFindValue As String) As Infragistics.Win.UltraWinGrid.UltraGridRow
-        'Declaration
-        Dim FoundRow As Infragistics.Win.UltraWinGrid.UltraGridRow
-
-        'Function Process
-        FoundRow = grd.obraNix.GetRow(Infragistics.Win.UltraWinGrid.ChildRow.First)
-        While Not (FoundRow Is Nothing)
-            If FoundRow.IsGroupByRow Then
-
-            Else
-                If FoundRow.Cells.Exists(strColumnName) Then
-                    If FoundRow.Cells(strColumnName).Value.ToString = strFindValue Then
-                        Return FoundRow
-                    End If
-                End If
-            End If
-
-            If FoundRow.HasChild Then
-                Dim ugrFound As Infragistics.Win.UltraWinGrid.UltraGridRow = funFindPosition(FoundRow.GetChild(Infragistics.Win.UltraWinGrid.ChildRow.First), strColumnName, strFindValue)
-                If ugrFound Is Nothing Then
-                    If FoundRow.HasNextSibling Then
-                        FoundRow = FoundRow.GetSibling(Infragistics.Win.UltraWinGrid.SiblingRow.Next)
-                    Else
-                        FoundRow = Nothing
-                    End If
-                Else
-                    Return ugrFound
-                End If
-            Else
-                If FoundRow.HasNextSibling Then
-                    FoundRow = FoundRow.GetSibling(Infragistics.Win.UltraWinGrid.SiblingRow.Next)
-                Else
-                    FoundRow = Nothing
-                End If
-            End If
-        End While
+        Return funFindPosition(grd.obraNix.GetRow(Infragistics.Win.UltraWinGrid.ChildRow.First), strColumnName, strFindValue)
     End Function
 
     'funFindPosition for UltraGrid
@@ -561,60 +527,7 @@ Module modWIN
     End Function
     'define multiple columns find
     Public Function FindRecordPosition_ByMutiCol(ByRef grd As obraNix.obraNixControl, ByRef TmpPmyKey() As DataColumn, ByRef TmpVals() As Object) As Infragistics.Win.UltraWinGrid.UltraGridRow
-        'Declaration
-        Dim FoundRow As Infragistics.Win.UltraWinGrid.UltraGridRow
-
-        'Function Process
-        FoundRow = grd.obraNix.GetRow(Infragistics.Win.UltraWinGrid.ChildRow.First)
-        While Not (FoundRow Is Nothing)
-            If FoundRow.IsGroupByRow Then
-
-            Else
-                Dim blnFind As Boolean = True
-                Dim i As Integer
-                For i = 0 To TmpPmyKey.Length - 1
-                    If Not FoundRow.Cells.Exists(TmpPmyKey(i).ColumnName) Then
-                        blnFind = False
-                        Exit For
-                    End If
-                Next
-                If blnFind Then
-                    For i = 0 To TmpPmyKey.Length - 1
-                        If Not FoundRow.Cells(TmpPmyKey(i).ColumnName).Value Is System.DBNull.Value Then
-                            If Not FoundRow.Cells(TmpPmyKey(i).ColumnName).Value = TmpVals(i) Then
-                                blnFind = False
-                                Exit For
-                            End If
-                        Else
-                            blnFind = False
-                            Exit For
-                        End If
-                    Next
-                    If blnFind Then
-                        Return FoundRow
-                    End If
-                End If
-            End If
-
-            If FoundRow.HasChild Then
-                Dim ugrFound As Infragistics.Win.UltraWinGrid.UltraGridRow = funFindPosition_Multi(FoundRow.GetChild(Infragistics.Win.UltraWinGrid.ChildRow.First), TmpPmyKey, TmpVals)
-                If ugrFound Is Nothing Then
-                    If FoundRow.HasNextSibling Then
-                        FoundRow = FoundRow.GetSibling(Infragistics.Win.UltraWinGrid.SiblingRow.Next)
-                    Else
-                        FoundRow = Nothing
-                    End If
-                Else
-                    Return ugrFound
-                End If
-            Else
-                If FoundRow.HasNextSibling Then
-                    FoundRow = FoundRow.GetSibling(Infragistics.Win.UltraWinGrid.SiblingRow.Next)
-                Else
-                    FoundRow = Nothing
-                End If
-            End If
-        End While
+        Return funFindPosition_Multi(grd.obraNix.GetRow(Infragistics.Win.UltraWinGrid.ChildRow.First), TmpPmyKey, TmpVals)
     End Function
     'funFindPosition_Multi for UltraGrid
     Private Function funFindPosition_Multi(ByVal ugrChild As Infragistics.Win.UltraWinGrid.UltraGridRow, ByRef TmpPmyKey() As DataColumn, ByRef TmpVals() As Object) As Infragistics.Win.UltraWinGrid.UltraGridRow
