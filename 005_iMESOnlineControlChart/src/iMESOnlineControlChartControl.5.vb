@@ -323,8 +323,6 @@ Partial Public Class iMESOnlineControlChartControl
                     End If
                 End Using
                 fs.Close()
-                grTo.Dispose()
-                bm.Dispose()
                 ' The file is deleted only after a successful upload. A failed upload leaves the
                 ' JPEG in the startup folder, and the next save with the same FactorSerial writes
                 ' over it.

@@ -214,8 +214,6 @@ Partial Public Class iMESOnlineControlChartControl
                         Case 3
                             memoryImage.Save(fsSave, Drawing.Imaging.ImageFormat.Gif)
                     End Select
-
-                    fsSave.Close()
                 End Using
                 Cursor.Current = Cursors.Default
                 MsgBox("Save Chart OK!")
