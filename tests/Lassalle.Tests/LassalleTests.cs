@@ -5,6 +5,9 @@ using Lassalle.Flow;
 using Lassalle.Geometries;
 using Xunit;
 
+// Mono 6.8 can crash (SIGSEGV in the runtime) when test classes start their first calls on several threads at once: one test at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 public class ConnectTests
 {
     [Fact]

@@ -3,6 +3,9 @@ Imports System.Text
 Imports iMESFileAccessLib
 Imports Xunit
 
+' Mono 6.8 can crash (SIGSEGV in the runtime) when test classes start their first calls on several threads at once: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>FTP, FTPS and SFTP against the servers of .ci/services on 127.0.0.1 (user mesftp).</summary>
 Public Class FileManagerTests
     Implements IDisposable

@@ -2,6 +2,9 @@ Imports Xunit
 Imports iMESException
 Imports Newtonsoft.Json.Linq
 
+' Mono 6.8 can crash (SIGSEGV in the runtime) when test classes start their first calls on several threads at once: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>The login check (refused: no licence can be read) and the login sessions on TBLLOGININFO.</summary>
 Public Class LoginTests
 
