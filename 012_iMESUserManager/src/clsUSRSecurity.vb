@@ -87,32 +87,33 @@ Public Class clsUSRSecurity
         If CreateDate = #12:00:00 AM# Then CreateDate = Now
 
         Try
+            Dim lstParameter As New List(Of clsDbParameter)
             strSQLAddField = "Insert into tblUSRUserBasis (UserNo, UserName, UserLevel, Password, UserType, IssueState "
-            strSQLAddValue = " Values ('" & UserNo & "','" & UserName & "'," & UserLevel & ",'" & PasswordEncoding(Password) & "'," & UserType & ", 0"
+            strSQLAddValue = " Values (" & AddParameter(lstParameter, UserNo) & "," & AddParameter(lstParameter, UserName) & "," & UserLevel & "," & AddParameter(lstParameter, PasswordEncoding(Password)) & "," & UserType & ", 0"
 
             If DepartmentNo <> "Null" Then
                 strSQLAddField &= ",DepartmentNo"
-                strSQLAddValue &= ",'" & DepartmentNo & "'"
+                strSQLAddValue &= "," & AddParameter(lstParameter, DepartmentNo)
             End If
 
             If CustomerNo <> "Null" Then
                 strSQLAddField &= ",CustomerNo"
-                strSQLAddValue &= ",'" & CustomerNo & "'"
+                strSQLAddValue &= "," & AddParameter(lstParameter, CustomerNo)
             End If
 
             If EMailAddress <> "Null" Then
                 strSQLAddField &= ",EMailAddress"
-                strSQLAddValue &= ",'" & EMailAddress & "'"
+                strSQLAddValue &= "," & AddParameter(lstParameter, EMailAddress)
             End If
 
             If Description <> "Null" Then
                 strSQLAddField &= ",Description"
-                strSQLAddValue &= ",'" & Description & "'"
+                strSQLAddValue &= "," & AddParameter(lstParameter, Description)
             End If
 
             If Creator <> "Null" Then
                 strSQLAddField &= ",Creator"
-                strSQLAddValue &= ",'" & Creator & "'"
+                strSQLAddValue &= "," & AddParameter(lstParameter, Creator)
             End If
 
             If CreateDate <> #12:00:00 AM# Then
@@ -122,12 +123,12 @@ Public Class clsUSRSecurity
 
             If ShiftNo <> "Null" Then
                 strSQLAddField &= ",ShiftNo"
-                strSQLAddValue &= ",'" & ShiftNo & "'"
+                strSQLAddValue &= "," & AddParameter(lstParameter, ShiftNo)
             End If
 
             If MobileNo <> "Null" Then
                 strSQLAddField &= ",MobileNo"
-                strSQLAddValue &= ",'" & MobileNo & "'"
+                strSQLAddValue &= "," & AddParameter(lstParameter, MobileNo)
             End If
             If ResetPassword <> -999 Then
                 strSQLAddField &= ",ResetPassword"
@@ -142,7 +143,7 @@ Public Class clsUSRSecurity
                 strSQL = SeparateAddXML_Add(strSQLAddField, strSQLAddValue, AdditionalXml)
             End If
 
-            ExecuteSQLNoneQuery(DataBaseType, strConnectionString, strSQL)
+            ExecuteSQLNoneQuery_Parameter(DataBaseType, strConnectionString, strSQL, lstParameter)
 
             Return "success"
         Catch ex As Exception
@@ -167,6 +168,7 @@ Public Class clsUSRSecurity
                                      Optional ByVal ResetPassword As Integer = -999,
                                      Optional ByVal UseDefaultPassword As Integer = -999) As String
         strSQL = ""
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             strSQL = "Update tblUSRUserBasis Set "
             If UserLevel <> -999 Then
@@ -179,15 +181,15 @@ Public Class clsUSRSecurity
                 Case 0
                     strSQL &= "CustomerNo = Null,"
                     If DepartmentNo <> "Null" Then
-                        strSQL &= "DepartmentNo = '" & DepartmentNo & "',"
+                        strSQL &= "DepartmentNo = " & AddParameter(lstParameter, DepartmentNo) & ","
                     End If
                     If ShiftNo <> "Null" Then
-                        strSQL &= "ShiftNo = '" & ShiftNo & "',"
+                        strSQL &= "ShiftNo = " & AddParameter(lstParameter, ShiftNo) & ","
                     End If
                 Case 1
                     strSQL &= "DepartmentNo = Null, ShiftNo = Null,"
                     If CustomerNo <> "Null" Then
-                        strSQL &= "CustomerNo = '" & CustomerNo & "',"
+                        strSQL &= "CustomerNo = " & AddParameter(lstParameter, CustomerNo) & ","
                     End If
                 Case 2
                     strSQL &= "DepartmentNo = Null, ShiftNo = Null, CustomerNo = Null,"
@@ -198,22 +200,22 @@ Public Class clsUSRSecurity
                     strSQL &= "PwdErrorCount = 0,"
                 End If
 
-                strSQL &= "Password = '" & PasswordEncoding(Password) & "',"
+                strSQL &= "Password = " & AddParameter(lstParameter, PasswordEncoding(Password)) & ","
                 strSQL &= "ChangeDate = To_Date('" & Format(Date.Now, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS'),"
             End If
 
             If UserName <> "Null" Then
-                strSQL &= "UserName = '" & UserName & "',"
+                strSQL &= "UserName = " & AddParameter(lstParameter, UserName) & ","
             End If
             If EMailAddress <> "Null" Then
-                strSQL &= "EMailAddress = '" & EMailAddress & "',"
+                strSQL &= "EMailAddress = " & AddParameter(lstParameter, EMailAddress) & ","
             End If
 
             If Description <> "Null" Then
-                strSQL &= "Description = '" & Description & "',"
+                strSQL &= "Description = " & AddParameter(lstParameter, Description) & ","
             End If
             If MobileNo <> "Null" Then
-                strSQL &= "MobileNo = '" & MobileNo & "',"
+                strSQL &= "MobileNo = " & AddParameter(lstParameter, MobileNo) & ","
             End If
             If ResetPassword <> -999 Then
                 strSQL &= "ResetPassword=" & ResetPassword.ToString() & ","
@@ -223,11 +225,11 @@ Public Class clsUSRSecurity
             End If
             If InStr(1, strSQL, ",") <> 0 Then
                 If Right(strSQL, 1) = "," Then strSQL = Mid(strSQL, 1, Len(strSQL) - 1)
-                strSQL &= " Where UserNo = '" & UserNo & "'"
+                strSQL &= " Where UserNo = " & AddParameter(lstParameter, UserNo)
                 If AdditionalXml <> "" Then
                     strSQL &= SeparateAddXML_Condition(AdditionalXml)
                 End If
-                ExecuteSQLNoneQuery(DataBaseType, strConnectionString, strSQL)
+                ExecuteSQLNoneQuery_Parameter(DataBaseType, strConnectionString, strSQL, lstParameter)
             End If
 
             Return "success"
@@ -244,16 +246,17 @@ Public Class clsUSRSecurity
         Dim colsql As New Collection
 
         Try
-            strSQL = "Delete From tblUSRUserGroup  Where UserNo='" & UserNo & "'"
+            strSQL = "Delete From tblUSRUserGroup  Where UserNo=" & ParamMarker(0)
             colsql.Add(strSQL)
 
-            strSQL = "Delete From tblUSRUserBasis  Where UserNo='" & UserNo & "'"
+            strSQL = "Delete From tblUSRUserBasis  Where UserNo=" & ParamMarker(0)
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
             colsql.Add(strSQL)
 
-            ExecuteSQLNoneQuery_UPD(DataBaseType, strConnectionString, colsql)
+            Dim lstParameter As New List(Of clsDbParameter) From {New clsDbParameter("p0", UserNo)}
+            ExecuteSQLNoneQuery_UPD_Parameter(DataBaseType, strConnectionString, colsql, New List(Of List(Of clsDbParameter)) From {lstParameter, lstParameter})
 
             Return "success"
         Catch ex As Exception
@@ -281,12 +284,13 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             strSQL = "Select * From tblUSRUserBasis Where UserNo Is Not Null"
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo = '" & UserNo & "'"
+                strSQL &= " And UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If UserLevel <> -999 Then
                 strSQL &= " And UserLevel = " & UserLevel
@@ -295,13 +299,13 @@ Public Class clsUSRSecurity
                 strSQL &= " And IssueState = " & IssueState
             End If
             If DepartmentNo <> "Null" Then
-                strSQL &= " And DepartmentNo = '" & DepartmentNo & "'"
+                strSQL &= " And DepartmentNo = " & AddParameter(lstParameter, DepartmentNo)
             End If
 
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", lstParameter, DBConnection)
 
             Return CombineXMLReturnValue("loadusersecurity", "USRUserSecurity", "DataSet", FormatXMLSchema(DS.GetXmlSchema), DS.GetXml, "")
         Catch ex As Exception
@@ -325,6 +329,7 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
@@ -334,7 +339,7 @@ Public Class clsUSRSecurity
                 "On A.DepartmentNo = B.DepartmentNo " &
                 "Where UserNo Is Not Null"
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo = '" & UserNo & "'"
+                strSQL &= " And UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If UserLevel <> -999 Then
                 strSQL &= " And UserLevel = " & UserLevel
@@ -343,13 +348,13 @@ Public Class clsUSRSecurity
                 strSQL &= " And IssueState = " & IssueState
             End If
             If DepartmentNo <> "Null" Then
-                strSQL &= " And A.DepartmentNo = '" & DepartmentNo & "'"
+                strSQL &= " And A.DepartmentNo = " & AddParameter(lstParameter, DepartmentNo)
             End If
 
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", lstParameter, DBConnection)
 
             Return CombineXMLReturnValue("loadusersecurityjoindepartmentname", "USRUserSecurity", "DataSet", FormatXMLSchema(DS.GetXmlSchema), DS.GetXml, "")
         Catch ex As Exception
@@ -371,12 +376,13 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             strSQL = "Select * From tblUSRUserBasis Where UserNo Is Not Null"
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo = '" & UserNo & "'"
+                strSQL &= " And UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If IssueState <> -999 Then
                 strSQL &= " And IssueState = " & IssueState
@@ -385,7 +391,7 @@ Public Class clsUSRSecurity
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", lstParameter, DBConnection)
 
             Return DS
         Catch ex As Exception
@@ -407,12 +413,13 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             strSQL = "Select * From tblUSRUserBasis Where UserNo Is Not Null"
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo = '" & UserNo & "'"
+                strSQL &= " And UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If IssueState <> -999 Then
                 strSQL &= " And IssueState = " & IssueState
@@ -420,7 +427,7 @@ Public Class clsUSRSecurity
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserSecurity", lstParameter, DBConnection)
 
             If DS.Tables(0).Rows.Count > 0 Then
                 Return DS.Tables(0).Rows(0)
@@ -447,13 +454,13 @@ Public Class clsUSRSecurity
         Try
             DBConnection = CreateConnection(strConnectionString)
 
-            strSQL = "Select * From tblUSRUserBasis Where Upper(UserNo) = '" & UserNo.ToUpper & "'"
+            strSQL = "Select * From tblUSRUserBasis Where Upper(UserNo) = " & ParamMarker(0)
             If UserType <> -999 Then
                 strSQL &= " And UserType =" & UserType
             End If
 
             Dim tmpDataReader As DbDataReader
-            tmpDataReader = ExecuteSQLQuery_Reader(strSQL, DBConnection)
+            tmpDataReader = ExecuteParameterizedReader(strSQL, DBConnection, UserNo.ToUpper)
 
             If Not tmpDataReader.Read() Then
                 Return False
@@ -913,12 +920,12 @@ Public Class clsUSRSecurity
         Try
             DBConnection = CreateConnection(strConnectionString)
 
-            strSQL = "Select * From tblUSRUserBasis Where UserNo = '" & UserNo & "'"
+            strSQL = "Select * From tblUSRUserBasis Where UserNo = " & ParamMarker(0)
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
 
-            tmpDataReader = ExecuteSQLQuery_Reader(strSQL, DBConnection)
+            tmpDataReader = ExecuteParameterizedReader(strSQL, DBConnection, UserNo)
 
             If Not tmpDataReader.Read Then
                 Throw New iMESException.MESException("0000-200003", "[%UserNo%]:" & UserNo)
@@ -943,9 +950,10 @@ Public Class clsUSRSecurity
     Public Function SetUserSecurityIssueState(ByVal UserNo As String,
                                       ByVal IssueState As Integer) As String
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
-            strSQL = "Update tblUSRUserBasis Set IssueState = " & IssueState & " Where UserNo = '" & UserNo & "'"
-            ExecuteSQLNoneQuery(DataBaseType, strConnectionString, strSQL)
+            strSQL = "Update tblUSRUserBasis Set IssueState = " & IssueState & " Where UserNo = " & AddParameter(lstParameter, UserNo)
+            ExecuteSQLNoneQuery_Parameter(DataBaseType, strConnectionString, strSQL, lstParameter)
 
             Return "success"
         Catch ex As Exception
@@ -1513,6 +1521,7 @@ Public Class clsUSRSecurity
         Dim DBConnection As IDbConnection = Nothing
         Dim TmpDataReader As DbDataReader
         Dim FuncSQL As String
+        Dim lstParameter As New List(Of clsDbParameter)
         Dim NoControl As Boolean = False
 
         Try
@@ -1540,8 +1549,8 @@ Public Class clsUSRSecurity
                 If UserNo = objDBCom.MESUserNo Then
                     UserLevel = 0
                 Else
-                    FuncSQL = "Select UserLevel From tblUSRUserBasis Where UserNo ='" & UserNo & "'"
-                    TmpDataReader = ExecuteSQLQuery_Reader(FuncSQL, DBConnection)
+                    FuncSQL = "Select UserLevel From tblUSRUserBasis Where UserNo =" & ParamMarker(0)
+                    TmpDataReader = ExecuteParameterizedReader(FuncSQL, DBConnection, UserNo)
                     If TmpDataReader.Read Then
                         UserLevel = TmpDataReader.Item("UserLevel")
                     Else
@@ -1561,15 +1570,15 @@ Public Class clsUSRSecurity
                                "Where (FunctionNo In " & _
                                "(Select PrivNo From tblUSRGroupPriv  " & _
                                "Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                               "And UserNo = '" & UserNo & "' " & _
-                               "And GroupNo = '" & GroupNo & "') And PrivType = 0 )  " & _
+                               "And UserNo = " & AddParameter(lstParameter, UserNo) & " " & _
+                               "And GroupNo = " & AddParameter(lstParameter, GroupNo) & ") And PrivType = 0 )  " & _
                                "OR PrivOption <>1 )"
                         Else
                             FuncSQL = "Select * From tblSYSFunction  " & _
                                "Where (FunctionNo In " & _
                                "(Select PrivNo From tblUSRGroupPriv  " & _
                                "Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                               "And UserNo = '" & UserNo & "') And PrivType = 0 )  " & _
+                               "And UserNo = " & AddParameter(lstParameter, UserNo) & ") And PrivType = 0 )  " & _
                                "OR PrivOption <>1 )"
                         End If
                 End Select
@@ -1578,16 +1587,16 @@ Public Class clsUSRSecurity
             '-----------失能管控-----------
 
             If ModuleNo <> "Null" Then
-                FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
             End If
             If FunctionNo <> "Null" Then
                 Dim FunctionNoWhere As String = ""
                 Dim i As Integer
                 Dim iArray As Array
                 iArray = Split(FunctionNo, "|")
-                FunctionNoWhere = " And FunctionNo In('" & iArray(0) & "'"
+                FunctionNoWhere = " And FunctionNo In(" & AddParameter(lstParameter, iArray(0))
                 For i = 1 To UBound(iArray)
-                    FunctionNoWhere += ",'" & iArray(i) & "'"
+                    FunctionNoWhere += "," & AddParameter(lstParameter, iArray(i))
                 Next
                 FunctionNoWhere += ")"
                 FuncSQL = FuncSQL & FunctionNoWhere
@@ -1596,7 +1605,7 @@ Public Class clsUSRSecurity
                 FuncSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
 
-            ExecuteSQLQuery_Adapter(FuncSQL, DS, "USRUserPriv", DBConnection)
+            ExecuteSQLQuery_Adapter(FuncSQL, DS, "USRUserPriv", lstParameter, DBConnection)
 
             Return CombineXMLReturnValue("loaduserpriv", "USRUserPriv", "DataSet", FormatXMLSchema(DS.GetXmlSchema), DS.GetXml, "")
         Catch ex As Exception
@@ -1868,8 +1877,8 @@ Public Class clsUSRSecurity
             If UserNo = objDBCom.MESUserNo Then
                 UserLevel = 0
             Else
-                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo)='" & UserNo.ToUpper & "'"
-                tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo) =" & ParamMarker(0)
+                tmpDataReader = ExecuteParameterizedReader(strsql, DBConnection, UserNo.ToUpper)
                 If tmpDataReader.Read Then
                     UserLevel = tmpDataReader.Item("UserLevel")
                 Else
@@ -1884,8 +1893,8 @@ Public Class clsUSRSecurity
                 Case 3
                     Return False
                 Case Else
-                    strsql = "Select PrivNo From tblUSRGroupPriv  Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType=0 And Upper(UserNo)='" & UserNo.ToUpper & "') And PrivType=1 And PrivNo='" & OPNo & "'"
-                    tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+                    strsql = "Select PrivNo From tblUSRGroupPriv  Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType=0 And Upper(UserNo)=" & ParamMarker(0) & ") And PrivType=1 And PrivNo=" & ParamMarker(1)
+                    tmpDataReader = ExecuteParameterizedReader(strsql, DBConnection, UserNo.ToUpper, OPNo)
                     If tmpDataReader.Read Then
                         NoControl = True
                     Else
@@ -1931,8 +1940,8 @@ Public Class clsUSRSecurity
             If UserNo = objDBCom.MESUserNo Then
                 UserLevel = 0
             Else
-                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo) ='" & UserNo.ToUpper & "'"
-                tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo) =" & ParamMarker(0)
+                tmpDataReader = ExecuteParameterizedReader(strsql, DBConnection, UserNo.ToUpper)
                 If tmpDataReader.Read Then
                     UserLevel = tmpDataReader.Item("UserLevel")
                 Else
@@ -1947,8 +1956,8 @@ Public Class clsUSRSecurity
                 Case 3
                     Return False
                 Case Else
-                    strsql = "Select PrivNo From tblUSRGroupPriv  Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 And Upper(UserNo) = '" & UserNo.ToUpper & "') And PrivType = 1 And PrivNo = '" & OPNo & "'"
-                    tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+                    strsql = "Select PrivNo From tblUSRGroupPriv  Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 And Upper(UserNo) = " & ParamMarker(0) & ") And PrivType = 1 And PrivNo = " & ParamMarker(1)
+                    tmpDataReader = ExecuteParameterizedReader(strsql, DBConnection, UserNo.ToUpper, OPNo)
                     If tmpDataReader.Read Then
                         NoControl = True
                     Else
@@ -1995,8 +2004,8 @@ Public Class clsUSRSecurity
             If UserNo = objDBCom.MESUserNo Then
                 UserLevel = 0
             Else
-                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo) ='" & UserNo.ToUpper & "'"
-                tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo) =" & ParamMarker(0)
+                tmpDataReader = ExecuteParameterizedReader(strsql, DBConnection, UserNo.ToUpper)
                 If tmpDataReader.Read Then
                     UserLevel = tmpDataReader.Item("UserLevel")
                 Else
@@ -2011,8 +2020,8 @@ Public Class clsUSRSecurity
                 Case 3
                     Return False
                 Case Else
-                    strsql = "Select PrivNo From tblUSRGroupPriv  Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 And Upper(UserNo) = '" & UserNo.ToUpper & "') And PrivType = 2 And PrivNo = '" & PSNo & "'"
-                    tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+                    strsql = "Select PrivNo From tblUSRGroupPriv  Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 And Upper(UserNo) = " & ParamMarker(0) & ") And PrivType = 2 And PrivNo = " & ParamMarker(1)
+                    tmpDataReader = ExecuteParameterizedReader(strsql, DBConnection, UserNo.ToUpper, PSNo)
                     If tmpDataReader.Read Then
                         NoControl = True
                     Else
@@ -2038,6 +2047,7 @@ Public Class clsUSRSecurity
         Dim DBConnection As IDbConnection = Nothing
         Dim tmpDataReader As DbDataReader = Nothing
         Dim strsql As String
+        Dim lstParameter As New List(Of clsDbParameter)
         Dim NoControl As Boolean = False
 
         Try
@@ -2048,8 +2058,8 @@ Public Class clsUSRSecurity
             If UserNo = objDBCom.MESUserNo Then
                 UserLevel = 0
             Else
-                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo)='" & UserNo.ToUpper & "'"
-                tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+                strsql = "Select UserLevel From tblUSRUserBasis Where Upper(UserNo) =" & ParamMarker(0)
+                tmpDataReader = ExecuteParameterizedReader(strsql, DBConnection, UserNo.ToUpper)
                 If tmpDataReader.Read Then
                     UserLevel = tmpDataReader.Item("UserLevel")
                 Else
@@ -2065,12 +2075,12 @@ Public Class clsUSRSecurity
             End Select
 
             If GroupNo <> "Null" Then
-                strsql = "Select * From tblUSRGroupPriv Where GroupNo In ( Select GroupNo From tblUSRUserGroup Where GroupType=0 And Upper(UserNo)='" & UserNo.ToUpper & "' And GroupNo = '" & GroupNo & "') And PrivType=0 And PrivNo='" & FunctionNo & "' And ControlPriv = 1"
+                strsql = "Select * From tblUSRGroupPriv Where GroupNo In ( Select GroupNo From tblUSRUserGroup Where GroupType=0 And Upper(UserNo)=" & AddParameter(lstParameter, UserNo.ToUpper) & " And GroupNo = " & AddParameter(lstParameter, GroupNo) & ") And PrivType=0 And PrivNo=" & AddParameter(lstParameter, FunctionNo) & " And ControlPriv = 1"
             Else
-                strsql = "Select * From tblUSRGroupPriv Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType=0 And Upper(UserNo)='" & UserNo.ToUpper & "') And PrivType=0 And PrivNo='" & FunctionNo & "' And ControlPriv = 1"
+                strsql = "Select * From tblUSRGroupPriv Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType=0 And Upper(UserNo)=" & AddParameter(lstParameter, UserNo.ToUpper) & ") And PrivType=0 And PrivNo=" & AddParameter(lstParameter, FunctionNo) & " And ControlPriv = 1"
             End If
 
-            tmpDataReader = ExecuteSQLQuery_Reader(strsql, DBConnection)
+            tmpDataReader = ExecuteSQLQuery_Reader(strsql, lstParameter, DBConnection)
             If tmpDataReader.Read Then
                 NoControl = True
             Else
@@ -2297,9 +2307,9 @@ Public Class clsUSRSecurity
             If UserNo <> objDBCom.MESUserNo Then
                 DBTestCon = CreateConnection(strConnectionString)
 
-                strSQL = "Select UserName,IssueState From tblUSRUserBasis Where Upper(UserNo) = '" & UserNo.ToUpper & "'"
+                strSQL = "Select UserName,IssueState From tblUSRUserBasis Where Upper(UserNo) = " & ParamMarker(0)
                 Dim tmpDataReader As DbDataReader
-                tmpDataReader = ExecuteSQLQuery_Reader(strSQL, DBTestCon)
+                tmpDataReader = ExecuteParameterizedReader(strSQL, DBTestCon, UserNo.ToUpper)
 
                 If tmpDataReader.Read() Then
                     If tmpDataReader("IssueState") <> 2 Then
@@ -2334,9 +2344,9 @@ Public Class clsUSRSecurity
             If USERNO <> objDBCom.MESUserNo Then
                 DBTestCon = CreateConnection(strConnectionString)
 
-                strSQL = "Select UserName,IssueState From tblUSRUserBasis Where Upper(UserNo) = '" & USERNO.ToUpper & "'"
+                strSQL = "Select UserName,IssueState From tblUSRUserBasis Where Upper(UserNo) = " & ParamMarker(0)
                 Dim tmpDataReader As DbDataReader
-                tmpDataReader = ExecuteSQLQuery_Reader(strSQL, DBTestCon)
+                tmpDataReader = ExecuteParameterizedReader(strSQL, DBTestCon, USERNO.ToUpper)
 
                 If tmpDataReader.Read() Then
                     If tmpDataReader("IssueState") <> 2 Then
@@ -2388,6 +2398,12 @@ Public Class clsUSRSecurity
         Return CType(objcmd.ExecuteReader(), DbDataReader)
     End Function
 
+
+    ''' <summary>Adds Value as the next parameter and returns its marker.</summary>
+    Private Function AddParameter(ByVal Parameters As List(Of clsDbParameter), ByVal Value As Object) As String
+        Parameters.Add(New clsDbParameter("p" & Parameters.Count.ToString(), Value))
+        Return ParamMarker(Parameters.Count - 1)
+    End Function
 
     Private Function chkPassword(UserNo As String, ByVal Password As String, ByVal sysPassword As String) As String
         Dim DBConnection As IDbConnection = Nothing

@@ -109,4 +109,38 @@ Public Class UserTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub A_quote_in_a_user_operation_or_function_number_is_a_value_and_not_sql()
+        Dim id As String = NewId()
+        Dim always As String = "X' Or '1'='1"
+        Try
+            Sql("Insert Into tblUSRUserBasis (UserNo, UserName, UserLevel, IssueState) Values (:p0, 'Priv', 1, 2)", id)
+            Sql("Insert Into tblUSRUserGroup (UserNo, GroupNo, GroupType, AgentOf) Values (:p0, :p1, 0, 'NA')", id, "G" & id)
+            Sql("Insert Into tblUSRGroupPriv (GroupNo, PrivNo, PrivType, ControlPriv) Values (:p0, :p1, 1, 1)", "G" & id, "OP" & id)
+            Sql("Insert Into tblSYSFunction (FunctionNo, ModuleNo, PrivOption) Values (:p0, 'M', 1)", "F" & id)
+            Sql("Insert Into tblSYSParameter (ParameterType, ParameterNo, ParameterValue) Values ('PRIVTYPE', 'OPPRIV', '1')")
+            Using sec As New clsUSRSecurity
+                sec.AddUserSecurity(id & "'Q", 1, "pw", "O'Neil", 0)
+                sec.EditUserSecurity(id & "'Q", UserName:="O'Brien")
+                Assert.Equal("O'Brien", sec.GetUserSecurity(id & "'Q")("UserName"))
+                sec.DelUserSecurity(id & "'Q")
+                Assert.False(sec.ChkUserValid(id & "'Q"))
+                Assert.False(sec.ChkUserValid(always))
+                Assert.Equal("0000-200003", Assert.Throws(Of MESException)(Function() sec.GetUserLevel("X' Or UserNo='" & id)).ErrorCode)
+                Assert.Equal("00000-9999", JObject.Parse(sec.Test_Connection("{""userno"":""" & always & """}"))("code").ToString)
+                Assert.True(sec.ChkUserOPPriv(id, "OP" & id))
+                Assert.False(sec.ChkUserOPPriv(id, always))
+                Assert.False(sec.ChkUserFunctionControlPriv(id, always))
+                Assert.Contains("F" & id, sec.LoadUserPriv(id, FunctionNo:="F" & id))
+                Assert.DoesNotContain("F" & id, sec.LoadUserPriv(id, FunctionNo:="Y') Or ('1'='1"))
+            End Using
+        Finally
+            Sql("Delete From tblSYSParameter Where ParameterType = 'PRIVTYPE' And ParameterNo = 'OPPRIV'")
+            Sql("Delete From tblSYSFunction Where FunctionNo = :p0", "F" & id)
+            Sql("Delete From tblUSRGroupPriv Where GroupNo = :p0", "G" & id)
+            Sql("Delete From tblUSRUserGroup Where UserNo = :p0", id)
+            Sql("Delete From tblUSRUserBasis Where UserNo In (:p0, :p1)", id, id & "'Q")
+        End Try
+    End Sub
+
 End Class
