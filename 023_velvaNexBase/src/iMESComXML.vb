@@ -393,6 +393,8 @@ Public Module iMESComXML
         GetXMLTagValue(Of String)(SearchFieldName, xmlDoc, "SearchFieldName")
         GetXMLTagValue(Of String)(SearchFieldValue, xmlDoc, "SearchFieldValue")
         If Not String.IsNullOrEmpty(SearchFieldName) AndAlso Not String.IsNullOrEmpty(SearchFieldValue) Then
+            ' The name goes into the SQL as written, so only a plain column name is taken.
+            If Not System.Text.RegularExpressions.Regex.IsMatch(SearchFieldName, "^\w+$") Then Throw New MESException("0000-200002", "SearchFieldName Not Found!")
             If Not String.IsNullOrEmpty(tableAbbreviation) Then
                 SearchFieldName = tableAbbreviation & "." & SearchFieldName
             End If
@@ -539,7 +541,7 @@ Public Module iMESComXML
                 If UCase(xlnAdditional(i).SelectNodes("type").Item(0).InnerXml) = "DATETIME" Then
                     strValue = strValue & ", To_Date('" & Format(Date.Parse(xlnAdditional(i).SelectNodes("value").Item(0).InnerText), "yyyy/MM/dd H:mm:ss") & "', 'YYYY/MM/DD HH24:MI:SS')"
                 ElseIf UCase(xlnAdditional(i).SelectNodes("type").Item(0).InnerXml) = "STRING" Then
-                    strValue = strValue & ", '" & xlnAdditional(i).SelectNodes("value").Item(0).InnerText & "'"
+                    strValue = strValue & ", '" & Replace(xlnAdditional(i).SelectNodes("value").Item(0).InnerText, "'", "''") & "'"
                 Else
                     strValue = strValue & ", " & xlnAdditional(i).SelectNodes("value").Item(0).InnerText
                 End If
@@ -567,7 +569,7 @@ Public Module iMESComXML
                 If UCase(xlnAdditional(i).SelectNodes("type").Item(0).InnerXml) = "DATETIME" Then
                     ret = ret & "To_Date('" & Format(Date.Parse(xlnAdditional(i).SelectNodes("value").Item(0).InnerText), "yyyy/MM/dd H:mm:ss") & "', 'YYYY/MM/DD HH24:MI:SS'),"
                 ElseIf UCase(xlnAdditional(i).SelectNodes("type").Item(0).InnerXml) = "STRING" Then
-                    ret = ret & "'" & xlnAdditional(i).SelectNodes("value").Item(0).InnerText & "',"
+                    ret = ret & "'" & Replace(xlnAdditional(i).SelectNodes("value").Item(0).InnerText, "'", "''") & "',"
                 Else
                     ret = ret & xlnAdditional(i).SelectNodes("value").Item(0).InnerText & ","
                 End If

@@ -76,6 +76,18 @@ Public Class ComXMLTests
                      SeparateAddXML_Add(fields, values, add))
         Assert.Equal("Remark='r1',Qty=5,DueDate=To_Date('2020/07/03 14:05:59', 'YYYY/MM/DD HH24:MI:SS'),", SeparateAddXML_Edit(add))
         Assert.Equal(" And Qty > 1", SeparateAddXML_Condition(add))
+        ' A quote in a string value stays inside its literal.
+        Dim quoted = CombineXMLAdditional(CombineAddXML_Add("Remark", "String", "O'Neil"))
+        Assert.Equal("Insert Into tblX (LotNo, Remark) Values ('L1', 'O''Neil')", SeparateAddXML_Add("Insert Into tblX (LotNo", " Values ('L1'", quoted))
+        Assert.Equal("Remark='O''Neil',", SeparateAddXML_Edit(quoted))
+    End Sub
+
+    <Fact>
+    Public Sub Search_field_becomes_a_condition_and_a_name_holding_sql_is_refused()
+        Dim search = Function(name As String) CombineXMLQueryAdditional(Load(CombineXMLRequest(CombineXMLIdentity("PC01", "U01", "2020/7/3 14:05:59", "zh-TW"),
+                                                CombineXMLParameter("SearchFieldName", "String", name, "") & CombineXMLParameter("SearchFieldValue", "String", "L0", ""))), "T")
+        Assert.Contains("upper(T.LotNo) like upper(", search("LotNo"))
+        Assert.Equal("0000-200002", Assert.Throws(Of MESException)(Function() search("LotNo) Or upper(LotNo")).ErrorCode)
     End Sub
 
 End Class
