@@ -326,11 +326,12 @@ Partial Public Class iMESOnlineControlChartControl
                             dblRValue(tmpXCoordinate - 1) = tmpRange
 
                         Case 1 'S管制
-                            If tmpSamples > 1 Then
-                                ' Variance is (sum of squares - n * mean^2) / (n - 1), and Abs
+                            If tmpDataPointsCount > 1 Then
+                                ' Variance is (sum of squares - n * mean^2) / (n - 1) over the n real
+                                ' readings, as padding adds none to the sum of squares, and Abs
                                 ' absorbs a small negative from rounding. Example: readings 2, 4
                                 ' and 6 give 56 - 3 * 16 = 8, then 8 / 2 = 4, so S = 2.
-                                tmpVariance = Math.Abs(CDbl(tmpTotalSquare) - tmpSamples * CDbl(tmpAverage) * CDbl(tmpAverage)) / (tmpSamples - 1)
+                                tmpVariance = Math.Abs(CDbl(tmpTotalSquare) - tmpDataPointsCount * CDbl(tmpAverage) * CDbl(tmpAverage)) / (tmpDataPointsCount - 1)
                                 ' Near-zero variance is treated as zero rather than taking its
                                 ' square root.
                                 If tmpVariance < 0.0000000001 Then

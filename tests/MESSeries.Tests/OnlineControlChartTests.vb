@@ -48,6 +48,16 @@ Public Class OnlineControlChartTests
     End Sub
 
     <Fact>
+    Public Sub An_S_chart_takes_the_spread_of_a_short_subgroup_from_its_real_readings()
+        AddChart("S", 1, 3, {5.5D, 4.5D, 5.3D, 5D, 4.7D}, {Nothing, Nothing, 5.2D, 5D, 4.8D}, {Nothing, Nothing, 0.3D, 0.1D, 0D}, {5D, 5.2D})
+        Measure("S", 1, 3, 1, 5D, 5.1D, 4.9D)
+        OpenScreen()
+
+        ' Two readings of three, 5 and 5.2, give S = 0.1414; the padded third adds nothing.
+        Assert.Equal(0.1414, Chart("ChartR").GetDataGroup(0).GetDataPoint(0).YAxisValue, 4)
+    End Sub
+
+    <Fact>
     Public Sub A_reading_beyond_the_limits_is_marked_and_reported_and_readings_within_them_pass()
         AddChart("A", 0, 3, Trend, Xbar, R, {10D, 10.1D, 9.9D}, {10.05D, 9.95D, 10D})
         AddChart("B", 0, 3, Trend, Xbar, R, {10D, 10.1D, 9.9D}, {10.05D, 9.95D, 10D})
