@@ -26,9 +26,9 @@ namespace NationalInstruments.BRAROLIN
 		/// </summary>
 		/// <param name="val">iplug address</param>
 		/// <returns>pad</returns>
-		public short GetPAD (byte val)
+		public short GetPAD (short val)
 		{
-			// The parameter is a byte, so the mask leaves the value unchanged.
+			// The primary address is the low byte.
 			return ((short)(val & 0xff));
 		}
 
@@ -37,9 +37,9 @@ namespace NationalInstruments.BRAROLIN
 		/// </summary>
 		/// <param name="val">iplug address</param>
 		/// <returns>sad</returns>
-		public short GetSAD (byte val)
+		public short GetSAD (short val)
 		{
-			// With a byte parameter the shift removes all bits, so this always returns 0.
+			// The secondary address is the high byte; 0x6005 gives 0x60.
 			return ((short)((val >> 8) & 0xff));
 		}
 

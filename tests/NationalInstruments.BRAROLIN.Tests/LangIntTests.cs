@@ -22,6 +22,9 @@ public class LangIntTests : IDisposable
     public void A_device_is_opened_written_and_read_with_status_and_counts()
     {
         int ud = Open(1);
+        // An iplug address gives back its primary and secondary address.
+        Assert.Equal(5, C.GetPAD(C.MakeAddr(5, 0x60)));
+        Assert.Equal(0x60, C.GetSAD(C.MakeAddr(5, 0x60)));
 
         Gpib.ibwrt(ud, "*IDN?");
         Assert.Equal(5, Gpib.ibcnt);
