@@ -29,17 +29,18 @@ Public Class iMES_ResponseMsg
             lComplexObject.Exception = Me.Exception
             lComplexObject.StackTrace = Me.StackTrace
             If Not Me.ResultDataTable Is Nothing Then
-                ' Adds the marker column to the caller's own table, so a table can go through
-                ' here only once before Columns.Add throws on the existing name.
-                Me.ResultDataTable.Columns.Add("__DefaultRow", Type.GetType("System.String"))
-                If Me.ResultDataTable.Rows.Count.Equals(0) Then
+                ' Adds the marker column to a copy, so the caller's table stays as it is and
+                ' can go through here again.
+                Dim tblResult As DataTable = Me.ResultDataTable.Copy()
+                tblResult.Columns.Add("__DefaultRow", Type.GetType("System.String"))
+                If tblResult.Rows.Count.Equals(0) Then
                     ' An empty table gets one row flagged "Y" so its columns still appear in
                     ' the JSON.
-                    Me.ResultDataTable.Rows.Add(Me.ResultDataTable.NewRow)
-                    Me.ResultDataTable.Rows(0)("__DefaultRow") = "Y"
+                    tblResult.Rows.Add(tblResult.NewRow)
+                    tblResult.Rows(0)("__DefaultRow") = "Y"
                 End If
                 'JSON.NET Table name
-                mListTable.Add(Me.ResultDataTable.TableName, Me.ResultDataTable)
+                mListTable(tblResult.TableName) = tblResult
                 ' Keyed by TableName, so ResultJson reads as {"name": [rows]}.
                 lComplexObject.ResultJson = JsonConvert.SerializeObject(
                     mListTable, Formatting.Indented)

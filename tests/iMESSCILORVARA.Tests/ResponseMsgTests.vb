@@ -20,6 +20,9 @@ Public Class ResponseMsgTests
         Assert.Equal("L001", rows(0)("LotNo").ToString())
         Assert.Equal(25, CInt(rows(0)("Qty")))
         Assert.Equal(JTokenType.Null, rows(0)("__DefaultRow").Type)
+        ' The caller's table is left as it was, so the same response can be sent again.
+        Assert.Equal(2, dt.Columns.Count)
+        Assert.Equal(env.ToString(), JObject.Parse(msg.SerializeObjectData()).ToString())
     End Sub
 
     <Fact>
