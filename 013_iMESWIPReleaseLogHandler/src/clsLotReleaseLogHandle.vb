@@ -93,8 +93,8 @@ Public Class clsLotReleaseLogHandle
         If (String.IsNullOrEmpty(LotNo) OrElse LotNo = iMESConst.defStr) AndAlso ComponentDataList Is Nothing AndAlso BinData Is Nothing Then Return lstSQL
         Dim oClsReflectionData As clsReflectionData = funCheckExistCustomer("funCreateSQL")
         ' When the add-on supplies a matching method, it does all the work and none of the steps
-        ' below run. In this branch lstSQL stays empty, so its statements reach the caller only
-        ' through ColSQL and ColSQL_Rows.
+        ' below run. Its statements are returned in lstSQL and handed on in ColSQL and ColSQL_Rows,
+        ' as the steps' own are.
         If Not oClsReflectionData Is Nothing Then '改為呼叫客戶端程式
             Dim objTarget As Object = Activator.CreateInstance(oClsReflectionData.MainType) '建立物件實體
             ' Only fields whose names match exactly get a value. Any other field in the add-on
@@ -126,7 +126,7 @@ Public Class clsLotReleaseLogHandle
             Dim oList = CType(rtnobj, IEnumerable)
             ' Each returned item must be a String, otherwise the loop throws InvalidCastException.
             For Each item As String In oList
-
+                lstSQL.Add(item)
                 If Me.ColSQL IsNot Nothing Then Me.ColSQL.Add(item.ToString)   '回傳sql
                 ' ColSQL_Rows gets one -1 for every entry added to ColSQL, keeping the two
                 ' collections index-aligned.

@@ -122,4 +122,27 @@ Public Class ReleaseLogTests
         End Try
     End Sub
 
+    ''' <summary>A handle whose add-on type, named after this class, only its own calls find.</summary>
+    Public Class AddOnHandle
+        Inherits clsLotReleaseLogHandle
+    End Class
+
+    <Fact>
+    Public Sub An_add_on_builds_the_statements_that_are_returned_and_handed_on()
+        Dim dll As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "bin", "iMESWIPReleaseLogHandler_C.dll")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(dll))
+        Dim built = New Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(New CodeDom.Compiler.CompilerParameters({"System.dll"}, dll),
+            "namespace iMESWIPReleaseLogHandler_C { public class AddOnHandle_C { public System.Collections.Generic.List<string> funCreateSQL_C(" &
+            "object a, object b, object c, object d, object e, object f, object g, object h, object lotNo, object i, object j, object k, object l, object m) " &
+            "{ return new System.Collections.Generic.List<string> { ""Insert "" + lotNo }; } } }")
+        Assert.Empty(built.Errors)
+        Try
+            Dim handle As New AddOnHandle With {.ColSQL = New Collection}
+            Assert.Equal({"Insert L1"}, handle.funCreateSQL(LotNo:="L1").ToArray())
+            Assert.Equal("Insert L1", handle.ColSQL(1))
+        Finally
+            IO.File.Delete(dll)
+        End Try
+    End Sub
+
 End Class
