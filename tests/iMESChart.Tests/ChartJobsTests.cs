@@ -154,6 +154,15 @@ namespace iMESChart.Tests
             }
         }
 
+        [Fact]
+        public void MarkLinePoint_LabelTakesTextOptions()
+        {
+            var point = new MarkLinePoint();
+            point.Label.Show = true;
+            point.Label.Formatter = "{b}";
+            Assert.Contains("formatter:'{b}'", point.Serialization(new System.Collections.Generic.Dictionary<string, object>()));
+        }
+
         /// <summary>
         /// A click on the second point: the page hands the item to window.external (the control
         /// under a WebBrowser; here the probe stands in and keeps what it is given), which

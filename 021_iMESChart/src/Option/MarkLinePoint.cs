@@ -132,6 +132,6 @@ namespace iMESChart.Option
         /// <value>The label.</value>
         [Description("该数据项标签的样式，起点和终点项的 label会合并到一起。")]
         [SerializationAttribute(true, SerializationType.isStructuredObject, "label")]
-        public LineStyle Label { get; set; } = new LineStyle();
+        public Label_CoordinateSystem Label { get; set; } = new Label_CoordinateSystem();
     }
 }
