@@ -1021,9 +1021,10 @@ Public Class clsUSRSecurity
                                  ByVal GroupNo As String,
                                  Optional ByVal AdditionalXml As String = "") As String
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             strSQLAddField = "Insert into tblUSRUserGroup (UserNo, GroupNo, GroupType, AgentOf"
-            strSQLAddValue = " Values ('" & UserNo & "','" & GroupNo & "', 0, 'NA'"
+            strSQLAddValue = " Values (" & AddParameter(lstParameter, UserNo) & "," & AddParameter(lstParameter, GroupNo) & ", 0, 'NA'"
 
             If AdditionalXml = "" Then
                 strSQL = strSQLAddField & ")" & strSQLAddValue & ")"
@@ -1031,7 +1032,7 @@ Public Class clsUSRSecurity
                 strSQL = SeparateAddXML_Add(strSQLAddField, strSQLAddValue, AdditionalXml)
             End If
 
-            ExecuteSQLNoneQuery(DataBaseType, strConnectionString, strSQL)
+            ExecuteSQLNoneQuery_Parameter(DataBaseType, strConnectionString, strSQL, lstParameter)
 
             Return "success"
         Catch ex As Exception
@@ -1047,13 +1048,14 @@ Public Class clsUSRSecurity
 
         Dim wh As String = ""
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             If UserNo <> "Null" Then
-                wh &= " And (UserNo = '" & UserNo & "' Or AgentOf = '" & UserNo & "')"
+                wh &= " And (UserNo = " & AddParameter(lstParameter, UserNo) & " Or AgentOf = " & AddParameter(lstParameter, UserNo) & ")"
             End If
 
             If GroupNo <> "Null" Then
-                wh &= " And GroupNo ='" & GroupNo & "'"
+                wh &= " And GroupNo =" & AddParameter(lstParameter, GroupNo)
             End If
 
             If AdditionalXml <> "" Then
@@ -1062,7 +1064,7 @@ Public Class clsUSRSecurity
 
             If wh <> "" Then
                 strSQL = "Delete From tblUSRUserGroup Where GroupType = 0 " & wh
-                ExecuteSQLNoneQuery(DataBaseType, strConnectionString, strSQL)
+                ExecuteSQLNoneQuery_Parameter(DataBaseType, strConnectionString, strSQL, lstParameter)
             End If
 
             Return "success"
@@ -1081,23 +1083,24 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             strSQL = "Select * From tblUSRUserGroup A Left Join tblUSRUserBasis B On A.UserNo = B.UserNo Where A.GroupType=0"
             If UserNo <> "Null" Then
-                strSQL &= " And A.UserNo = '" & UserNo & "'"
+                strSQL &= " And A.UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If GroupNo <> "Null" Then
-                strSQL &= " And A.GroupNo = '" & GroupNo & "'"
+                strSQL &= " And A.GroupNo = " & AddParameter(lstParameter, GroupNo)
             End If
             If AgentOf <> "Null" Then
-                strSQL &= " And A.AgentOf = '" & AgentOf & "'"
+                strSQL &= " And A.AgentOf = " & AddParameter(lstParameter, AgentOf)
             End If
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", lstParameter, DBConnection)
 
             Return CombineXMLReturnValue("loadusergroup", "USRUserGroup", "DataSet", FormatXMLSchema(DS.GetXmlSchema), DS.GetXml, "")
         Catch ex As Exception
@@ -1120,23 +1123,24 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             strSQL = "Select * From tblUSRUserGroup Where GroupType=0 "
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo = '" & UserNo & "'"
+                strSQL &= " And UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If GroupNo <> "Null" Then
-                strSQL &= " And GroupNo = '" & GroupNo & "'"
+                strSQL &= " And GroupNo = " & AddParameter(lstParameter, GroupNo)
             End If
             If AgentOf <> "Null" Then
-                strSQL &= " And AgentOf = '" & AgentOf & "'"
+                strSQL &= " And AgentOf = " & AddParameter(lstParameter, AgentOf)
             End If
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", lstParameter, DBConnection)
 
             Return DS
         Catch ex As Exception
@@ -1159,23 +1163,24 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             strSQL = "Select * From tblUSRUserGroup Where GroupType = 0"
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo = '" & UserNo & "'"
+                strSQL &= " And UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If GroupNo <> "Null" Then
-                strSQL &= " And GroupNo = '" & GroupNo & "'"
+                strSQL &= " And GroupNo = " & AddParameter(lstParameter, GroupNo)
             End If
             If AgentOf <> "Null" Then
-                strSQL &= " And AgentOf = '" & AgentOf & "'"
+                strSQL &= " And AgentOf = " & AddParameter(lstParameter, AgentOf)
             End If
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", lstParameter, DBConnection)
 
             If DS.Tables(0).Rows.Count > 0 Then
                 Return DS.Tables(0).Rows(0)
@@ -1199,12 +1204,13 @@ Public Class clsUSRSecurity
 
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
-            strSQL = "Select * From tblUSRUserGroup Where GroupNo = '" & GroupNo & "' And UserNo = '" & UserNo & "' And GroupType = " & GroupType
+            strSQL = "Select * From tblUSRUserGroup Where GroupNo = " & AddParameter(lstParameter, GroupNo) & " And UserNo = " & AddParameter(lstParameter, UserNo) & " And GroupType = " & GroupType
             Dim tmpDataReader As DbDataReader
-            tmpDataReader = ExecuteSQLQuery_Reader(strSQL, DBConnection)
+            tmpDataReader = ExecuteSQLQuery_Reader(strSQL, lstParameter, DBConnection)
 
             If tmpDataReader.Read Then
                 ChkGroupUser = True
@@ -1227,20 +1233,21 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             If strDataBaseType <> "oracle" Then
-                strSQL = "Select * From tblUSRUserGroup Where UserNo = '" & AgentOf & "' And " & _
-                    " GroupNo +str(GroupType) Not In ( Select  GroupNo +str(GroupType)  From tblUSRUserGroup Where UserNo = '" & UserNo & "')"
+                strSQL = "Select * From tblUSRUserGroup Where UserNo = " & AddParameter(lstParameter, AgentOf) & " And " & _
+                    " GroupNo +str(GroupType) Not In ( Select  GroupNo +str(GroupType)  From tblUSRUserGroup Where UserNo = " & AddParameter(lstParameter, UserNo) & ")"
             Else
-                strSQL = "Select * From tblUSRUserGroup Where UserNo = '" & AgentOf & "' And " & _
-                    "(GroupNo, GroupType) Not In ( Select GroupNo, GroupType From tblUSRUserGroup Where UserNo = '" & UserNo & "')"
+                strSQL = "Select * From tblUSRUserGroup Where UserNo = " & AddParameter(lstParameter, AgentOf) & " And " & _
+                    "(GroupNo, GroupType) Not In ( Select GroupNo, GroupType From tblUSRUserGroup Where UserNo = " & AddParameter(lstParameter, UserNo) & ")"
             End If
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserGroup", lstParameter, DBConnection)
 
             Return DS
         Catch ex As Exception
@@ -1262,10 +1269,10 @@ Public Class clsUSRSecurity
         Try
             DBConnection = CreateConnection(strConnectionString)
             strSQL = "Select Agent, AgentDate, AgentCreateDate From tblUSRUserAgent " & _
-                " Where UserNo = '" & UserNo & "' And Agent Not In " & _
+                " Where UserNo = " & ParamMarker(0) & " And Agent Not In " & _
                 "(Select UserNo From tblUSRUserGroup " & _
-                " Where AgentOf = '" & UserNo & "' And GroupNo ='" & GroupNo & "' And GroupType = " & GroupType & " )"
-            tmpDataReader = ExecuteSQLQuery_Reader(strSQL, DBConnection)
+                " Where AgentOf = " & ParamMarker(1) & " And GroupNo =" & ParamMarker(2) & " And GroupType = " & GroupType & " )"
+            tmpDataReader = ExecuteParameterizedReader(strSQL, DBConnection, UserNo, UserNo, GroupNo)
             Do While tmpDataReader.Read
                 strSQLAddField = "Insert into tblUSRUserGroup (UserNo, GroupNo, GroupType, AgentOf "
                 strSQLAddValue = " Values ('" & tmpDataReader("Agent") & "','" & GroupNo & "'," & GroupType & ",'" & UserNo & "'"
@@ -1319,16 +1326,17 @@ Public Class clsUSRSecurity
                 AgentDate = CType(Format(AgentDate, "yyyy/MM/dd") & " 23:59:59", DateTime)
             End If
         End If
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
             strSQL = "Select * From tblUSRUserAgent Where Agent is not null And " & _
                 "AgentCreateDate Between To_Date('" & Format(StartDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')" & _
                 " And To_Date('" & Format(EndDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')"
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo = '" & UserNo & "'"
+                strSQL &= " And UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If Agent <> "Null" Then
-                strSQL &= " And Agent = '" & Agent & "'"
+                strSQL &= " And Agent = " & AddParameter(lstParameter, Agent)
             End If
             If AgentDate <> #12:00:00 AM# Then
                 strSQL &= " And AgentDate Between To_Date('" & Format(defDateTime, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')" & _
@@ -1338,7 +1346,7 @@ Public Class clsUSRSecurity
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
             strSQL = SQLCommandTuning(strDataBaseType, strSQL)
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserAgent", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserAgent", lstParameter, DBConnection)
 
             Return CombineXMLReturnValue("loaduseragent", "USRUserAgent", "DataSet", FormatXMLSchema(DS.GetXmlSchema), DS.GetXml, "")
         Catch ex As Exception
@@ -1358,13 +1366,14 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
-            strSQL = "Select * From tblUSRUserAgent Where UserNo = '" & UserNo & "'"
+            strSQL = "Select * From tblUSRUserAgent Where UserNo = " & AddParameter(lstParameter, UserNo)
             If AdditionalXml <> "" Then
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserAgent", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserAgent", lstParameter, DBConnection)
 
             Return DS
         Catch ex As Exception
@@ -1383,9 +1392,10 @@ Public Class clsUSRSecurity
 
         Dim j As Integer
         Dim colsql As New Collection
+        Dim lstParameters As New List(Of List(Of clsDbParameter)) From {New List(Of clsDbParameter)}
         Try
             strSQLAddField = "Insert into tblUSRUserAgent (UserNo,  Agent, AgentDate, AgentCreateDate "
-            strSQLAddValue = " Values ('" & UserNo & "','" & Agent & "'," & _
+            strSQLAddValue = " Values (" & AddParameter(lstParameters(0), UserNo) & "," & AddParameter(lstParameters(0), Agent) & "," & _
                 " To_Date('" & Format(AgentDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS'), " & _
                 " To_Date('" & Format(Now, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')"
 
@@ -1394,15 +1404,16 @@ Public Class clsUSRSecurity
             Dim ds As DataSet = ShowAgentUserGroup(UserNo, Agent, "")
             For j = 0 To ds.Tables(0).Rows.Count - 1
 
+                lstParameters.Add(New List(Of clsDbParameter))
                 strSQLAddField = "Insert into tblUSRUserGroup (UserNo, GroupNo, GroupType, AgentOf, AgentDate, AgentCreateDate "
-                strSQLAddValue = " Values ('" & Agent & "','" & ds.Tables(0).Rows(j).Item("GroupNo") & "'," & _
-                    ds.Tables(0).Rows(j).Item("GroupType") & ",'" & UserNo & "'," & _
+                strSQLAddValue = " Values (" & AddParameter(lstParameters(j + 1), Agent) & "," & AddParameter(lstParameters(j + 1), ds.Tables(0).Rows(j).Item("GroupNo")) & "," & _
+                    ds.Tables(0).Rows(j).Item("GroupType") & "," & AddParameter(lstParameters(j + 1), UserNo) & "," & _
                     " To_Date('" & Format(AgentDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS'), " & _
                     " To_Date('" & Format(Now, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')"
                 strSQL = strSQLAddField & ")" & strSQLAddValue & ")"
                 colsql.Add(strSQL)
             Next
-            ExecuteSQLNoneQuery_UPD(DataBaseType, strConnectionString, colsql)
+            ExecuteSQLNoneQuery_UPD_Parameter(DataBaseType, strConnectionString, colsql, lstParameters)
             Return "success"
         Catch ex As Exception
             Dim er As String = "fail"
@@ -1420,13 +1431,14 @@ Public Class clsUSRSecurity
                 AgentDate = CType(Format(AgentDate, "yyyy/MM/dd") & " 23:59:59", DateTime)
             End If
         End If
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             strSQL = "Delete From tblUSRUserAgent Where UserNo is Not Null"
             If UserNo <> "Null" Then
-                strSQL &= " And UserNo='" & UserNo & "'"
+                strSQL &= " And UserNo=" & AddParameter(lstParameter, UserNo)
             End If
             If Agent <> "Null" Then
-                strSQL &= " And Agent='" & Agent & "'"
+                strSQL &= " And Agent=" & AddParameter(lstParameter, Agent)
             End If
             If AgentDate <> #12:00:00 AM# Then
                 strSQL &= " And AgentDate Between " & _
@@ -1434,21 +1446,22 @@ Public Class clsUSRSecurity
                      "To_Date('" & Format(AgentDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')"
             End If
 
-            ExecuteSQLNoneQuery(DataBaseType, strConnectionString, strSQL)
+            ExecuteSQLNoneQuery_Parameter(DataBaseType, strConnectionString, strSQL, lstParameter)
 
+            lstParameter = New List(Of clsDbParameter)
             strSQL = "Delete From tblUSRUserGroup  Where UserNo is Not Null"
             If UserNo <> "Null" Then
-                strSQL &= " And AgentOf='" & UserNo & "'"
+                strSQL &= " And AgentOf=" & AddParameter(lstParameter, UserNo)
             End If
             If Agent <> "Null" Then
-                strSQL &= " And UserNo='" & Agent & "'"
+                strSQL &= " And UserNo=" & AddParameter(lstParameter, Agent)
             End If
             If AgentDate <> #12:00:00 AM# Then
                 strSQL &= " And AgentDate Between " & _
                         "To_Date('" & Format(defDateTime, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS') And " & _
                         "To_Date('" & Format(AgentDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')"
             End If
-            ExecuteSQLNoneQuery(DataBaseType, strConnectionString, strSQL)
+            ExecuteSQLNoneQuery_Parameter(DataBaseType, strConnectionString, strSQL, lstParameter)
 
             Return "success"
         Catch ex As Exception
@@ -1474,16 +1487,17 @@ Public Class clsUSRSecurity
                 AgentDate = CType(Format(AgentDate, "yyyy/MM/dd") & " 23:59:59", DateTime)
             End If
         End If
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
             strSQL = "Select UserAgent.*,UserSecurity.UserName as UserAgentName From tblUSRUserAgent UserAgent Left join tblUSRUserBasis UserSecurity on UserAgent.Agent = UserSecurity.UserNo " & _
                 "Where Agent is not null And AgentCreateDate Between To_Date('" & Format(StartDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')" & _
                 " And To_Date('" & Format(EndDate, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')"
             If UserNo <> "Null" Then
-                strSQL &= " And UserAgent.UserNo = '" & UserNo & "'"
+                strSQL &= " And UserAgent.UserNo = " & AddParameter(lstParameter, UserNo)
             End If
             If Agent <> "Null" Then
-                strSQL &= " And Agent = '" & Agent & "'"
+                strSQL &= " And Agent = " & AddParameter(lstParameter, Agent)
             End If
             If AgentDate <> #12:00:00 AM# Then
                 strSQL &= " And AgentDate Between To_Date('" & Format(defDateTime, "yyyy/MM/dd H:mm:ss") & "','YYYY/MM/DD HH24:MI:SS')" & _
@@ -1493,7 +1507,7 @@ Public Class clsUSRSecurity
                 strSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
             strSQL = SQLCommandTuning(strDataBaseType, strSQL)
-            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserAgentJoinUserSecurity", DBConnection)
+            ExecuteSQLQuery_Adapter(strSQL, DS, "USRUserAgentJoinUserSecurity", lstParameter, DBConnection)
 
             Return CombineXMLReturnValue("loaduseragentjoinusersecurity", "USRUserAgentJoinUserSecurity", "DataSet", FormatXMLSchema(DS.GetXmlSchema), DS.GetXml, "")
         Catch ex As Exception
@@ -1630,6 +1644,7 @@ Public Class clsUSRSecurity
         Dim DBConnection As IDbConnection = Nothing
         Dim TmpDataReader As DbDataReader
         Dim FuncSQL As String
+        Dim lstParameter As New List(Of clsDbParameter)
         Dim NoControl As Boolean = False
 
         Try
@@ -1652,10 +1667,10 @@ Public Class clsUSRSecurity
             If NoControl Then
                 FuncSQL = "Select * From tblSYSFunction Where FunctionNo is not Null"
                 If ModuleNo <> "Null" Then
-                    FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                    FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                 End If
                 If FunctionNo <> "Null" Then
-                    FuncSQL = FuncSQL & " And FunctionNo ='" & FunctionNo & "'"
+                    FuncSQL = FuncSQL & " And FunctionNo =" & AddParameter(lstParameter, FunctionNo)
                 End If
             Else
                 Dim UserLevel As Integer
@@ -1663,8 +1678,8 @@ Public Class clsUSRSecurity
                 If UserNo = objDBCom.MESUserNo Then
                     UserLevel = 0
                 Else
-                    FuncSQL = "Select UserLevel From tblUSRUserBasis Where UserNo ='" & UserNo & "'"
-                    TmpDataReader = ExecuteSQLQuery_Reader(FuncSQL, DBConnection)
+                    FuncSQL = "Select UserLevel From tblUSRUserBasis Where UserNo =" & ParamMarker(0)
+                    TmpDataReader = ExecuteParameterizedReader(FuncSQL, DBConnection, UserNo)
                     If TmpDataReader.Read Then
                         UserLevel = TmpDataReader.Item("UserLevel")
                     Else
@@ -1677,18 +1692,18 @@ Public Class clsUSRSecurity
                     Case 0
                         FuncSQL = "Select * From tblSYSFunction Where FunctionNo is not Null"
                         If ModuleNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                            FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                         End If
                         If FunctionNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And FunctionNo ='" & FunctionNo & "'"
+                            FuncSQL = FuncSQL & " And FunctionNo =" & AddParameter(lstParameter, FunctionNo)
                         End If
                     Case 3
                         FuncSQL = "Select * From tblSYSFunction Where PrivOption<>1"
                         If ModuleNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                            FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                         End If
                         If FunctionNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And FunctionNo ='" & FunctionNo & "'"
+                            FuncSQL = FuncSQL & " And FunctionNo =" & AddParameter(lstParameter, FunctionNo)
                         End If
                     Case Else
                         If GroupNo <> "Null" Then
@@ -1696,22 +1711,22 @@ Public Class clsUSRSecurity
                                "Where (FunctionNo In " & _
                                "(Select PrivNo From tblUSRGroupPriv  " & _
                                "Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                               "And UserNo = '" & UserNo & "' " & _
-                               "And GroupNo = '" & GroupNo & "') And PrivType = 0 )  " & _
+                               "And UserNo = " & AddParameter(lstParameter, UserNo) & " " & _
+                               "And GroupNo = " & AddParameter(lstParameter, GroupNo) & ") And PrivType = 0 )  " & _
                                "OR PrivOption <>1 )"
                         Else
                             FuncSQL = "Select * From tblSYSFunction  " & _
                                "Where (FunctionNo In " & _
                                "(Select PrivNo From tblUSRGroupPriv  " & _
                                "Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                               "And UserNo = '" & UserNo & "') And PrivType = 0 )  " & _
+                               "And UserNo = " & AddParameter(lstParameter, UserNo) & ") And PrivType = 0 )  " & _
                                "OR PrivOption <>1 )"
                         End If
                         If ModuleNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                            FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                         End If
                         If FunctionNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And FunctionNo ='" & FunctionNo & "'"
+                            FuncSQL = FuncSQL & " And FunctionNo =" & AddParameter(lstParameter, FunctionNo)
                         End If
                 End Select
             End If
@@ -1723,7 +1738,7 @@ Public Class clsUSRSecurity
                 FuncSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
 
-            ExecuteSQLQuery_Adapter(FuncSQL, DS, "USRUserPriv", DBConnection)
+            ExecuteSQLQuery_Adapter(FuncSQL, DS, "USRUserPriv", lstParameter, DBConnection)
 
             Return DS
         Catch ex As Exception
@@ -1747,6 +1762,7 @@ Public Class clsUSRSecurity
         Dim DBConnection As IDbConnection = Nothing
         Dim TmpDataReader As DbDataReader
         Dim FuncSQL As String
+        Dim lstParameter As New List(Of clsDbParameter)
         Dim NoControl As Boolean = False
 
         Try
@@ -1769,7 +1785,7 @@ Public Class clsUSRSecurity
             If NoControl Then
                 FuncSQL = "Select * From tblSYSFunction Where FunctionNo is not Null"
                 If ModuleNo <> "Null" Then
-                    FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                    FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                 End If
             Else
                 Dim UserLevel As Integer
@@ -1777,8 +1793,8 @@ Public Class clsUSRSecurity
                 If UserNo = objDBCom.MESUserNo Then
                     UserLevel = 0
                 Else
-                    FuncSQL = "Select UserLevel From tblUSRUserBasis Where UserNo ='" & UserNo & "'"
-                    TmpDataReader = ExecuteSQLQuery_Reader(FuncSQL, DBConnection)
+                    FuncSQL = "Select UserLevel From tblUSRUserBasis Where UserNo =" & ParamMarker(0)
+                    TmpDataReader = ExecuteParameterizedReader(FuncSQL, DBConnection, UserNo)
                     If TmpDataReader.Read Then
                         UserLevel = TmpDataReader.Item("UserLevel")
                     Else
@@ -1791,12 +1807,12 @@ Public Class clsUSRSecurity
                     Case 0
                         FuncSQL = "Select * From tblSYSFunction Where FunctionNo is not Null"
                         If ModuleNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                            FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                         End If
                     Case 3
                         FuncSQL = "Select * From tblSYSFunction Where PrivOption<>1"
                         If ModuleNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                            FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                         End If
                     Case Else
                         If GroupNo <> "Null" Then
@@ -1804,19 +1820,19 @@ Public Class clsUSRSecurity
                                "Where (FunctionNo In " & _
                                "(Select PrivNo From tblUSRGroupPriv  " & _
                                "Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                               "And UserNo = '" & UserNo & "' " & _
-                               "And GroupNo = '" & GroupNo & "') And PrivType = 0 )  " & _
+                               "And UserNo = " & AddParameter(lstParameter, UserNo) & " " & _
+                               "And GroupNo = " & AddParameter(lstParameter, GroupNo) & ") And PrivType = 0 )  " & _
                                "OR PrivOption <>1 )"
                         Else
                             FuncSQL = "Select * From tblSYSFunction  " & _
                                "Where (FunctionNo In " & _
                                "(Select PrivNo From tblUSRGroupPriv  " & _
                                "Where GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                               "And UserNo = '" & UserNo & "') And PrivType = 0 )  " & _
+                               "And UserNo = " & AddParameter(lstParameter, UserNo) & ") And PrivType = 0 )  " & _
                                "OR PrivOption <>1 )"
                         End If
                         If ModuleNo <> "Null" Then
-                            FuncSQL = FuncSQL & " And ModuleNo ='" & ModuleNo & "'"
+                            FuncSQL = FuncSQL & " And ModuleNo =" & AddParameter(lstParameter, ModuleNo)
                         End If
                 End Select
             End If
@@ -1828,7 +1844,7 @@ Public Class clsUSRSecurity
                 FuncSQL &= SeparateAddXML_Condition(AdditionalXml)
             End If
 
-            ExecuteSQLQuery_Adapter(FuncSQL, DS, "USRUserPriv", DBConnection)
+            ExecuteSQLQuery_Adapter(FuncSQL, DS, "USRUserPriv", lstParameter, DBConnection)
 
             If DS.Tables(0).Rows.Count > 0 Then
                 Return DS.Tables(0).Rows(0)
@@ -2114,27 +2130,28 @@ Public Class clsUSRSecurity
         Dim DS As New DataSet
         Dim DBConnection As IDbConnection = Nothing
 
+        Dim lstParameter As New List(Of clsDbParameter)
         Try
             DBConnection = CreateConnection(strConnectionString)
 
             Dim strsql As String
             If GroupNo <> "Null" Then
                 strsql = "SELECT DISTINCT ControlName From tblUSRGroupPrivControl Where " & _
-                         "PrivNo ='" & FunctionNo & "' " & _
+                         "PrivNo =" & AddParameter(lstParameter, FunctionNo) & " " & _
                          "AND GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                         "And UserNo = '" & UserNo & "' AND GroupNo = '" & GroupNo & "')"
+                         "And UserNo = " & AddParameter(lstParameter, UserNo) & " AND GroupNo = " & AddParameter(lstParameter, GroupNo) & ")"
             Else
                 strsql = "SELECT DISTINCT ControlName From tblUSRGroupPrivControl  " & _
-                         "Where PrivNo ='" & FunctionNo & "'  " & _
+                         "Where PrivNo =" & AddParameter(lstParameter, FunctionNo) & "  " & _
                          "AND GroupNo In (Select GroupNo From tblUSRUserGroup Where GroupType = 0 " & _
-                         "And UserNo = '" & UserNo & "')"
+                         "And UserNo = " & AddParameter(lstParameter, UserNo) & ")"
             End If
 
             If AdditionalXml <> "" Then
                 strsql &= SeparateAddXML_Condition(AdditionalXml)
             End If
 
-            ExecuteSQLQuery_Adapter(strsql, DS, "USRUsableControl", DBConnection)
+            ExecuteSQLQuery_Adapter(strsql, DS, "USRUsableControl", lstParameter, DBConnection)
 
             Return CombineXMLReturnValue("loaduserformusablecontrol", "USRUsableControl", "DataSet", FormatXMLSchema(DS.GetXmlSchema), DS.GetXml, "")
         Catch ex As Exception

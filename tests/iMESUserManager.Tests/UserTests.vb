@@ -125,6 +125,12 @@ Public Class UserTests
                 Assert.Equal("O'Brien", sec.GetUserSecurity(id & "'Q")("UserName"))
                 sec.DelUserSecurity(id & "'Q")
                 Assert.False(sec.ChkUserValid(id & "'Q"))
+                sec.AddUserGroup(id, "G'" & id)
+                Assert.True(sec.ChkGroupUser("G'" & id, id, 0))
+                sec.SetUserAgent(id, "A'" & id, Now.AddDays(1))
+                Assert.Contains("A'" & id, sec.LoadUserAgent(id))
+                sec.DelUserAgent(id, "A'" & id)
+                Assert.False(sec.ChkGroupUser("G'" & id, "A'" & id, 0))
                 Assert.False(sec.ChkUserValid(always))
                 Assert.Equal("0000-200003", Assert.Throws(Of MESException)(Function() sec.GetUserLevel("X' Or UserNo='" & id)).ErrorCode)
                 Assert.Equal("00000-9999", JObject.Parse(sec.Test_Connection("{""userno"":""" & always & """}"))("code").ToString)
@@ -138,7 +144,8 @@ Public Class UserTests
             Sql("Delete From tblSYSParameter Where ParameterType = 'PRIVTYPE' And ParameterNo = 'OPPRIV'")
             Sql("Delete From tblSYSFunction Where FunctionNo = :p0", "F" & id)
             Sql("Delete From tblUSRGroupPriv Where GroupNo = :p0", "G" & id)
-            Sql("Delete From tblUSRUserGroup Where UserNo = :p0", id)
+            Sql("Delete From tblUSRUserGroup Where UserNo In (:p0, :p1)", id, "A'" & id)
+            Sql("Delete From tblUSRUserAgent Where UserNo = :p0", id)
             Sql("Delete From tblUSRUserBasis Where UserNo In (:p0, :p1)", id, id & "'Q")
         End Try
     End Sub
