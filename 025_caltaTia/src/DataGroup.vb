@@ -155,11 +155,15 @@ Public Class DataGroup
 
 
     ''' <summary>
-    ''' Numbers points 0, 1, 2 and so on in the order they are added, using the count before the
-    ''' add.
+    ''' Numbers points 0, 1, 2 and so on in the order they are added. Removals do not renumber, so
+    ''' the new index is kept above every index still in use.
     ''' </summary>
     Public Sub AddDataPoint(ByVal InputDataPoint As DataPoint)
-        InputDataPoint.SetIndex = colDataPoint.Count()
+        Dim intNext As Integer = colDataPoint.Count()
+        For Each DataPointTemp As DataPoint In colDataPoint
+            If DataPointTemp.Index >= intNext Then intNext = DataPointTemp.Index + 1
+        Next
+        InputDataPoint.SetIndex = intNext
         colDataPoint.Add(InputDataPoint)
     End Sub
     Public Function GetAllDataPoints() As ArrayList
@@ -300,6 +304,8 @@ Public Class DataGroup
                 If decValueCnt > 0 And decStandarDev <> 0 Then
                     For lngCnt = DataFrom To DataTo Step 1
                         DataPointTemp = colDataPoint.Item(lngCnt)
+                        ' Stops at the same boundary point as the first pass.
+                        If DataPointTemp.DataBoundary = True Then Exit For
                         If DataPointTemp.Excluded = False And DataPointTemp.Isolated = False And DataPointTemp.NotWorking = False Then
                             decValueTemp = DataPointTemp.YAxisValue
                             decSumCubedDev = decSumCubedDev + Math.Pow(decValueTemp - decAvg, 3)

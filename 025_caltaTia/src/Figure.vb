@@ -22,8 +22,8 @@ Public Class Figure
         ffsBarNone = ShapeSquare
     End Enum
 
-    Private intBorderColor As Integer = RGB(0, 0, 0)
-    Private intFillColor As Integer = RGB(255, 255, 255)							'20130111 	Modified
+    Private intBorderColor As Integer = System.Drawing.Color.Black.ToArgb
+    Private intFillColor As Integer = System.Drawing.Color.White.ToArgb							'20130111 	Modified
     Private efsShape As FigureShape = FigureShape.ShapeSquare
     Private strName As String
     Private sizFigure As Size = New Size(6, 6)

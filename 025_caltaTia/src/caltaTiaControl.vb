@@ -81,7 +81,7 @@ Public Class caltaTiaControl
     ''' <summary>
     ''' Style of the vertical line drawn at DataBoundary points.
     ''' </summary>
-    Public DataBoundaryLine As Line = New Line(RGB(0, 0, 255), Line.LineStyle.DataGroupLineDot, 1)
+    Public DataBoundaryLine As Line = New Line(Color.Blue.ToArgb, Line.LineStyle.DataGroupLineDot, 1)
     Public Parameter As Parameter = New Parameter
 #End Region
 
@@ -1318,7 +1318,7 @@ Public Class caltaTiaControl
                                         funCheckForAnnotatedExcludedFlagged(arlAllDataPoint.Item(intCounter - 1), objGraphics, CInt(tmpoldpointX), CInt(tmpoldpointY), tmpFigure)
                                         funWriteString(objGraphics, CInt(tmpoldpointX), CInt(tmpoldpointY), arlAllDataPoint.Item(intCounter - 1))
                                         If arlAllDataPoint.Item(intCounter - 1).DataBoundary = True Then
-                                            funDrawLine(objGraphics, DataBoundaryLine, CInt(tmpoldpointX), intYAxisY, CInt(tmpoldpointY), intYAxisY - intChartAreaHeight)
+                                            funDrawLine(objGraphics, DataBoundaryLine, CInt(tmpoldpointX), intYAxisY, CInt(tmpoldpointX), intYAxisY - intChartAreaHeight)
                                         End If
                                         arlAllDataPoint.Item(intCounter - 1).Location = New Point(tmpoldpointX, tmpoldpointY)
                                         tmpDataGroup.SetDataPoint(arlAllDataPoint.Item(intCounter - 1).Index, arlAllDataPoint.Item(intCounter - 1))
@@ -1717,7 +1717,7 @@ Public Class caltaTiaControl
                                     funCheckForAnnotatedExcludedFlagged(arlAllDataPoint.Item(intCounter - 1), objGraphics, tmpoldpointX, tmpoldpointY, tmpFigure)
                                     funWriteString(objGraphics, tmpoldpointX, tmpoldpointY, arlAllDataPoint.Item(intCounter - 1))
                                     If arlAllDataPoint.Item(intCounter - 1).DataBoundary = True Then
-                                        funDrawLine(objGraphics, DataBoundaryLine, tmpoldpointX, intYAxisY, tmpoldpointY, intYAxisY - intChartAreaHeight)
+                                        funDrawLine(objGraphics, DataBoundaryLine, tmpoldpointX, intYAxisY, tmpoldpointX, intYAxisY - intChartAreaHeight)
 
                                     End If
                                 End If
@@ -2133,12 +2133,12 @@ Public Class caltaTiaControl
 
     ''' <summary>
     ''' Color.FromArgb reads the color as a packed ARGB integer, so its top byte is the alpha.
-    ''' Values from Color.ToArgb carry full opacity.
+    ''' Values from Color.ToArgb carry full opacity, and 0 (no colour set) draws opaque black.
     ''' </summary>
     Private Function funGetPen(Optional ByVal lineStyle As Line.LineStyle = Line.LineStyle.DataGroupLineSolid, Optional ByVal intColor As Integer = 0, Optional ByVal intWidth As Single = 1) As Pen
         Dim p As Pen
         If intColor = 0 Then
-            intColor = RGB(0, 0, 0)
+            intColor = Color.Black.ToArgb
         End If
 
         p = New Pen(Color.FromArgb(1 * intColor))

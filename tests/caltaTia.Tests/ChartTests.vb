@@ -173,5 +173,33 @@ Public Class ChartTests
         Assert.Equal("UCL", c.GetHorizontalLines(2).Name)
         Assert.Equal(1, c.GetHorizontalLineCount())
         c.Dispose()
+        ' A point added after a removal takes a new index, so each index still finds its own point.
+        Dim g As New DataGroup
+        For i = 1 To 3 : g.AddDataPoint(New DataPoint With {.YAxisValue = i}) : Next
+        g.RemoveDataPoint(0)
+        g.AddDataPoint(New DataPoint With {.YAxisValue = 4})
+        Assert.Equal({2.0F, 3.0F, 4.0F}, {g.GetDataPoint(1).YAxisValue, g.GetDataPoint(2).YAxisValue, g.GetDataPoint(3).YAxisValue})
+    End Sub
+
+    <Fact>
+    Public Sub BoundaryLineAndPartsWithoutColourAreDrawnVisibly()
+        Dim g As New DataGroup
+        For i = 1 To 8 : g.AddDataPoint(New DataPoint With {.XAxisValue = i, .YAxisValue = CSng(Readings(i - 1)(2)), .DataBoundary = (i = 3)}) : Next
+        Dim c = NewChart(g, 9, 12)
+        c.AddSeparateLines(New SeparateLines With {.Visible = True, .XAxisValue = 6, .Width = 2})
+        c.AddFigure(New Figure With {.Name = "Plain"})
+        g.FigureName = "Plain"
+        c.DrawChart()
+        Dim bmp = Picture(c)
+        Dim bx = g.GetDataPoint(2).Location.X + 1, sx = (g.GetDataPoint(4).Location.X + g.GetDataPoint(5).Location.X) \ 2 + 3
+        Dim rows = Enumerable.Range(CInt(RowOf(g, 11.8)), 40)
+        ' DataBoundaryLine: dotted blue, straight down the plot at the boundary point
+        Assert.True(rows.Count(Function(y) Enumerable.Range(bx - 1, 3).Any(Function(x) Bluish(bmp.GetPixel(x, y)))) >= 10, "boundary")
+        ' the separate line has no colour set: drawn black
+        Assert.True(rows.Count(Function(y) Enumerable.Range(sx - 3, 7).Any(Function(x) bmp.GetPixel(x, y).GetBrightness() < 0.3)) >= 36, "separator")
+        ' a figure without colours is filled white over the line through its centre
+        Dim p = g.GetDataPoint(6).Location
+        Assert.True(bmp.GetPixel(p.X + 3, p.Y + 3).GetBrightness() > 0.9, "figure")
+        c.Dispose()
     End Sub
 End Class

@@ -28,6 +28,13 @@ Public Class DataGroupTests
             Assert.Equal(36 / (4 * 7 * Math.Sqrt(7)), .Skew, 4)
             Assert.Equal(340 / (4 * 49.0) - 3, .Kurtosis, 4)
         End With
+        ' A boundary point ends the range for every moment: the same figures with two more points after it.
+        g.AddDataPoint(New DataPoint With {.YAxisValue = 50, .DataBoundary = True})
+        g.AddDataPoint(New DataPoint With {.YAxisValue = 70})
+        g.CalculateStatistic(0, 7)
+        Assert.Equal(5, g.DataStatistic.UsableValueCount)
+        Assert.Equal(36 / (4 * 7 * Math.Sqrt(7)), g.DataStatistic.Skew, 4)
+        Assert.Equal(340 / (4 * 49.0) - 3, g.DataStatistic.Kurtosis, 4)
     End Sub
 
     <Fact>
