@@ -6,10 +6,6 @@ namespace iMESChart.Option
 {
     public class ToolSaveAsImage : ISerialization
     {
-        /// <summary>
-        /// Marked isString although the value is a Color?, so the output depends on how that type
-        /// turns a color into a string.
-        /// </summary>
         private Color? _BackgroundColor = null;
         /// <summary>
         /// 保存的图片背景色，默认使用 backgroundColor，如果backgroundColor不存在的话会取白色。
