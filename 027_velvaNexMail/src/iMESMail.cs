@@ -88,12 +88,11 @@ namespace velvaNex.Mail
                     if (!SslProtocols.HasValue)
                         SslProtocols = sender.SslProtocols;
 
-                    sender.Connect(Host, Port, sso);
-
-                    // This is applied only after Connect has returned, so it does not govern the
-                    // handshake that Connect has already performed.
+                    // Set before Connect, so the handshake uses these protocols.
                     if (SslProtocols.HasValue)
                         sender.SslProtocols = SslProtocols.Value;
+
+                    sender.Connect(Host, Port, sso);
 
 
                     // Note: only needed if the SMTP server requires authentication
@@ -137,10 +136,10 @@ namespace velvaNex.Mail
                         SslProtocols = client.SslProtocols;
 					
 					
-                    await client.ConnectAsync(Host, Port, sso);
-
                     if (SslProtocols.HasValue)
                         client.SslProtocols = SslProtocols.Value;
+
+                    await client.ConnectAsync(Host, Port, sso);
 
                     // Records the protocol set on the client, stored as its integer value.
                     info.SslProtocols = (int)client.SslProtocols;

@@ -95,4 +95,41 @@ public class MailTests : IDisposable
         Assert.False(File.Exists(sent));
         Assert.False(File.Exists(unsent));
     }
+
+    /// <summary>The first bytes a client sends to a listener on this machine: its TLS ClientHello.</summary>
+    static async System.Threading.Tasks.Task<byte[]> Hello(Func<int, System.Threading.Tasks.Task> send)
+    {
+        var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+        listener.Start();
+        var accept = System.Threading.Tasks.Task.Run(() =>
+        {
+            using (var c = listener.AcceptTcpClient())
+            {
+                var b = new byte[11];
+                for (int n = 0; n < b.Length; ) n += c.GetStream().Read(b, n, b.Length - n);
+                return b;
+            }
+        });
+        await Assert.ThrowsAnyAsync<Exception>(() => send(((System.Net.IPEndPoint)listener.LocalEndpoint).Port));
+        listener.Stop();
+        return await accept;
+    }
+
+    [Fact]
+    public async System.Threading.Tasks.Task The_protocols_set_are_the_ones_the_handshake_offers()
+    {
+        var to = new List<string> { "qa@example.com" };
+        var infos = new List<MESSentInfo>();
+        // a handshake record (0x16) holding a ClientHello (1) of TLS 1.1 (3, 2)
+        var tls11 = new byte[] { 0x16, 1, 3, 2 };
+        var sync = await Hello(port => System.Threading.Tasks.Task.Run(() =>
+            new iMESMail("127.0.0.1", port) { SecureSocketOptions = 2, SslProtocols = System.Security.Authentication.SslProtocols.Tls11 }.SendMail(to, "tls")));
+        Assert.Equal(tls11, new[] { sync[0], sync[5], sync[9], sync[10] });
+        var async = await Hello(async port =>
+        {
+            await new iMESMail("127.0.0.1", port) { SecureSocketOptions = 2, SslProtocols = System.Security.Authentication.SslProtocols.Tls11 }.SendMailAsync(i => infos.Add(i), to, "tls");
+            throw infos.Single().Exception;
+        });
+        Assert.Equal(tls11, new[] { async[0], async[5], async[9], async[10] });
+    }
 }
