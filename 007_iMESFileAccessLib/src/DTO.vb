@@ -36,9 +36,8 @@ Public Class _FileInfo
     Friend Shared Function Parse2(ByVal detail As SftpFile) As _FileInfo
         Dim d As New _FileInfo
         d.Name = detail.Name
-        ' Only leading separators are removed, "/" before "\": "/\a/b" becomes "a/b", but "\/a"
-        ' keeps its "/".
-        d.FullName = detail.FullName.TrimStart("/").TrimStart("\")
+        ' Kept as listed, so a file listed from an absolute folder keeps its leading "/".
+        d.FullName = detail.FullName
         d.Extension = IO.Path.GetExtension(detail.Name)
         d.Length = 0
         d.ModifyDate = detail.LastWriteTime
@@ -47,7 +46,7 @@ Public Class _FileInfo
     Friend Shared Function Parse3(ByVal detail As FtpListItem) As _FileInfo
         Dim d As New _FileInfo
         d.Name = detail.Name
-        d.FullName = detail.FullName.TrimStart("/").TrimStart("\")
+        d.FullName = detail.FullName
         d.Extension = IO.Path.GetExtension(detail.Name)
         d.Length = 0
         ' FTP times are shifted to local time here, while the SFTP LastWriteTime is stored
@@ -80,7 +79,7 @@ Public Class _FolderInfo
     Friend Shared Function Parse2(ByVal detail As SftpFile) As _FolderInfo
         Dim d As New _FolderInfo
         d.Name = detail.Name
-        d.FullName = detail.FullName.TrimStart("/").TrimStart("\")
+        d.FullName = detail.FullName
         d.Extension = ""
         d.Length =0
         Return d
@@ -88,7 +87,7 @@ Public Class _FolderInfo
     Friend Shared Function Parse3(ByVal detail As FtpListItem) As _FolderInfo
         Dim d As New _FolderInfo
         d.Name = detail.Name
-        d.FullName = detail.FullName.TrimStart("/").TrimStart("\")
+        d.FullName = detail.FullName
         d.Extension = ""
         d.Length = 0
         Return d

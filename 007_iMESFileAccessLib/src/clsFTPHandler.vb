@@ -53,6 +53,7 @@ Public Class clsFTPHandler
         Password = pPassword
         Port = pPort
 
+        If FTP IsNot Nothing AndAlso (FTP.Host <> HostName OrElse FTP.Port <> Port OrElse FTP.Credentials.UserName <> UserId) Then LogOff()
         If FTP Is Nothing Then
             FTP = New FluentFTP.FtpClient(HostName, UserId, funDeCoding_Base64(Password), Port)
             If EnableSsl Then
@@ -237,7 +238,7 @@ Public Class clsFTPHandler
         For Each u In pPath
             strPath &= "/" & u.Trim("/"c).Trim("\"c)
         Next
-        Return strPath.TrimStart("/"c).Replace("\", "/")
+        Return If(pPath(0).StartsWith("/"), "/", "") & strPath.TrimStart("/"c).Replace("\", "/")
     End Function
 
     Private Function funRemovePrefixURL(ByVal path As String) As String

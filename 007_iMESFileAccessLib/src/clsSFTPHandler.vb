@@ -169,7 +169,7 @@ Public Class clsSFTPHandler
     End Function
 
     Public Function CreateFolder(ByVal pBaseFolder As String, ByVal pFolderName As String) As Boolean Implements IFileManager.CreateFolder
-        ' The combined path has no leading "/", so it is sent as a relative path.
+        ' The combined path starts with "/" only when pBaseFolder does.
         Return CreateFolder(funPathCombine(pBaseFolder, pFolderName))
     End Function
     Public Function CreateFolder(ByVal pRemoteFolderPath As String) As Boolean Implements IFileManager.CreateFolder
@@ -406,10 +406,11 @@ Public Class clsSFTPHandler
                 Throw New NotSupportedException("SFTP does not support anonymous login")
             End If
 
+            ' A client for another host, port or user is let go, so a new one is built below.
+            If SFTP IsNot Nothing AndAlso (SFTP.ConnectionInfo.Host <> HostName OrElse SFTP.ConnectionInfo.Port <> Port OrElse SFTP.ConnectionInfo.Username <> UserId) Then LogOff()
             If SFTP Is Nothing Then
-                ' The client is built only when none exists. A later LogOn with a different host
-                ' or user reuses the old client until LogOff clears it. Password holds Base64 text
-                ' and is decoded only here.
+                ' The client is built only when none exists. Password holds Base64 text and is
+                ' decoded only here.
                 SFTP = New SftpClient(HostName, Port, UserId, funDeCoding_Base64(Password))
             End If
 
@@ -526,12 +527,12 @@ Public Class clsSFTPHandler
             For Each u In pPath
                 ' Each part is stripped of outer slashes and backslashes and joined with "/".
                 ' Inner backslashes are turned into "/" afterwards. For example, ("/root/",
-                ' "sub\dir") gives "root/sub/dir". The result never starts with "/". A Nothing
-                ' element throws.
+                ' "sub\dir") gives "/root/sub/dir". The result starts with "/" only when the first
+                ' part does, so an absolute folder stays absolute. A Nothing element throws.
                 funPathCombine &= "/" & u.Trim("/"c).Trim("\"c)
             Next
 
-            funPathCombine = funPathCombine.TrimStart("/"c).Replace("\", "/")
+            funPathCombine = If(pPath(0).StartsWith("/"), "/", "") & funPathCombine.TrimStart("/"c).Replace("\", "/")
 
         Catch ex As Exception
             Throw

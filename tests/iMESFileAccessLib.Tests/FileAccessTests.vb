@@ -11,7 +11,7 @@ Public Class FileManagerTests
     Implements IDisposable
 
     Private ReadOnly Local As String = Path.Combine(Path.GetTempPath(), "fa" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly Remote As String = "files/t" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    Private ReadOnly Remote As String = "/files/t" & Guid.NewGuid().ToString("N").Substring(0, 8)
     Private Shared ReadOnly PW As String = Convert.ToBase64String(Encoding.UTF8.GetBytes("mesftp"))
 
     Public Sub New()
@@ -39,7 +39,7 @@ Public Class FileManagerTests
     <InlineData(FileHandlerType.SFTP)>
     Public Sub Files_and_folders_are_managed(handlerType As FileHandlerType)
         Using fm = Connect(handlerType, PW)
-            Assert.True(fm.CreateFolder("files", Remote.Substring(6)))
+            Assert.True(fm.CreateFolder("/files", Remote.Substring(7)))
             Assert.True(fm.CheckFolderExists(Remote))
 
             Dim src As String = Path.Combine(Local, "lot_01.csv")
@@ -86,6 +86,10 @@ Public Class FileManagerTests
     Public Sub A_wrong_password_is_refused_by_the_server(handlerType As FileHandlerType)
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() Connect(handlerType, Convert.ToBase64String(Encoding.UTF8.GetBytes("wrong"))))
         Assert.Matches("(?i)login|permission denied|authentication", ex.Message)
+        ' Logged on, a LogOn as another user is that user's, and refused.
+        Using fm = Connect(handlerType, PW)
+            Assert.ThrowsAny(Of Exception)(Function() fm.LogOn("127.0.0.1", "nobody", PW, If(handlerType = FileHandlerType.SFTP, 2222, 2121)))
+        End Using
     End Sub
 
 End Class
