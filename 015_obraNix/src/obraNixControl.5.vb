@@ -716,7 +716,8 @@ Partial Public Class obraNixControl
     End Sub
 
     Private Sub UltraGrid1_InitializePrint(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.CancelablePrintEventArgs) Handles UltraGrid1.InitializePrint
-        RaiseEvent obraNix_InitializePrint(Me, New Infragistics.Win.UltraWinGrid.CancelablePrintEventArgs(e.PrintDocument, e.DefaultLogicalPageLayoutInfo, e.PrintLayout))
+        ' The original args are passed on, so a Cancel set by the host reaches the grid.
+        RaiseEvent obraNix_InitializePrint(Me, e)
     End Sub
 
     Private Sub UltraGrid1_InitializeRow(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeRowEventArgs) Handles UltraGrid1.InitializeRow

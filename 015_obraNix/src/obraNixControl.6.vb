@@ -87,10 +87,9 @@ Partial Public Class obraNixControl
         e.DefaultLogicalPageLayoutInfo.PageHeaderAppearance.TextHAlign = Me._PrintPageHeaderHAlign
         e.DefaultLogicalPageLayoutInfo.PageFooterAppearance.TextHAlign = Me._PrintPageFooterHAlign
         e.PrintDocument.DefaultPageSettings.Landscape = Me._PrintLandscape
-        ' The host is notified only after the control's settings are applied. It receives a new
-        ' args object built from e's document, layout info, preview settings and print layout. A
-        ' Cancel set on that object is not copied back to e.
-        RaiseEvent obraNix_InitializePrintPreview(Me, New Infragistics.Win.UltraWinGrid.CancelablePrintPreviewEventArgs(e.PrintDocument, e.DefaultLogicalPageLayoutInfo, e.PrintPreviewSettings, e.PrintLayout))
+        ' The host is notified only after the control's settings are applied. It receives e
+        ' itself, so a Cancel it sets stops the preview.
+        RaiseEvent obraNix_InitializePrintPreview(Me, e)
     End Sub
     Private Sub UltraGrid1_InitializeTemplateAddRow(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeTemplateAddRowEventArgs) Handles UltraGrid1.InitializeTemplateAddRow
         ' The host receives a new args object built from the template add-row, not e itself.

@@ -193,5 +193,10 @@ Public Class GridJobTests
         Assert.Equal("Items", header)
         Assert.Equal(0.5, zoom)
         Assert.Equal(New Size(1100, 850), page)
+        ' A host that cancels stops the preview.
+        AddHandler g.obraNix_InitializePrintPreview, Sub(s, e) e.Cancel = True
+        seen = h.Answering(CType(Nothing, String))
+        Host.Menu(g, "mitPrint")
+        Assert.Empty(seen)
     End Sub
 End Class
