@@ -1806,6 +1806,8 @@ Partial Public Class lorviDorControl
 
         intMaxDigitOfYAxisValue = 0
         Dim penTick As Pen
+        ' With no bar to label, the labels of the last draw are cleared here.
+        If colBars.Count = 0 Then picBarChart.Controls.Clear()
         For i = 0 To colBars.Count - 1
 
             tmpBar = CType(colBars(i), Bar)

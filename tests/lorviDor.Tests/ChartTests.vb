@@ -67,6 +67,10 @@ Public Class ChartTests
         Assert.Equal({7}, h.GetBars().Cast(Of Bar)().Where(Function(b) b.Selected).Select(Function(b) b.Index).ToArray())
         Assert.Equal(Infragistics.Win.UIElementBorderStyle.Inset, CType(labels("Bar7"), UltraLabel).BorderStyleOuter)
         Assert.Equal(Infragistics.Win.UIElementBorderStyle.None, CType(labels("Bar5"), UltraLabel).BorderStyleOuter)
+        ' Drawn again with every bar filtered out: no label of the last draw is left to click.
+        h.Histogram = False : h.YFrom = 100 : h.YTo = 200
+        h.DrawChart()
+        Assert.Empty(labels)
         h.Dispose()
     End Sub
 
