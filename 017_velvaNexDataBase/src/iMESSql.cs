@@ -1013,13 +1013,13 @@ WHERE 1=1 ";
                     }
 
                     intStart = Strings.InStr(1, Strings.UCase(strSQL), "NVL(", CompareMethod.Binary);
-                    if (intStart > 0) strSQL = Strings.UCase(strSQL).Replace("NVL(", "ISNULL(");
+                    if (intStart > 0) strSQL = Strings.Replace(strSQL, "NVL(", "ISNULL(", 1, -1, CompareMethod.Text);
 
                     intStart = Strings.InStr(1, Strings.UCase(strSQL), "LENGTH(", CompareMethod.Binary);
-                    if (intStart > 0) strSQL = Strings.UCase(strSQL).Replace("LENGTH(", "LEN(");
+                    if (intStart > 0) strSQL = Strings.Replace(strSQL, "LENGTH(", "LEN(", 1, -1, CompareMethod.Text);
 
                     intStart = Strings.InStr(1, Strings.UCase(strSQL), "SUBSTR(", CompareMethod.Binary);
-                    if (intStart > 0) strSQL = Strings.UCase(strSQL).Replace("SUBSTR(", "SUBSTRING(");
+                    if (intStart > 0) strSQL = Strings.Replace(strSQL, "SUBSTR(", "SUBSTRING(", 1, -1, CompareMethod.Text);
 
                     // LINENO 為保留字，加上中括號
                     intStart = Strings.InStr(1, Strings.UCase(strSQL), "LINENO", CompareMethod.Binary);
@@ -1033,7 +1033,7 @@ WHERE 1=1 ";
                     }
 
                     intStart = Strings.InStr(1, Strings.UCase(strSQL), "FROM DUAL", CompareMethod.Binary);
-                    if (intStart > 0) strSQL = Strings.UCase(strSQL).Replace("FROM DUAL", " ");
+                    if (intStart > 0) strSQL = Strings.Replace(strSQL, "FROM DUAL", " ", 1, -1, CompareMethod.Text);
 
                     // ALTER TABLE ... ADD
                     if (Strings.InStr(1, Strings.UCase(strSQL), "ALTER", CompareMethod.Binary) > 0
@@ -1041,7 +1041,7 @@ WHERE 1=1 ";
                         && Strings.InStr(1, Strings.UCase(strSQL), "ADD", CompareMethod.Binary) > 0)
                     {
                         if (Strings.InStr(1, Strings.UCase(strSQL), "VARCHAR2", CompareMethod.Binary) > 0)
-                            strSQL = Strings.UCase(strSQL).Replace("VARCHAR2", "NVARCHAR");
+                            strSQL = Strings.Replace(strSQL, "VARCHAR2", "NVARCHAR", 1, -1, CompareMethod.Text);
 
                         if (Strings.InStr(1, Strings.UCase(strSQL.Replace(" ", "")), "NUMBER(", CompareMethod.Binary) > 0)
                         {
@@ -1059,7 +1059,7 @@ WHERE 1=1 ";
                     }
 
                     intStart = Strings.InStr(1, Strings.UCase(strSQL), "SYSDATE", CompareMethod.Binary);
-                    if (intStart > 0) strSQL = Strings.UCase(strSQL).Replace("SYSDATE", "GETDATE()");
+                    if (intStart > 0) strSQL = Strings.Replace(strSQL, "SYSDATE", "GETDATE()", 1, -1, CompareMethod.Text);
 
                     strSQLCommand = strSQL;
                     return strSQL;

@@ -162,4 +162,11 @@ public class iMESSqlTests : IClassFixture<LotTable>
         Assert.Equal("0000-200032", ex.ErrorCode);
         Assert.Equal(2, Count("t017_lot", "LotNo In ('B1', 'B2') And Qty = 2"));
     }
+
+    [Fact]
+    public void For_SQL_Server_an_Oracle_function_is_renamed_and_the_rest_keeps_its_case()
+    {
+        string sql = "Select NVL(Qty, 0) From t017_lot Where LotNo = 'lot-a'";
+        Assert.Equal("Select ISNULL(Qty, 0) From t017_lot Where LotNo = 'lot-a'", iMESSql.SQLCommandTuning("mssql", ref sql));
+    }
 }
