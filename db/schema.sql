@@ -76,6 +76,8 @@ CREATE TABLE tb_system_maintain_log (sid serial PRIMARY KEY, project_name varcha
 -- 029 PGSQL ExceptionHandler (SAVE_EXCEPTION_LOG=Y)
 CREATE TABLE tb_system_exception (sid serial PRIMARY KEY, occur_datetime timestamp, function_name varchar(200),
   error_message text, error_exception text, ip varchar(50));
+-- 029 DBBaseClassbyMSSQL.SaveMaintainLog (its SQL name TbSystemMaintainLog, unquoted)
+CREATE TABLE tbsystemmaintainlog (projectname varchar(50), maintainmode varchar(10), maintaincontext text, maintainsid varchar(50));
 -- 029 MenuUtility and ErrorCodeUtility (their SQL names TbSystemMenu / TbSystemErrorCode, unquoted)
 CREATE TABLE tbsystemmenu (title varchar(100), description varchar(200), url varchar(200), functionid varchar(50));
 CREATE TABLE tbsystemerrorcode (errorcode varchar(50), errormessage varchar(400), errortype varchar(20));

@@ -129,6 +129,29 @@ namespace velvaNexBaseProjectBase.Tests
         }
 
         [Fact]
+        public void MultiTransaction_CommitsAllBatchesOrNone()
+        {
+            string marker = "T029-MT-" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            string insert = "INSERT INTO tb_system_config (project_name, config_name) VALUES ('T029', '" + marker + "')";
+            Func<DataTable> rows = () => Seed.Query("SELECT config_name FROM tb_system_config WHERE config_name = @p0", marker);
+            using (var handler = new MultiTransactionHandler(2))
+            {
+                // "...;" weighs 2 and goes out as a batch at once; the rest goes at Flush.
+                handler.BeginTransaction();
+                handler.AppendCommand(insert + ";", "tb_system_config");
+                handler.AppendCommand(insert, "tb_system_config");
+                Assert.Equal(2, handler.Flush());
+                Assert.Equal(2, rows().Rows.Count);
+
+                handler.BeginTransaction();
+                handler.AppendCommand(insert + ";", "tb_system_config");
+                handler.AppendCommand("INSERT INTO tb_system_config (sid) VALUES ('x')", "tb_system_config");
+                Assert.ThrowsAny<Exception>(() => handler.Flush());
+            }
+            Assert.Equal(2, rows().Rows.Count);
+        }
+
+        [Fact]
         public void PgsqlExceptionHandler_WritesTableAndLogFile()
         {
             string message = "T029 boom " + Guid.NewGuid();
@@ -181,6 +204,8 @@ namespace velvaNexBaseProjectBase.Tests
             string path = Path.Combine(Seed.LogDir, "files", "a", "note.txt");
             FileUtility.GetInstance().WriteFile(path, "line 1\nline 2");
             Assert.Equal("line 1" + Environment.NewLine + "line 2" + Environment.NewLine, FileUtility.GetInstance().ReadFile(path));
+            // A folder that cannot be made (a file stands in its place) is reported, not passed over.
+            Assert.Throws<IOException>(() => FileUtility.GetInstance().WriteFile(Path.Combine(path, "b", "note.txt"), "x"));
 
             var table = new DataTable();
             table.Columns.Add("LotNo");

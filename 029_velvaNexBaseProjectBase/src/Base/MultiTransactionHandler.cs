@@ -90,12 +90,12 @@ namespace velvaNex.Base.ProjectBase.Base
         private void HandleTransaction(object paramCommand)
         {
             string CommandSQL = paramCommand.ToString();
-            DBBaseClassbyMSSQL DB = new DBBaseClassbyMSSQL();
+            DBBaseClassbyMSSQL DB = DBTransaction;
             
             try
             {
-                // Each batch runs on its own new connection. Only the affected-row count comes
-                // back to the shared total.
+                // Each batch runs in the transaction of the shared connection, so Flush's commit
+                // or rollback covers it. The affected-row count goes to the shared total.
                 Interlocked.Add(ref TotalTransactionCount, DB.Base_Transaction(paramCommand.ToString()));
             }
             catch (Exception ex)

@@ -113,10 +113,10 @@ namespace velvaNex.Base.ProjectBase.Utility
             string[] WriteContent = null;
             try
             {
-                // Parent folders are created first; if that fails, nothing is written and no error
-                // is raised.
+                // Parent folders are created first; if that fails, nothing is written and the
+                // failure is raised.
                 if (!MakeDirectory(paramFilePath))
-                    return;
+                    throw new IOException("The folder of " + paramFilePath + " cannot be created.");
                 // This only makes sure the file exists; the writer is closed at once and reopened
                 // below with the requested encoding.
                 if (!File.Exists(paramFilePath))
