@@ -81,8 +81,9 @@ Partial Public Class iMESOnlineControlChartControl
                 ' "$" is removed before the test, so a message made only of "$" shows nothing.
                 ' RuleMsg keeps the text as it was.
                 strMsg = Replace(strRuleMsg, "$", "")
-                ' Messages are stored and shown only when DefMode is 0.
-                If strMsg <> "" AndAlso DefMode = 0 Then
+                ' Messages are stored and shown only when DefMode is 0, and only for an item with a
+                ' chart: the message of an item without one is still the last item's.
+                If dvQCItem.Item(i)("ChartControl") <> 0 AndAlso strMsg <> "" AndAlso DefMode = 0 Then
                     RuleMsg(i) = strRuleMsg
                     MsgBox(ChgTranslateName_Msg("0000-000702", "(( " & RuleAction(i) & " )) QCItemNo: " & strQCItemNo & vbCrLf & strMsg), MsgBoxStyle.Exclamation)
                 End If
@@ -131,7 +132,7 @@ Partial Public Class iMESOnlineControlChartControl
                     j += 1
                 End If
                 strMsg = Replace(strRuleMsg, "$", "")
-                If strMsg <> "" AndAlso DefMode = 0 Then
+                If dvQCItem.Item(i)("ChartControl") <> 0 AndAlso strMsg <> "" AndAlso DefMode = 0 Then
                     RuleMsg(i) = strRuleMsg
                     MsgBox(ChgTranslateName_Msg("0000-000702", "(( " & RuleAction(i) & " )) QCItemNo: " & strQCItemNo & vbCrLf & strMsg), MsgBoxStyle.Exclamation)
                 End If

@@ -245,9 +245,9 @@ Partial Public Class iMESOnlineControlChartControl
                     ' The next row starts a new subgroup, so the current one is finished.
                     If tmpSPCSerial <> dvTemp(idx).Item("SPCSerial") Then
                         LoadEnd = True
-                        ' Set when the finished subgroup's serial starts with STEMP, in any letter
-                        ' case.
-                        If Mid(tmpSPCSerial.ToUpper, 1, 5) = "STEMP" Then blnLoadStandardFigure = True
+                        ' Set for each finished subgroup: true when its serial starts with STEMP, in
+                        ' any letter case.
+                        blnLoadStandardFigure = (Mid(tmpSPCSerial.ToUpper, 1, 5) = "STEMP")
                     End If
                 End If
 
@@ -390,9 +390,8 @@ Partial Public Class iMESOnlineControlChartControl
 
                     If LoadEnd Then
 
-                        ' blnLoadStandardFigure is never reset in this call. After the first STEMP
-                        ' subgroup, every later subgroup end with an open period runs this check
-                        ' and appends "$".
+                        ' Only the end of a STEMP subgroup with an open period runs this check and
+                        ' appends "$".
                         If blnLoadStandardFigure And tmpMaintLoadItemIndex > 0 Then
                             tmpEndPoint = tmpXCoordinate
                             funChkQCChartRule(tmpStartPoint, tmpEndPoint, CDate(Format(CDate(tmpMaintLoadItem(tmpMaintLoadItemIndex - 1)), "yyyy/MM/dd HH:mm:ss")), True, strComponentNo, intSpecLineType, FactorSerial)

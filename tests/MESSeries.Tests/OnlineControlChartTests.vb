@@ -63,17 +63,33 @@ Public Class OnlineControlChartTests
         AddChart("B", 0, 3, Trend, Xbar, R, {10D, 10.1D, 9.9D}, {10.05D, 9.95D, 10D})
         Measure("B", 0, 3, 1, 10D, 10.05D, 9.95D)
         Measure("A", 0, 3, 2, 10D, 10.6D, 9.9D)
+        ' An item without a chart after the held one has no message of its own.
+        Measure("0", -1, 3, 3)
         OpenScreen()
 
-        Assert.Equal({"Pass", "Hold"}, Screen.Chart.RuleAction)
+        Assert.Equal({"Pass", "Hold", ""}, Screen.Chart.RuleAction)
         Assert.Contains("[Trend] Value: 10.6 Rule: US|UCL", Screen.Chart.RuleMsg(1))
-        Assert.Contains(Shown, Function(m) m.Contains("(( Hold )) QCItemNo: " & Key & "A"))
+        Assert.Equal("", Screen.Chart.RuleMsg(2))
+        Assert.Contains("(( Hold )) QCItemNo: " & Key & "A", Assert.Single(Shown, Function(m) m.Contains("QCItemNo:")))
         Assert.Equal("Hold", Screen.Results.Items(1).SubItems(1).Text)
         ' The reading (second of the third subgroup) carries the rules and their figure.
         Dim p As DataPoint = Chart("ChartT").GetDataGroup(0).GetDataPoint(7)
         Assert.Equal(10.6F, p.YAxisValue)
         Assert.Equal("RuleTrendFigure", p.FigureName)
         Assert.Equal({"UCL", "US"}, Enumerable.Range(0, p.NoteCount).Select(Function(i) p.FindNote(i).Description).OrderBy(Function(d) d))
+    End Sub
+
+    <Fact>
+    Public Sub Only_the_end_of_the_new_subgroup_runs_its_own_rule_check()
+        AddChart("A", 0, 3, Trend, Xbar, R, {10D, 10.1D, 9.9D}, {10.05D, 9.95D, 10D}, {10D, 10.05D, 9.95D})
+        ' History serials that sort after the new subgroup's STemp001, so ordinary subgroups follow it.
+        For Each t As String In {"SPCVarFactorOnLine", "SPCVarDetailOnLine"}
+            Service.Sql("UPDATE " & t & " SET SPCSerial = 'T' || SPCSerial WHERE FactorSerial = @p0", Key & "A")
+        Next
+        Measure("A", 0, 3, 1, 10D, 10.6D, 9.9D)
+        OpenScreen()
+
+        Assert.Equal(1, Screen.Chart.RuleMsg(0).Count(Function(c) c = "$"c))
     End Sub
 
     <Fact>
