@@ -1340,9 +1340,10 @@ Public Class caltaTiaControl
                                     tmpDataGroup.SetDataPoint(tmpDataPoint.Index, tmpDataPoint)
                                     ' The current point's figure is drawn here only when no
                                     ' later iteration will draw it: it is the last point in
-                                    ' the list, or it sits at DisplayTo. Otherwise the next
-                                    ' in-range point draws it after its connecting line.
-                                    If intCounter = arlAllDataPoint.Count - 1 Or tmpDataPoint.XAxisValue = dreXAxis.DisplayTo Then
+                                    ' the list, it sits at DisplayTo, or the next point is
+                                    ' hidden. Otherwise the next in-range point draws it after
+                                    ' its connecting line.
+                                    If intCounter = arlAllDataPoint.Count - 1 OrElse tmpDataPoint.XAxisValue = dreXAxis.DisplayTo OrElse arlAllDataPoint.Item(intCounter + 1).Visible = False Then
 
                                         tmpFigure.DrawFigure(objGraphics, CInt(intXAxisX), CInt(intXAxisY), 0)
                                         funCheckForAnnotatedExcludedFlagged(tmpDataPoint, objGraphics, CInt(intXAxisX), CInt(intXAxisY), tmpFigure)
@@ -1558,7 +1559,7 @@ Public Class caltaTiaControl
             'Draw Background
             objGraphics.FillRectangle(New SolidBrush(Color.White), 0, 0, intChartWidth, intChartHeight)
             intTitleHeight = fontTitle.Height
-            intChartAreaHeight = intChartHeight - intXLabelHeight - intTitleHeight - 25
+            intChartAreaHeight = intChartHeight - intXLabelHeight - intTitleHeight - 25 - intXVerticleLabelHeight
             intChartAreaWidth = intChartWidth - intYLabelWidth - intLimitLabelWidth - intRightSpace
 
             intYAxisWidth = intYLabelWidth + 5
@@ -1735,7 +1736,7 @@ Public Class caltaTiaControl
                                 intXAxisY = tmpDataPoint.Location.Y
                                 ' As in DrawChart, the current figure is drawn now only if
                                 ' nothing later will draw it.
-                                If intCounter = arlAllDataPoint.Count - 1 Or tmpDataPoint.XAxisValue = dreXAxis.DisplayTo Then
+                                If intCounter = arlAllDataPoint.Count - 1 OrElse tmpDataPoint.XAxisValue = dreXAxis.DisplayTo OrElse arlAllDataPoint.Item(intCounter + 1).Visible = False Then
 
                                     tmpFigure.DrawFigure(objGraphics, intXAxisX, intXAxisY, 0)
                                     funCheckForAnnotatedExcludedFlagged(tmpDataPoint, objGraphics, intXAxisX, intXAxisY, tmpFigure)
@@ -1749,13 +1750,13 @@ Public Class caltaTiaControl
                                 End If
                             Else
                                 ' The first placed point of the group is only remembered as
-                                ' the start of the next line. It is drawn now only if it is
-                                ' the group's only point.
+                                ' the start of the next line. It is drawn now only if no
+                                ' point follows it or the next one is hidden.
                                 intXAxisX = tmpDataPoint.Location.X + intFigureWidth / 2
                                 intXAxisY = tmpDataPoint.Location.Y + intFigureHeight / 2
                                 tmpoldpointX = intXAxisX
                                 tmpoldpointY = intXAxisY
-                                If arlAllDataPoint.Count = 1 Then
+                                If intCounter = arlAllDataPoint.Count - 1 OrElse arlAllDataPoint.Item(intCounter + 1).Visible = False Then
                                     tmpFigure = funGetFigureForDataPoint(tmpDataGroup, tmpDataPoint)
                                     intFigureWidth = tmpFigure.FigureSize.Width
                                     intFigureHeight = tmpFigure.FigureSize.Height
@@ -1931,8 +1932,9 @@ Public Class caltaTiaControl
         Dim intxaxisx, intxaxisy As Integer
         Dim tmpFigure2 As New Figure(Color.White.ToArgb, Color.White.ToArgb, 2, SelectedFigure.Shape)
 
-        ' Needs at least one group. Figures are looked up through the first group, so a point
-        ' without its own FigureName gets that group's figure.
+        ' Needs at least one group when a point is selected. Figures are looked up through the
+        ' first group, so a point without its own FigureName gets that group's figure.
+        If arlClickedDataPoints.Count = 0 Then Exit Sub
         tmpDataGroup = arlDataGroup(0)
         For Each tmpDataPoint In arlClickedDataPoints
             tmpDataPointLocation = tmpDataPoint

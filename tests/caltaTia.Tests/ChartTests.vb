@@ -102,6 +102,15 @@ Public Class ChartTests
 
     <Fact>
     Public Sub ClickOnPointRaisesDataPointClickedAndElsewhereChartClicked()
+        ' a click on a chart drawn before any group is added is a click on the chart
+        Dim empty As New caltaTiaControl With {.Width = 610, .Height = 300, .XAxisDisplayRange = New DisplayRange(0, 9, Nothing), .YAxisDisplayRange = New DisplayRange(9, 12, Nothing)}
+        empty.SelectionMode = caltaTiaControl.SelectedModeOptionType.Single
+        empty.DrawChart()
+        Dim emptyClicks = 0
+        AddHandler empty.ChartClicked, Sub(s, e) emptyClicks += 1
+        ClickAt(empty.Controls(0), 100, 100)
+        Assert.Equal(1, emptyClicks)
+        empty.Dispose()
         Dim g As New DataGroup
         For i = 1 To 8 : g.AddDataPoint(New DataPoint With {.XAxisValue = i, .YAxisValue = CSng(Readings(i - 1)(0))}) : Next
         Dim c = NewChart(g, 9, 12)
@@ -200,6 +209,30 @@ Public Class ChartTests
         ' a figure without colours is filled white over the line through its centre
         Dim p = g.GetDataPoint(6).Location
         Assert.True(bmp.GetPixel(p.X + 3, p.Y + 3).GetBrightness() > 0.9, "figure")
+        c.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub PointsBeforeHiddenPointsKeepTheirMarkersAndARefreshKeepsTheAxes()
+        Dim g As New DataGroup
+        For i = 1 To 8 : g.AddDataPoint(New DataPoint With {.XAxisValue = i, .YAxisValue = CSng(Readings(i - 1)(0)), .Visible = (i <> 2 AndAlso i <> 5)}) : Next
+        Dim c = NewChart(g, 9, 12)
+        AddLevel(c, "UCL", 10.5, Color.Red, Line.LineStyle.Solid)
+        c.XVerticleLabelHeight = 40
+        c.DrawChart()
+        For Each bmp In {Picture(c), Function()
+                                        c.RefreshChart()
+                                        Return Picture(c)
+                                    End Function()}
+            ' the white markers of points 1 and 4, each followed by a hidden point
+            For Each i In {0, 3}
+                Dim p = g.GetDataPoint(i).Location
+                Assert.True(bmp.GetPixel(p.X + 3, p.Y + 3).GetBrightness() > 0.9, "marker " & (i + 1))
+            Next
+            ' the level stays where the points put it
+            Dim x = (g.GetDataPoint(6).Location.X + g.GetDataPoint(7).Location.X) \ 2
+            Assert.True(HasColourNear(bmp, x, RowOf(g, 10.5), Reddish), "UCL")
+        Next
         c.Dispose()
     End Sub
 End Class
