@@ -1828,8 +1828,9 @@ Partial Public Class lorviDorControl
                 intBarPixelHeight = (tmpBar.Value * intYRatio - YFrom) / (intYAxisValue - YFrom) * intHeightOfBarArea
                 ' The cumulative point maps the running percentage onto the right axis, which
                 ' starts at YFrom as a percentage of the axis top. With YFrom 0, a running
-                ' total of 60% of decTotalValue lands at 0.6 × 200 = 120 pixels.
-                intCumulative = ((decProportionOfCumulativeValue / decTotalValue * 100 - YFrom / intYAxisValue * 100) / (100 - YFrom / intYAxisValue * 100)) * intHeightOfBarArea
+                ' total of 60% of decTotalValue lands at 0.6 × 200 = 120 pixels. Bars that
+                ' are all zero have no running percentage, and the point stays at 0.
+                If decTotalValue <> 0 Then intCumulative = ((decProportionOfCumulativeValue / decTotalValue * 100 - YFrom / intYAxisValue * 100) / (100 - YFrom / intYAxisValue * 100)) * intHeightOfBarArea
             End If
             ' The bar is one pixel shorter than the computed height, so it ends just above the
             ' axis line at intChartBottom.

@@ -72,6 +72,12 @@ Public Class ChartTests
         h.DrawChart()
         Assert.Empty(labels)
         h.Dispose()
+        ' A chart of zero counts is still drawn, on an axis up to YTo.
+        Dim z As New lorviDorControl With {.Width = 600, .Height = 400, .YTo = 10}
+        For k = 1 To 3 : z.Add(New Bar With {.Name = "D" & k, .Value = 0}) : Next
+        z.DrawChart()
+        Assert.Equal(3, z.Controls(0).Controls.Count)
+        z.Dispose()
     End Sub
 
     ' Right ends of the bars, bottom to top: rows are grouped by their rightmost bluish column.
