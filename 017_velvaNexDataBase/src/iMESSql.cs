@@ -246,7 +246,7 @@ namespace velvaNex.DataBase
                                 iMESSql.ExecuteSQLNoneQuery_ChkRowCount(strDataBaseType, strConnectionString, colSQL, colSQL_Rows);
                                 break;
                             }
-                            catch (Exception ex) { }
+                            catch (Exception ex) { if (retryCount == 2) throw; }
                         }
                         cmmTemp.Dispose();
                     }
@@ -2054,7 +2054,7 @@ WHERE 1=1 ";
                         logger?.WriteLog(dtUpdate.Columns.Contains("SQLCOMMAND") ? dtUpdate.Rows[intRow]["SQLCOMMAND"].ToString() : "Column:SQLCOMMAND Not exists", obvaBex.obvaBexLevel.Fatal, ex, strMethodName);
                         strErrorXML = strErrorXML + "<" + strTableName + ">";
                         for (int intColumn = 0; intColumn <= dtUpdate.Columns.Count - 1; intColumn++)
-                            strErrorXML = strErrorXML + "<" + dtUpdate.Columns[intColumn].ColumnName + ">" + dtUpdate.Rows[intRow][intColumn].ToString() + "</" + dtUpdate.Columns[intColumn].ColumnName + ">";
+                            strErrorXML = strErrorXML + "<" + dtUpdate.Columns[intColumn].ColumnName + ">" + System.Security.SecurityElement.Escape(dtUpdate.Rows[intRow][intColumn].ToString()) + "</" + dtUpdate.Columns[intColumn].ColumnName + ">";
                         strErrorXML = strErrorXML + "</" + strTableName + ">";
                     }
                 }

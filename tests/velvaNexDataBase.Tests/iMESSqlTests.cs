@@ -164,6 +164,19 @@ public class iMESSqlTests : IClassFixture<LotTable>
     }
 
     [Fact]
+    public void A_failed_row_comes_back_as_xml_holding_its_values()
+    {
+        var ds = new DataSet();
+        var dt = ds.Tables.Add("Lot");
+        dt.Columns.Add("SQLCOMMAND");
+        dt.Columns.Add("LotNo");
+        dt.Rows.Add("Update t017_no_such_table Set Qty = 1 Where LotNo = 'R&D<1>'", "R&D<1>");
+        var xml = new System.Xml.XmlDocument();
+        xml.LoadXml(iMESSql.ExecuteSQLNoneQuery_Upd2("oracle", Conn, ds));
+        Assert.Equal("R&D<1>", xml.SelectSingleNode("//Lot/LotNo").InnerText);
+    }
+
+    [Fact]
     public void For_SQL_Server_an_Oracle_function_is_renamed_and_the_rest_keeps_its_case()
     {
         string sql = "Select NVL(Qty, 0) From t017_lot Where LotNo = 'lot-a'";
