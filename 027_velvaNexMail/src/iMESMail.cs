@@ -466,10 +466,12 @@ namespace velvaNex.Mail
                 if (AttachFileContent != null && AttachFileName != null)
                     lstAttach.Add(new MESAttachment(AttachFileName, AttachFileContent));
 
+                // The caller's own files go as copies in memory, so the cleanup after sending
+                // deletes only the uploaded files.
                 if (dtAttach != null)
                 {
                     foreach (var item in dtAttach)
-                        lstAttach.Add(item);
+                        lstAttach.Add(item.Data == null && File.Exists(item.Path) ? new MESAttachment(item.FileName, File.ReadAllBytes(item.Path)) : item);
                 }
 
                 // A null dictionary is allowed and simply adds no extra entries.

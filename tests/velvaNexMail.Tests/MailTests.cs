@@ -94,6 +94,18 @@ public class MailTests : IDisposable
         Assert.NotNull(infos[1].Exception);
         Assert.False(File.Exists(sent));
         Assert.False(File.Exists(unsent));
+
+        // The static send removes the uploaded files and leaves the caller's own.
+        var to = new Collection(); to.Add("qa@example.com");
+        var files = new Collection(); files.Add("c.txt");
+        Upload("c.txt", "c");
+        var own = Upload("own.txt", "own");
+        await iMESMail.SendAsync(i => infos.Add(i), null, "127.0.0.1", Port, "mes@example.com", "MES", "N/A", "", 0, subject + " static", "body", to,
+            null, files, upload, dtAttach: new List<MESAttachment> { new MESAttachment("own.txt", own) });
+        Assert.True(infos[2].Success);
+        Assert.Equal(new[] { "c.txt", "own.txt" }, Received(subject + " static").Attachments.OfType<MimePart>().Select(a => a.FileName));
+        Assert.False(File.Exists(Path.Combine(upload, "c.txt")));
+        Assert.True(File.Exists(own), "the caller's file is kept");
     }
 
     /// <summary>The first bytes a client sends to a listener on this machine: its TLS ClientHello.</summary>
